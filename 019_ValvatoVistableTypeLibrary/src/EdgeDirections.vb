@@ -1,0 +1,9 @@
+''' <summary>
+''' Values serialize by member name, so renaming a member breaks stored data.
+''' </summary>
+<Runtime.Serialization.DataContract(Name:="EdgeDirections")>
+Public Enum EdgeDirections
+    <Runtime.Serialization.EnumMember()> FromTo
+    <Runtime.Serialization.EnumMember()> Reverse
+    <Runtime.Serialization.EnumMember()> Both
+End Enum

@@ -1,0 +1,9 @@
+''' <summary>
+''' The contract name MeasureType differs from the type name, and serialized data uses MeasureType.
+''' </summary>
+<Runtime.Serialization.DataContract(Name:="MeasureType")>
+Public Enum MeasurementType
+    <Runtime.Serialization.EnumMember()> Horizontal
+    <Runtime.Serialization.EnumMember()> Vertical
+    <Runtime.Serialization.EnumMember()> Free
+End Enum

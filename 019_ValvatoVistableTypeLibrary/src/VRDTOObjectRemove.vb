@@ -1,0 +1,16 @@
+<Serializable>
+Public Class VRDTOObjectRemove
+
+    ''' <summary>
+    ''' The only field; the parameterless constructor leaves it Guid.Empty.
+    ''' </summary>
+    Public Property ObjectId As Guid
+
+    Public Sub New(objectId As Guid)
+        Me.ObjectId = objectId
+    End Sub
+
+    Public Sub New()
+    End Sub
+
+End Class

@@ -1,0 +1,9 @@
+Public Class CadViewModeEnum
+    ''' <summary>
+    ''' Picture is 0 and Cad is 1 by declared order; reordering changes these values.
+    ''' </summary>
+    Public Enum CadViewMode
+        Picture
+        Cad
+    End Enum
+End Class

@@ -1,0 +1,44 @@
+Imports System.IO
+Imports System.Runtime.Serialization
+Imports System.Xml
+
+Namespace DataStorage
+
+    Friend Class DataStorageDataContractSerializer(Of T)
+
+#Region "Methods"
+
+        ''' <summary>
+        ''' Any existing file is deleted before writing, so a failure while writing leaves no file
+        ''' at the path.
+        ''' </summary>
+        Friend Shared Sub Save(data As T, path As String)
+            '' Set File to FileMode.Create
+            If File.Exists(path) Then
+                File.Delete(path)
+            End If
+
+            Dim serializer As New DataContractSerializer(GetType(T))
+
+            Using writer As XmlWriter = XmlWriter.Create(path, New XmlWriterSettings With {.Indent = True})
+                serializer.WriteObject(writer, data)
+            End Using
+        End Sub
+
+        Friend Shared Function Load(path As String) As T
+            Dim result As T = Nothing
+            Using reader As New StreamReader(path)
+                Dim serializer As New DataContractSerializer(GetType(T))
+                Dim contentReader As XmlReader = XmlReader.Create(reader)
+                ' ReadObject returns Object, converted to T here. A missing file fails earlier,
+                ' when the StreamReader opens it.
+                result = serializer.ReadObject(contentReader)
+                reader.Close()
+            End Using
+            Return result
+        End Function
+
+#End Region
+    End Class
+
+End Namespace
