@@ -1,0 +1,32 @@
+''' <summary>
+''' Die Argumente der Kommandozeile: Schlüssel wie "-source" und der Wert, der ihnen folgt.
+''' </summary>
+Public Class CommandLineArgs
+
+    Private ReadOnly _args As String()
+
+    Public Sub New(args As String())
+        _args = If(args, New String() {})
+    End Sub
+
+    ''' <summary>True, wenn der Schlüssel (ohne Beachtung der Groß-/Kleinschreibung) unter den Argumenten steht.</summary>
+    Public ReadOnly Property Contains(key As String) As Boolean
+        Get
+            Return IndexOf(key) >= 0
+        End Get
+    End Property
+
+    ''' <summary>Der Wert nach dem Schlüssel, oder Nothing, wenn der Schlüssel fehlt oder das letzte Argument ist.</summary>
+    Default Public ReadOnly Property Item(key As String) As String
+        Get
+            Dim i = IndexOf(key)
+            If i < 0 OrElse i + 1 >= _args.Length Then Return Nothing
+            Return _args(i + 1)
+        End Get
+    End Property
+
+    Private Function IndexOf(key As String) As Integer
+        Return Array.FindIndex(_args, Function(a) String.Equals(a, key, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+End Class
