@@ -33,5 +33,7 @@ Public Class PublicSettingsProperty
     Public Property WrlPath As String = Path.Combine(VttAppDataPath, "lib", "wrl")
     Public Property VssPath As String = Path.Combine(VttAppDataPath, "vss")
     Public Property CultureInfo As CultureInfo = CultureInfo.CurrentUICulture
+    ''' <summary>Adresse, an die Fehlerberichte als JSON gesendet werden.</summary>
+    Public Property BugReportUrl As String = "https://www.support-portal.example/bugreport"
 
 End Class

@@ -622,7 +622,7 @@ Namespace ExceptionHandling
             Next
             MyProcess.Arguments = allMyArgs ' The first item will be your Application.exe a (dos) space (" ") and then the arguments.   
 
-            Dim p As New Diagnostics.Process()
+            Dim p As New System.Diagnostics.Process()
             p.StartInfo = MyProcess
             ' Both relaunches are gated by RestartDisabled. The current executable is restarted
             ' with its original arguments, joined by single spaces with a trailing space.
