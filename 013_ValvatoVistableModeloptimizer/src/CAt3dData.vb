@@ -1124,8 +1124,8 @@ Public Class CAt3dData
 
         End If
 
-        ' The output path is passed as ANSI bytes, in the same way as the relocation folder.
-        Dim byteOutName() As Byte = textEncoding.GetBytes(outName)
+        ' The output path is passed as zero-terminated ANSI bytes, the library reads it up to the zero.
+        Dim byteOutName() As Byte = textEncoding.GetBytes(outName & vbNullChar)
         Logger.Instance.Write("Calling At3d_Write")
         At3dPrototypes.At3d_Write(writeType, byteOutName(0), relative)
 

@@ -119,6 +119,13 @@ Public Module Services
     End Function
 
     ''' <summary>
+    '''     Get the layers of the scene, as Manager.Layers lists them
+    ''' </summary>
+    Public Function getLayers() As List(Of ILayer)
+        Return Manager.Layers
+    End Function
+
+    ''' <summary>
     '''     Get the triangle count of the scene
     ''' </summary>
     Public Function PolygonCount() As Long

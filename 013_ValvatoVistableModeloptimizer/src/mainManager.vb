@@ -236,7 +236,7 @@ Public Shared Sub ReadFile(fileName As String, ByRef at3dData As CAt3dData, Opti
     At3d_WriteFlag(110, at3dData.textureNameMatchFlag)
 
     fileName = CorrectSpecialFileName(fileName, askForOverwriteSpecialFilename)
-    Dim result = At3d_Read(inType, System.Text.Encoding.Default.GetBytes(fileName)(0), scale)
+    Dim result = At3d_Read(inType, System.Text.Encoding.Default.GetBytes(fileName & vbNullChar)(0), scale)
     ' inName holds the renamed path, so the save dialog later starts in that folder with that base
     ' name.
     at3dData.inName = fileName
