@@ -97,6 +97,15 @@ Public Class DxfObject : Inherits PositionDimension3DLayoutObjectBase : Implemen
 
     Public Property MasterId As Guid Implements IDxfObject.MasterId
 
+    ''' <summary>
+    ''' The DXF's files lie in the folder of its master.
+    ''' </summary>
+    Public ReadOnly Property RootMasterId As Guid Implements IDxfObject.RootMasterId
+        Get
+            Return MasterId
+        End Get
+    End Property
+
     Public Property OriginalSize As Cartesian3Dimension Implements IDxfObject.OriginalSize
 
     Public ReadOnly Property ScaledSize As Cartesian3Dimension Implements IDxfObject.ScaledSize

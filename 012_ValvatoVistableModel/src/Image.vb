@@ -20,7 +20,16 @@ Public Class Image
     Public Property Transparent As Nullable(Of Boolean) Implements I3DType.Transparent
 
     <DataMember()>
-    Public Property MasterId As Guid Implements IPhysicalLayoutObject.MasterId
+    Public Property MasterId As Guid Implements IImage.MasterId
+
+    ''' <summary>
+    ''' The image's files lie in the folder of its master.
+    ''' </summary>
+    Public ReadOnly Property RootMasterId As Guid Implements IImage.RootMasterId
+        Get
+            Return MasterId
+        End Get
+    End Property
 
     Private _files As List(Of IFileAsset)
     <DataMember()>

@@ -39,4 +39,16 @@ Public Class NetworkEdge : Inherits LayoutObjectBase : Implements IEdge
     Public Property Sink As INode Implements IEdge.Sink
     Public Property Source As INode Implements IEdge.Source
 
+    Public ReadOnly Property SourceGuid As Guid Implements IEdge.SourceGuid
+        Get
+            Return Source.Guid
+        End Get
+    End Property
+
+    Public ReadOnly Property TargetGuid As Guid Implements IEdge.TargetGuid
+        Get
+            Return Sink.Guid
+        End Get
+    End Property
+
 End Class

@@ -43,7 +43,7 @@ Public Class PhysicalLayoutObject
         _originalSafetySize = New Cartesian3Dimension(0, 0)
     End Sub
 
-	<DataMember()> Public Property MasterId As Guid
+	<DataMember()> Public Property MasterId As Guid Implements IPhysicalLayoutObject.MasterId
 
 #Region "Defined in IPositionable"
 	Public Overrides Property PosZ As Integer
@@ -61,7 +61,7 @@ Public Class PhysicalLayoutObject
 	''' This needs a proxy; without one it throws NotSupportedException, and so does the
 	''' IsFlowObject setter.
 	''' </summary>
-	Public ReadOnly Property IsFlowMember As Boolean
+	Public ReadOnly Property IsFlowMember As Boolean Implements IPhysicalLayoutObject.IsFlowMember
 		Get
 			If UseProxy Then
 				Return proxy.IsFlowMember
@@ -294,21 +294,21 @@ Public Class PhysicalLayoutObject
 #End Region
 
 #Region "Font Resizing Implementation"
-	Public Sub DecreaseFontSize()
+	Public Sub DecreaseFontSize() Implements INamedType.DecreaseFontSize
 		' Change local data:
 		Dim tempDouble As Double? = CType(FontSize, Double?)
 		Dim tempDouble2 As Double? = ( tempDouble / 1.4 )
 		FontSize = CType(tempDouble2, Decimal?)
 	End Sub
 
-	Public Sub IncreaseFontSize()
+	Public Sub IncreaseFontSize() Implements INamedType.IncreaseFontSize
 		' Change local data:
 		Dim tempDouble As Double? = CType(FontSize, Double?)
 		Dim tempDouble2 As Double? = ( tempDouble * 1.4 )
 		FontSize = CType(tempDouble2, Decimal?)
 	End Sub
 
-	Public Sub EqualizeFontSize()
+	Public Sub EqualizeFontSize() Implements INamedType.EqualizeFontSize
 	End Sub
 #End Region
 
@@ -362,7 +362,7 @@ Public Class PhysicalLayoutObject
 #End Region
 
 	<DataMember(Name:="OriginalSafetySize")> Private _originalSafetySize As Cartesian3Dimension
-	Public Property OriginalSafetySize As Cartesian3Dimension Implements ILayoutObject.OriginalSafetySize
+	Public Property OriginalSafetySize As Cartesian3Dimension Implements IResourceType.OriginalSafetySize
 		Get
             Return _originalSafetySize
 		End Get

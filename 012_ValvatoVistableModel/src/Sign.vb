@@ -146,13 +146,13 @@ Public Class Sign
     End Sub
 
 #Region "Font Resizing Implementation"
-	Public Sub DecreaseFontSize()
+	Public Sub DecreaseFontSize() Implements INamedType.DecreaseFontSize
 	End Sub
 
-	Public Sub IncreaseFontSize()
+	Public Sub IncreaseFontSize() Implements INamedType.IncreaseFontSize
 	End Sub
 
-	Public Sub EqualizeFontSize()
+	Public Sub EqualizeFontSize() Implements INamedType.EqualizeFontSize
 	End Sub
 #End Region
 

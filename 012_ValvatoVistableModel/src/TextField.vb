@@ -67,17 +67,17 @@ Public Class TextField
 #End Region
 
 #Region "Methods"
-    Public Sub DecreaseFontSize()
+    Public Sub DecreaseFontSize() Implements ITextField.DecreaseFontSize
         ' A FontSize of Nothing stays Nothing. Example: 12 becomes 8, and IncreaseFontSize turns 8
         ' back into 12.
         FontSize = FontSize / 1.5
     End Sub
 
-    Public Sub IncreaseFontSize()
+    Public Sub IncreaseFontSize() Implements ITextField.IncreaseFontSize
         FontSize = FontSize * 1.5
     End Sub
 
-    Public Sub EqualizeFontSize()
+    Public Sub EqualizeFontSize() Implements ITextField.EqualizeFontSize
     End Sub
 
     Public Overrides Sub RetrieveDataFromProxy()

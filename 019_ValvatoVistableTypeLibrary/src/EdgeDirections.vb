@@ -6,4 +6,9 @@ Public Enum EdgeDirections
     <Runtime.Serialization.EnumMember()> FromTo
     <Runtime.Serialization.EnumMember()> Reverse
     <Runtime.Serialization.EnumMember()> Both
+    ''' <summary>
+    ''' One way only, Source to Sink.
+    ''' </summary>
+    NONE = FromTo
+    BOTH_DIRECTIONS = Both
 End Enum

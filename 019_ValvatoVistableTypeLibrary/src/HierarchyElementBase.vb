@@ -12,6 +12,17 @@ Public MustInherit Class HierarchyElementBase
 
     Public Overridable Property Parent As IHierarchyElement Implements IHierarchyElement.Parent
 
+    Public Overridable Property Children As List(Of IHierarchyElement) Implements IHierarchyElement.Children
+
+    ''' <summary>
+    ''' Elements without an identity of their own give Guid.Empty.
+    ''' </summary>
+    Public Overridable ReadOnly Property Guid As System.Guid Implements IHierarchyElement.Guid
+        Get
+            Return System.Guid.Empty
+        End Get
+    End Property
+
     ''' <summary>
     ''' Returns a new list ordered from the root down to this element, which comes last. For
     ''' root R &gt; A &gt; this, the result is [R, A, this]. A cycle in Parent never ends.

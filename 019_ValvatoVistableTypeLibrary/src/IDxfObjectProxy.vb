@@ -16,5 +16,17 @@ Public Interface IDxfObjectProxy
     ReadOnly Property CadLayerItems() As ObservableCollection(Of ILayer)
     ReadOnly Property OriginalSizeViaUserCell() As Cartesian3Dimension
 
+    Function Win32ToHex(color As Long) As String
+
+    Property PosX() As Int32
+    Property PosY() As Int32
+    Property PosZ() As Int32
+    Property Angle() As Double
+    Property Width() As Int32
+    Property Length() As Int32
+    Property zHeight() As Int32
+    ReadOnly Property Area() As Decimal
+    Property IsAreaLocked() As Boolean
+
 
 End Interface

@@ -6,5 +6,9 @@ Public Interface IHierarchyElement
     ''' </summary>
     ReadOnly Property ListOfParents() As List(Of IHierarchyElement)
 
+    Property Children() As List(Of IHierarchyElement)
+
+    ReadOnly Property Guid() As System.Guid
+
 
 End Interface

@@ -106,6 +106,37 @@ Public NotInheritable Class UserCellNames
         dataBaseIsPlatin
         Valvato_Vistable_Replace_Surrogates
         PictureData
+        ' Further names for the kinds above, as other parts spell them. Each takes the value
+        ' of the kind whose stored cell it reads, so it saves and reads under the same name.
+        height = ZHeight
+        is_collision_object = CollisionObject
+        is_flow_object = FlowObject
+        show_title = CaptionVisible
+        show_transparent = TransparencyValueOfArea
+        AreaTextVisible = AreaTxtVisible
+        Shadow = ShadowVisible
+        IsAreaLocked = AreaLocked
+        IsLatched = Locked
+        HideIn3D = Hidden
+        PathTo3DFile = Filename
+        ATTRIBUTEXML = CustomAttributes
+        AusschnittName = Network
+        BildDateiDaten = PictureData
+        FlowpointInX = FlowInX
+        FlowpointInY = FlowInY
+        FlowpointOutX = FlowOutX
+        FlowpointOutY = FlowOutY
+        InitialDXFWidth = Cad2ShapeInitialWidth
+        InitialDXFHeight = Cad2ShapeInitialHeight
+        LinesCountOutOfDXF = Cad2ShapeLinesCount
+        MeasureSourceVertical = valvato_vistable_Measure_vertical_ReferenceShape
+        MeasureSinkVertical = valvato_vistable_Measure_vertical_SinkShape
+        MeasureSourceHorizontal = valvato_vistable_Measure_horizontal_ReferenceShape
+        MeasureSinkHorizontal = valvato_vistable_Measure_horizontal_SinkShape
+        MeasureSourceAligned = valvato_vistable_Measure_free_ReferenceShape
+        MeasureSinkAligned = valvato_vistable_Measure_free_SinkShape
+        vu_CONECTIONOBJECT_FLOW_ID = FlowID
+        vu_doc_HiddenCaption = hideObjectCaption
     End Enum
 
     ''' <summary>

@@ -13,14 +13,14 @@ Namespace Experimental
         Private _Guid As Guid
         Private _visTabletype As String
         Private _layoutObject As ILayoutObject = Nothing
-        Public ReadOnly Property Attributes As Dictionary(Of String, ILayoutObjectAttribute) Implements IEngineProxy.Attributes
+        Public ReadOnly Property Attributes As Dictionary(Of String, ILayoutObjectAttribute) Implements ILegacyVisioProxy.Attributes
             Get
                 Return GetAttributesFromVisioShape()
             End Get
         End Property
 
         '''' <inheritdoc />
-        Public ReadOnly Property NetworkName As String Implements IEngineProxy.NetworkName
+        Public ReadOnly Property NetworkName As String Implements ILegacyVisioProxy.NetworkName
             Get
                 Dim networkType As String = ""
                 Try
@@ -34,25 +34,25 @@ Namespace Experimental
             End Get
         End Property
 
-        Public ReadOnly Property AreaType As String Implements IEngineProxy.AreaType
+        Public ReadOnly Property AreaType As String Implements ILegacyVisioProxy.AreaType
             Get
                 Return _vto.AreaTypeString
             End Get
         End Property
 
-        Public ReadOnly Property IsCollisionObject As Boolean Implements IEngineProxy.IsCollisionObject
+        Public ReadOnly Property IsCollisionObject As Boolean Implements ILegacyVisioProxy.IsCollisionObject
             Get
                 Return _vto.IsCollisionObject
             End Get
         End Property
 
-        Public ReadOnly Property IsFlowObject As Boolean Implements IEngineProxy.IsFlowObject
+        Public ReadOnly Property IsFlowObject As Boolean Implements ILegacyVisioProxy.IsFlowObject
             Get
                 Return _vto.IsFlowObject
             End Get
         End Property
 
-        Public ReadOnly Property IsLocked As Boolean Implements IEngineProxy.IsLocked
+        Public ReadOnly Property IsLocked As Boolean Implements ILegacyVisioProxy.IsLocked
             Get
                 Return _vto.IsLatched
             End Get
@@ -564,21 +564,21 @@ Namespace Experimental
         End Property
 
         ''' <inheritdoc />
-        Public WriteOnly Property Transparent As Boolean Implements ILegacyVisioProxy.Transparent, IEngineProxy.Transparent
+        Public WriteOnly Property Transparent As Boolean Implements IEngineProxy.Transparent
             Set(value As Boolean)
                 Throw New NotImplementedException
             End Set
         End Property
 
         ''' <inheritdoc />
-        Public WriteOnly Property Shadow As Boolean Implements ILegacyVisioProxy.Shadow, IEngineProxy.Shadow
+        Public WriteOnly Property Shadow As Boolean Implements IEngineProxy.Shadow
             Set(value As Boolean)
                 Throw New NotImplementedException
             End Set
         End Property
 
         ''' <inheritdoc />
-        Public WriteOnly Property Visible As Boolean Implements ILegacyVisioProxy.Visible, IEngineProxy.Visible
+        Public WriteOnly Property Visible As Boolean Implements IEngineProxy.Visible
             Set(value As Boolean)
                 Throw New NotImplementedException
             End Set

@@ -30,6 +30,11 @@ Namespace LayoutObjectTypes
         Property MasterId As System.Guid
 
         ''' <summary>
+        ''' Id of the master whose folder holds the object's files.
+        ''' </summary>
+        ReadOnly Property RootMasterId As System.Guid
+
+        ''' <summary>
         ''' Number of images/DXF entity objects
         ''' </summary>
         ''' <value></value>

@@ -19,6 +19,15 @@ Namespace LayoutObjectTypes
         ''' <remarks></remarks>
         Property Direction() As EdgeDirections
 
+        ''' <summary>
+        ''' Guid of the Source node.
+        ''' </summary>
+        ReadOnly Property SourceGuid() As Guid
+        ''' <summary>
+        ''' Guid of the Sink node.
+        ''' </summary>
+        ReadOnly Property TargetGuid() As Guid
+
 #End Region
 
     End Interface

@@ -18,6 +18,11 @@ Namespace LayoutObjectTypes
         ''' <remarks></remarks>
         Property MasterId As System.Guid
 
+        ''' <summary>
+        ''' Id of the master whose folder holds the object's files.
+        ''' </summary>
+        ReadOnly Property RootMasterId As System.Guid
+
 
 #End Region
 

@@ -55,6 +55,16 @@ Namespace LayoutObjectTypes
         ''' <remarks></remarks>
         Property UseProxy As Boolean
 
+        ''' <summary>
+        ''' Identifier of the drawing shape the object was read from (the shape's unique ID).
+        ''' </summary>
+        Property LoiReference As String
+
+        ''' <summary>
+        ''' Lock state of the object; Nothing while it is not known.
+        ''' </summary>
+        Property IsLocked(Optional allowNullableRead As Boolean = False) As Boolean?
+
 
         Sub Delete()
 

@@ -473,6 +473,19 @@ Namespace LayoutObjectTypes
 
             End Set
         End Property
+
+        ''' <summary>
+        ''' Operation is not supported
+        ''' for multiple-selections
+        ''' </summary>
+        Public Property zHeight As Decimal Implements IMergedPropertyBag.zHeight
+            Get
+                Throw New NotSupportedException
+            End Get
+            Set(ByVal value As Decimal)
+                Throw New NotSupportedException
+            End Set
+        End Property
 #End Region
 
 #Region "IDimensionType"
@@ -677,7 +690,7 @@ Namespace LayoutObjectTypes
         ''' Operation is not supported
         ''' for multiple-selections
         ''' </summary>
-        Public Property FlowPointInRelative(Optional allowNullableRead As Boolean = False) As Position
+        Public Property FlowPointInRelative(Optional allowNullableRead As Boolean = False) As Position Implements IMergedPropertyBag.FlowPointInRelative
 
             Get
                 Throw New NotSupportedException

@@ -77,6 +77,18 @@ Namespace Models
         ''' </summary>
         Function ImportVtcAsync(ByVal file As String, ByVal library As ILibrary) As Task(Of Boolean?)
 
+        Function LoadAllMasters() As Tuple(Of Long, Long)
+
+        Function GetCatalog(catalogId As Guid) As ICatalog
+
+        Function GetCatalogs(value As IMaster) As List(Of ICatalog)
+
+        Function GetLayoutString(value As IMaster) As String
+
+        Function IsValvatoMaster(masterId As Guid) As Boolean
+
+        Function IsValvatoMaster(m As Master) As Boolean
+
         Function ImportVtmAsync(ByVal file As String, ByVal catalog As ICatalog) As Task(Of Boolean)
     End Interface
 End Namespace

@@ -6,5 +6,6 @@ Namespace Primitives
         Property Shadow() As Boolean?
         Property Transparent() As Boolean?
         Property Visible() As Boolean?
+        Property zHeight() As Decimal
     End Interface
 End Namespace

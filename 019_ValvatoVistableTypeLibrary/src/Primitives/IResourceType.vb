@@ -14,6 +14,8 @@ Namespace Primitives
         ''' <param name="allowNullableRead">Determines if nullables values should be returned. If this is set to False, null values of the relative point will be replaced by empty values. Default is False.</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
+        Property FlowPointInRelative(Optional allowNullableRead As Boolean = False) As Position
+
         Property FlowPointOutRelative(Optional allowNullableRead As Boolean = False) As Position
 
         ''' <summary>

@@ -111,13 +111,13 @@ Namespace Experimental
             End Get
         End Property
 
-        Public ReadOnly Property IsFlowObject As Boolean Implements ILegacyVisioProxy.IsFlowObject, IEngineProxy.IsFlowObject
+        Public ReadOnly Property IsFlowObject As Boolean Implements ILegacyVisioProxy.IsFlowObject
             Get
                 Return _vto.IsFlowObject
             End Get
         End Property
 
-        Public ReadOnly Property IsLocked As Boolean Implements IEngineProxy.IsLocked
+        Public ReadOnly Property IsLocked As Boolean Implements ILegacyVisioProxy.IsLocked
             Get
                 Return _vto.IsLatched
             End Get
@@ -140,21 +140,21 @@ Namespace Experimental
         End Property
 
         '''<inheritdoc/>
-        Public ReadOnly Property Shadow3D As Boolean Implements IEngineProxy.Shadow3D
+        Public ReadOnly Property Shadow3D As Boolean Implements ILegacyVisioProxy.Shadow3D
             Get
                 Return _vto.ThrowsShadow
             End Get
         End Property
 
         '''<inheritdoc/>
-        Public ReadOnly Property Transparent3D As Boolean Implements IEngineProxy.Transparent3D
+        Public ReadOnly Property Transparent3D As Boolean Implements ILegacyVisioProxy.Transparent3D
             Get
                 Return _vto.IsTransparent3D
             End Get
         End Property
 
         '''<inheritdoc/>
-        Public ReadOnly Property Visible3D As Boolean Implements IEngineProxy.Visible3D
+        Public ReadOnly Property Visible3D As Boolean Implements ILegacyVisioProxy.Visible3D
             Get
                 Return _vto.IsVisibleIn3D
             End Get
@@ -162,7 +162,7 @@ Namespace Experimental
 
         '''<inheritdoc/>
         Public ReadOnly Property PathTo3DFile As String _
-            Implements IEngineProxy.PathTo3DFile
+            Implements ILegacyVisioProxy.PathTo3DFile
             Get
                 Return _vto.PathTo3DFile
             End Get
@@ -422,7 +422,7 @@ Namespace Experimental
 
         Private _visTableType As String
         Public ReadOnly Property VistableType As String _
-            Implements IEngineProxy.VistableType, ILegacyVisioProxy.VistableType
+            Implements IEngineProxy.VistableType
             Get
                 ' Reading this property rewrites _visTableType. Upper-case English type names are
                 ' mapped to the internal spelling, for example "AREA" becomes "Flaeche" and "EDGE"
@@ -486,7 +486,7 @@ Namespace Experimental
             End Try
         End Function
 
-        Public Property Layer As ILayer Implements ILegacyVisioProxy.Layer, IEngineProxy.Layer
+        Public Property Layer As ILayer Implements IEngineProxy.Layer
             Get
                 ' Nothing means the shape has no layer or no layer name. Only the layer name is
                 ' wrapped, and a new LayerImplementation is created on every read.
