@@ -42,7 +42,7 @@ Public Class RepositoryProviderService
         v3Mode = True
     End Sub
 
-    Public Sub StopService()
+    Public Sub StopService() Implements IRepositoryProviderService.StopService
         _serviceStopped = True
         RaiseRepositoryChanged()
     End Sub
@@ -220,7 +220,7 @@ Public Class RepositoryProviderService
 
         Dim filePath = System.IO.Path.Combine(path, "user.models.library.xml")
 
-        If Not File.Exists(filePath) Then
+        If Not System.IO.File.Exists(filePath) Then
             Dim l As New Library(System.IO.Path.Combine(path, "user.models.library.xml"))
             Try
                 l.Serialize(filePath)
@@ -233,7 +233,7 @@ Public Class RepositoryProviderService
             End Try
 
             ' True only when the user library file exists on disk after serialization.
-            result = File.Exists(filePath)
+            result = System.IO.File.Exists(filePath)
         Else
             result = False
         End If
@@ -263,7 +263,7 @@ Public Class RepositoryProviderService
     ''' Keeps one entry per master guid, with each catalog listed once. Calling it again with
     ''' the same pair changes nothing.
     ''' </summary>
-    Private Sub LinkMasterToCatalog(masterGuid As Guid, catalog as Catalog)
+    Private Sub LinkMasterToCatalog(masterGuid As Guid, catalog As ICatalog)
         Dim masterCatalogs As List(Of ICatalog) = New List(Of ICatalog)()
         If _catalogs.ContainsKey(masterGuid) Then
             masterCatalogs = _catalogs(masterGuid)
@@ -376,7 +376,7 @@ Public Class RepositoryProviderService
     ''' Load asynchronously all masters from a given library and fill catalog reference
     ''' </summary>
     ''' <param name="library"></param>
-    Public Sub LoadMastersAsync(library As ILibrary)
+    Public Sub LoadMastersAsync(library As ILibrary) Implements IRepositoryProviderService.LoadMastersAsync
         ' The catalog loads are started without being awaited, so this returns before masters
         ' are loaded and their exceptions are not observed here.
         For Each cat In library.GetAllCatalogs()
@@ -486,7 +486,7 @@ Public Class RepositoryProviderService
         For Each f In DirectCast(value, IFileAssetType).Files()
             If f.Type = FileAssetTypes.LayoutObjectLayerData Then
                 Dim zipFilePath As String = Path.Combine(value.BasePath, f.Path)
-                If File.Exists(zipFilePath) Then
+                If System.IO.File.Exists(zipFilePath) Then
                     Return Zip.ReadContent(zipFilePath, "LayoutData.v1.xml")
                 End If
             End If
@@ -532,14 +532,14 @@ Public Class RepositoryProviderService
             Try
                 file3dAssetPath = FileAsset.GetAsset(lo, FileAssetTypes.Layer2Data).Path
                 Dim file3dAsset As String = Path.Combine(lo.MasterId.ToString(), file3dAssetPath)
-                If File.Exists(Path.Combine(LocalModelRepoPath, file3dAsset)) Then
+                If System.IO.File.Exists(Path.Combine(LocalModelRepoPath, file3dAsset)) Then
                     filePathCache.Add(lo.Guid, Path.Combine(LocalModelRepoPath, file3dAsset))
                     Return Path.Combine(LocalModelRepoPath, file3dAsset)
                 Else
 
                     For Each mPath As String In PublicSettingsProperty.Settings.ModelRepoPaths
                         Dim filePath As String = Path.Combine(mPath, file3dAsset)
-                        If File.Exists(filePath) Then
+                        If System.IO.File.Exists(filePath) Then
                             filePathCache.Add(lo.Guid, filePath)
                             Return filePath
                         End If
@@ -565,13 +565,13 @@ Public Class RepositoryProviderService
             file3dAssetPath = wrlFileAsset.Path
             file3dAssetPath = Path.ChangeExtension(file3dAssetPath, ".obj")
             Dim assetPath = Path.Combine(PublicSettingsProperty.Settings.WavefrontPath, file3dAssetPath)
-            If File.Exists(assetPath) Then
+            If System.IO.File.Exists(assetPath) Then
                 filePathCache.Add(lo.Guid, assetPath)
                 Return assetPath
             End If
 
             assetPath = Path.Combine(PublicSettingsProperty.Settings.VttAppDataPath, "lib", "WaveFrontObject", file3dAssetPath)
-            If File.Exists(assetPath) Then
+            If System.IO.File.Exists(assetPath) Then
                 filePathCache.Add(lo.Guid, assetPath)
                 Return assetPath
             End If
@@ -665,7 +665,7 @@ Public Class RepositoryProviderService
         Next
     End Sub
 
-    Public Async Function ExportVtcAsync(catalog As Catalog, outputFilePath As String) As Task(Of Boolean)
+    Public Async Function ExportVtcAsync(catalog As Catalog, outputFilePath As String) As Task(Of Boolean) Implements IRepositoryProviderService.ExportVtcAsync
         Try
             ' Only masters already in Masters are exported.
             Dim mastersToExport As List(Of IMaster) = Masters.Where(Function(m) catalog.GetAllMasterGuids().Contains(m.Guid)).ToList()
@@ -689,10 +689,10 @@ Public Class RepositoryProviderService
             Call New LoggingService().WriteToLogFile("VTC Export failed. - " & ex.ToString(), "RepositoryProviderService.ExportVTC")
             Return False
         End Try
-        Return File.Exists(outputFilePath)
+        Return System.IO.File.Exists(outputFilePath)
     End Function
 
-    Public Async Function ExportVtmAsync(master As Master, outputFilePath As String) As Task(Of Boolean)
+    Public Async Function ExportVtmAsync(master As Master, outputFilePath As String) As Task(Of Boolean) Implements IRepositoryProviderService.ExportVtmAsync
         Try
             Dim mastersToExport As New List(Of IMaster)()
             mastersToExport.Add(master)
@@ -717,10 +717,10 @@ Public Class RepositoryProviderService
             Call New LoggingService().WriteToLogFile("VTM Export failed. - " & ex.ToString(), "RepositoryProviderService.ExportVTM")
             Return False
         End Try
-        Return File.Exists(outputFilePath)
+        Return System.IO.File.Exists(outputFilePath)
     End Function
 
-    Public Async Function ImportVtmAsync(file As String, catalog As ICatalog) As Task(Of Boolean)
+    Public Async Function ImportVtmAsync(file As String, catalog As ICatalog) As Task(Of Boolean) Implements IRepositoryProviderService.ImportVtmAsync
         Try
             ' The entry is matched with Contains, so any archive path containing the file name
             ' qualifies. Without such an entry the archive is treated as a legacy stencil
@@ -772,7 +772,7 @@ Public Class RepositoryProviderService
         End Try
     End Function
 
-    Public Async Function ImportVtcAsync(file As String, targetLibrary As ILibrary) As Task(Of Boolean?)
+    Public Async Function ImportVtcAsync(file As String, targetLibrary As ILibrary) As Task(Of Boolean?) Implements IRepositoryProviderService.ImportVtcAsync
         Try
             Dim entry As String = Zip.ContentList(file).Where(Function(item) item.Contains("user.models.library.xml")).FirstOrDefault()
             If entry IsNot Nothing Then
@@ -887,7 +887,7 @@ Public Class RepositoryProviderService
         Return files
     End Function
 
-    Public Async Function LoadSingleMasterAsync(id As Guid) As Task(Of IMaster)
+    Public Async Function LoadSingleMasterAsync(id As Guid) As Task(Of IMaster) Implements IRepositoryProviderService.LoadSingleMasterAsync
         ' Probes <library base>\<id> in repository and library order. The first hit is added
         ' to Masters, but it is not linked to any catalog.
         Dim ma As IMaster = Masters.Where(Function(m) m.Guid = id).FirstOrDefault()
@@ -915,7 +915,7 @@ Public Class RepositoryProviderService
     ''' The result follows catalog order and includes masters that were already loaded. Masters
     ''' that cannot be read are omitted.
     ''' </summary>
-    Public Async Function LoadMastersAsync(catalog As ICatalog) As Task(Of List(Of IMaster))
+    Public Async Function LoadMastersAsync(catalog As ICatalog) As Task(Of List(Of IMaster)) Implements IRepositoryProviderService.LoadMastersAsync
         Dim loadedMasters As New List(Of IMaster)()
         Await semaphoreSlim.WaitAsync()
         Try

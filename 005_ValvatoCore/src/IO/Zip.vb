@@ -270,11 +270,11 @@ Public NotInheritable Class Zip
                     Catch
                         currentBasePath = Path.GetDirectoryName(inputFile)
                     End Try
-                    ' The trailing "\" makes the cut below leave a relative name. For example,
+                    ' The trailing separator makes the cut below leave a relative name. For example,
                     ' base "C:\data" becomes "C:\data\" (8 chars), and "C:\data\sub\a.txt" gives
                     ' entry "sub\a.txt".
-                    If Right(currentBasePath, 1) <> "\" Then
-                        currentBasePath &= "\"
+                    If Right(currentBasePath, 1) <> Path.DirectorySeparatorChar Then
+                        currentBasePath &= Path.DirectorySeparatorChar
                     End If
                     If System.IO.File.Exists(inputFile) Then
                         Dim entryName As String = inputFile
