@@ -219,5 +219,79 @@ namespace Valvato.Vistable.Visio
 
             return returnVal;
         }
+
+        /// <summary>
+        /// Reads the user cell User.cellName of a shape.
+        /// </summary>
+        /// <param name="shp">The Visio Shape referenced.</param>
+        /// <param name="cellName">The user cell's name without "User.".</param>
+        /// <param name="readFormula">True to read the formula instead of the result.</param>
+        /// <param name="resultOnError">Returned when the cell does not exist.</param>
+        /// <param name="universalSyntax">True to use the universal names and formulas.</param>
+        /// <returns>The cell's result as text, or its formula.</returns>
+        public static string ReadUserCellContent(Visio.Shape shp, string cellName, bool readFormula = false,
+            string resultOnError = "", bool universalSyntax = false)
+        {
+            string name = "User." + cellName;
+            if (shp.get_CellExists(name, (short)Visio.VisExistsFlags.visExistsAnywhere) == 0)
+            {
+                return resultOnError;
+            }
+
+            Visio.Cell cell = universalSyntax ? shp.get_CellsU(name) : shp.get_Cells(name);
+            if (readFormula)
+            {
+                return universalSyntax ? cell.FormulaU : cell.Formula;
+            }
+
+            return universalSyntax ? cell.get_ResultStrU(Visio.VisUnitCodes.visNoCast) : cell.get_ResultStr(Visio.VisUnitCodes.visNoCast);
+        }
+
+        /// <summary>
+        /// Writes the user cell User.cellName of a shape, adding the row when it is missing.
+        /// </summary>
+        /// <param name="shp">The Visio Shape referenced.</param>
+        /// <param name="cellName">The user cell's name without "User.".</param>
+        /// <param name="writeFormula">True to write value as a formula, false to write it as a string.</param>
+        /// <param name="value">The formula or text to write.</param>
+        /// <param name="formulaForce">True to write even into a guarded cell.</param>
+        /// <param name="universalSyntax">True to use the universal names and formulas.</param>
+        /// <returns>True when the cell was written.</returns>
+        public static bool WriteUserCellContent(Visio.Shape shp, string cellName, bool writeFormula, string value,
+            bool formulaForce = false, bool universalSyntax = false)
+        {
+            string name = "User." + cellName;
+            if (shp.get_CellExists(name, (short)Visio.VisExistsFlags.visExistsAnywhere) == 0)
+            {
+                try
+                {
+                    shp.AddNamedRow((short)Visio.VisSectionIndices.visSectionUser, cellName, 0);
+                }
+                catch (Exception e)
+                {
+                    throw new CellAddException("Cannot add the cell " + name, e);
+                }
+            }
+
+            try
+            {
+                Visio.Cell cell = universalSyntax ? shp.get_CellsU(name) : shp.get_Cells(name);
+                string formula = writeFormula ? value : "\"" + (value ?? "").Replace("\"", "\"\"") + "\"";
+                if (formulaForce)
+                {
+                    if (universalSyntax) cell.FormulaForceU = formula; else cell.FormulaForce = formula;
+                }
+                else
+                {
+                    if (universalSyntax) cell.FormulaU = formula; else cell.Formula = formula;
+                }
+            }
+            catch (Exception e)
+            {
+                throw new CellWriteException("Cannot write the cell " + name, e);
+            }
+
+            return true;
+        }
     }
 }

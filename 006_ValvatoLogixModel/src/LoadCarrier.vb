@@ -41,7 +41,7 @@ Public Class LoadCarrier
             Me.Document.ProductionProgram.ProductLines
 
             For Each t As Transport In pl.Transports
-                If Me.Equals(t.Item) Then
+                If Me.Equals(t.LoadCarrier) Then
                     transports.Add(t)
                 End If
             Next

@@ -3,11 +3,12 @@ Imports System.Runtime.Serialization
 <DataContract(Name:="TransportationTypeCost")>
 Public Class TransportationTypeCost
     Inherits ModelBase
+    Implements ITransportationTypeCost
 
     <OptionalField>
     Private _costPerMeter As Double = 0
     <DataMember>
-    Public Property CostPerMeter As Double
+    Public Property CostPerMeter As Double Implements ITransportationTypeCost.CostPerMeter
         Get
             Return _costPerMeter
         End Get
@@ -20,7 +21,7 @@ Public Class TransportationTypeCost
     <OptionalField>
     Private _fixedInvestmentCosts As Double = 0
     <DataMember>
-    Public Property FixedInvestmentCosts As Double
+    Public Property FixedInvestmentCosts As Double Implements ITransportationTypeCost.FixedInvestmentCosts
         Get
             Return _fixedInvestmentCosts
         End Get
@@ -36,7 +37,7 @@ Public Class TransportationTypeCost
     <OptionalField>
     Private _HasFixedInvestmentCosts As Boolean = True
     <DataMember>
-    Public Property HasFixedInvestmentCosts As Boolean
+    Public Property HasFixedInvestmentCosts As Boolean Implements ITransportationTypeCost.HasFixedInvestmentCosts
         Get
             Return _HasFixedInvestmentCosts
         End Get
@@ -49,7 +50,7 @@ Public Class TransportationTypeCost
     <OptionalField>
     Private _HasVariableInvestmentCosts As Boolean = True
     <DataMember>
-    Public Property HasVariableInvestmentCosts As Boolean
+    Public Property HasVariableInvestmentCosts As Boolean Implements ITransportationTypeCost.HasVariableInvestmentCosts
         Get
             Return _HasVariableInvestmentCosts
         End Get
@@ -63,7 +64,7 @@ Public Class TransportationTypeCost
     Private _variableInvestmentCosts As Double = 0
 
     <DataMember>
-    Public Property VariableInvestmentCosts As Double
+    Public Property VariableInvestmentCosts As Double Implements ITransportationTypeCost.VariableInvestmentCosts
         Get
             Return _variableInvestmentCosts
         End Get

@@ -9,6 +9,18 @@ namespace Valvato.Vistable.BasicObjectProperties
 		{
 			_shp = shp;
 		}
+
+		public double PinX
+		{
+			get { return _shp.get_CellsSRC(1, 1, 0).ResultIU; }
+			set { _shp.get_CellsSRC(1, 1, 0).ResultIU = value; }
+		}
+
+		public double PinY
+		{
+			get { return _shp.get_CellsSRC(1, 1, 1).ResultIU; }
+			set { _shp.get_CellsSRC(1, 1, 1).ResultIU = value; }
+		}
 	}
 	public class VistableBasicObjectProperties
 	{
@@ -23,6 +35,32 @@ namespace Valvato.Vistable.BasicObjectProperties
 		{
 			get{ return _VisioShape;}
 			set{ _VisioShape = value;}
+		}
+
+		/// <summary>
+		/// The shape's Width cell in internal units (inches); SetWidthVisio writes it.
+		/// </summary>
+		public static double WidthVisio(Microsoft.Office.Interop.Visio.Shape shp)
+		{
+			return shp.get_CellsSRC(1, 1, 2).ResultIU;
+		}
+
+		public static void SetWidthVisio(Microsoft.Office.Interop.Visio.Shape shp, double value)
+		{
+			shp.get_CellsSRC(1, 1, 2).ResultIU = value;
+		}
+
+		/// <summary>
+		/// The shape's Height cell in internal units (inches); SetHeightVisio writes it.
+		/// </summary>
+		public static double HeightVisio(Microsoft.Office.Interop.Visio.Shape shp)
+		{
+			return shp.get_CellsSRC(1, 1, 3).ResultIU;
+		}
+
+		public static void SetHeightVisio(Microsoft.Office.Interop.Visio.Shape shp, double value)
+		{
+			shp.get_CellsSRC(1, 1, 3).ResultIU = value;
 		}
 		#region Custom General Properties
 
@@ -125,7 +163,7 @@ namespace Valvato.Vistable.BasicObjectProperties
                 try {
                     if (~VisioShape.get_CellExists("User." + Vistable.TypeLibrary.UserCellNames.UserCellName(Vistable.TypeLibrary.UserCellNames.UserCells.is_flow_object), (short) 0) != 0) {
                         try {
-                            rValue = true;
+                            rValue = false;
                             return rValue;
                         }
                         catch (Exception ex) {

@@ -5,5 +5,6 @@ Public Class CadViewModeEnum
     Public Enum CadViewMode
         Picture
         Cad
+        All
     End Enum
 End Class

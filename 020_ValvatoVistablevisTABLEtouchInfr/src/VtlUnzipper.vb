@@ -81,7 +81,7 @@ Friend Class VtlUnzipper
 		End If
 		' unzip file
 		' create tmp dir
-		Dim TmpPath As String = IO.Path.Combine(IO.Path.GetTempPath, "visTABLEtouch\unzip\", Valvato.Core.Strings.NewGuid)
+		Dim TmpPath As String = IO.Path.Combine(IO.Path.GetTempPath, "visTABLEtouch", "unzip", Valvato.Core.Strings.NewGuid)
 		' delete
 		If IO.Directory.Exists(TmpPath) = True Then
 			Try
@@ -109,7 +109,7 @@ Friend Class VtlUnzipper
 		' extract file
 		Dim exception_thrown As Boolean = False
 		Try
-			Valvato.Core.IO.Zip.DecompressOneEntry(path, TmpPath, fn, "")
+			exception_thrown = Not Valvato.Core.IO.Zip.DecompressOneEntry(path, TmpPath, fn, "")
 		Catch
 			exception_thrown = True
 		End Try
@@ -131,7 +131,7 @@ Friend Class VtlUnzipper
 					uvr.PreviewPicturePath = tfp
 				Case Else
 					uvr.UnzipError = True
-					uvr.UnzipError = "wrong unzip action"
+					uvr.ErrorDescription = "wrong unzip action"
 			End Select
 		Else
 			uvr.UnzipError = True

@@ -52,7 +52,7 @@ Namespace ImportExport
             dataPoints.SheetName = DataSheetName
 
             ' Headlines
-            If Strings.Culture.TwoLetterISOLanguageName = "en" Then
+            If If(Strings.Culture, Globalization.CultureInfo.CurrentUICulture).TwoLetterISOLanguageName = "en" Then
                 dataPoints.Headers.AddRange(
                     New String() {
                         "Source",

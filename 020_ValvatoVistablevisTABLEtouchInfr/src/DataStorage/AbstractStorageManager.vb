@@ -63,7 +63,7 @@ Namespace DataStorage
         Private ReadOnly Property StorageServices As IList(Of IStorageService)
             Get
                 If _storageServices Is Nothing Then
-                    _storageServices = New List(Of IStorageManager)
+                    _storageServices = New List(Of IStorageService)
                 End If
                 Return _storageServices
             End Get
@@ -304,7 +304,7 @@ Namespace DataStorage
 
             If value Is Nothing Then Throw New ArgumentNullException("Unable to register given value: object not set to an instance of an object.")
 
-            If _storageServices Is Nothing Then _storageServices = New Generic.List(Of IStorageManager)
+            If _storageServices Is Nothing Then _storageServices = New Generic.List(Of IStorageService)
 
             ' Matches are collected first because removing from the list while enumerating it
             ' makes the enumerator throw.

@@ -347,6 +347,10 @@ Namespace DataStorage
             Me.Init()
         End Sub
 
+        Public Overridable Sub Clear() Implements IStorageService.Clear
+            Data = Nothing
+        End Sub
+
 #End Region
 
     End Class

@@ -35,6 +35,11 @@ Namespace DataStorage
     Sub BeforeDeserialize()
     Sub AfterDeserialize(errorOnDeserialize As Boolean)
     Sub Init()
+
+    ''' <summary>
+    ''' Drops the kept data; the service stays usable.
+    ''' </summary>
+    Sub Clear()
   End Interface
 
   Public Interface IStorageService(Of T)
@@ -47,5 +52,10 @@ Namespace DataStorage
     ''' </summary>
     Overloads Function Serialize(value As T) As Boolean
     Overloads Function Deserialize(ByRef returnValue As T) As Boolean
+
+    ''' <summary>
+    ''' The kept object that the untyped Serialize writes and Deserialize fills.
+    ''' </summary>
+    Property Data As T
   End Interface
 End Namespace
