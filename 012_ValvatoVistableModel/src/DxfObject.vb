@@ -98,6 +98,11 @@ Public Class DxfObject : Inherits PositionDimension3DLayoutObjectBase : Implemen
     Public Property MasterId As Guid Implements IDxfObject.MasterId
 
     ''' <summary>
+    ''' The Visio group (cluster) a legacy DXF object's front and rear pieces belonged to.
+    ''' </summary>
+    Public Property ClusterId As String
+
+    ''' <summary>
     ''' The DXF's files lie in the folder of its master.
     ''' </summary>
     Public ReadOnly Property RootMasterId As Guid Implements IDxfObject.RootMasterId

@@ -25,6 +25,7 @@ Public Interface IvisTABLEBasicObject(Of T)
     ''' Indexed by measurement type, so each arrow type keeps its own reference shape id.
     ''' </summary>
     Property MeasureReferenceShapeId(arrowType As TypeLibrary.MeasurementType) As String
+    Property MeasureSinkShapeId(arrowType As TypeLibrary.MeasurementType) As String
 
     ''' <summary>
     ''' moves the given object otherVistableObject into the front (z axsis)

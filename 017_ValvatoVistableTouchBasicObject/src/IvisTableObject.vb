@@ -87,8 +87,8 @@ End Interface
 
 ''' <summary>
 ''' Members take implicit values from 0 in declaration order, so inserting or reordering members
-''' changes the number of every later member. Every member except MODULECHILD_LEGACY has its own
-''' name string in VisTableObjectServiceProvider.visTableObjectType.
+''' changes the number of every later member. Every member except MODULECHILD_LEGACY and the three
+''' last ones has its own name string in VisTableObjectServiceProvider.visTableObjectType.
 ''' </summary>
 Friend Enum VistableObjectTypes
 ''' <summary>
@@ -281,4 +281,11 @@ PREVIEWPULK
 ''' Stored as Temp2D.
 ''' </summary>
 TEMP2D
+
+''' <summary>
+''' Not stored on shapes: no name string reads back as one of these three.
+''' </summary>
+UNDEFINED
+UNDEFINED_PACKET
+PACKET
 End Enum

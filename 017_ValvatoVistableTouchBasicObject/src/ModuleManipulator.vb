@@ -324,8 +324,8 @@ Public Class ModuleManipulator
         Dim layoutObjects As New LayoutObjectTypes.BasicLayout(tempBasicLayout)
         layoutObjects.Load()
         For Each sh In app.ActivePage.Shapes
-            Dim vo = New Valvato.Visio.visTABLEBasicObject(sh)
-            Dim lo As ILayoutObject = layoutObjects.Objects(vo)
+            Dim vo = New visTABLEBasicObject(sh)
+            Dim lo As ILayoutObject = DirectCast(layoutObjects.Objects, LayoutObjectTypes.BasicKeyedLayoutObjectCollection)(vo)
 
             ' Add master Id as an extra, as used in LayoutItemsToAssets
             If TypeOf lo Is IPhysicalLayoutObject Then

@@ -130,8 +130,8 @@ Public Class SafetyObject
                         If Me._shp.UniqueID(VisUniqueIDArgs.visGetOrMakeGUID) <> Me.Parent.UID AndAlso Me._shp.UniqueID(VisUniqueIDArgs.visGetOrMakeGUID) <> Me.Parent.AreaShape.UniqueID(VisUniqueIDArgs.visGetOrMakeGUID) Then
 
                             ' The shape is made near-zero in size rather than zero.
-                            VistableBasicObjectProperties.WidthVisio(Me._shp) = 0.00001
-                            VistableBasicObjectProperties.HeightVisio(Me._shp) = 0.00001
+                            VistableBasicObjectProperties.SetWidthVisio(Me._shp, 0.00001)
+                            VistableBasicObjectProperties.SetHeightVisio(Me._shp, 0.00001)
 
                             Try
                                 Dim zz As String = Me._shp.Cells("pinx").FormulaU
@@ -168,11 +168,11 @@ Public Class SafetyObject
                                 ' when there are at least three sub-shapes.
                                 If Me.Parent.GivenObject.Shapes.Count >= 3 Then
                                     If Me.Parent.GivenObject.Shapes(1).Data2 = "Flaeche" Then
-                                        VistableBasicObjectProperties.WidthVisio(Me.Parent.GivenObject.Shapes(1)) = edgeSafetyShape.Cells("width").ResultIU
-                                        VistableBasicObjectProperties.HeightVisio(Me.Parent.GivenObject.Shapes(1)) = edgeSafetyShape.Cells("height").ResultIU
+                                        VistableBasicObjectProperties.SetWidthVisio(Me.Parent.GivenObject.Shapes(1), edgeSafetyShape.Cells("width").ResultIU)
+                                        VistableBasicObjectProperties.SetHeightVisio(Me.Parent.GivenObject.Shapes(1), edgeSafetyShape.Cells("height").ResultIU)
                                     ElseIf Me.Parent.GivenObject.Shapes(3).Data2 = "Flaeche" Then
-                                        VistableBasicObjectProperties.WidthVisio(Me.Parent.GivenObject.Shapes(3)) = edgeSafetyShape.Cells("width").ResultIU
-                                        VistableBasicObjectProperties.HeightVisio(Me.Parent.GivenObject.Shapes(3)) = edgeSafetyShape.Cells("height").ResultIU
+                                        VistableBasicObjectProperties.SetWidthVisio(Me.Parent.GivenObject.Shapes(3), edgeSafetyShape.Cells("width").ResultIU)
+                                        VistableBasicObjectProperties.SetHeightVisio(Me.Parent.GivenObject.Shapes(3), edgeSafetyShape.Cells("height").ResultIU)
                                     End If
                                 End If
                             Catch ex As Exception

@@ -46,12 +46,12 @@ Public Class Textfield
             Catch ex As Exception
                 groesse = -1
             End Try
-            If Math.Round(groesse * FontSizeScalar) < MinFontSize Then Return MinFontSize Else Return Math.Round(groesse * FontSizeScalar)
+            If System.Math.Round(groesse * FontSizeScalar) < MinFontSize Then Return MinFontSize Else Return System.Math.Round(groesse * FontSizeScalar)
         End Get
         Set(value As Double)
             ' Rounding and the floor match the getter, so any value of 5 or more reads back
             ' unchanged.
-            value = Math.Round(value)
+            value = System.Math.Round(value)
             If value < MinFontSize Then value = MinFontSize
             If Not (Me.shp Is Nothing) Then
                 Try

@@ -13,7 +13,6 @@ Imports Valvato.Vistable.TypeLibrary
 Imports Valvato.Vistable.TypeLibrary.LayoutObjectTypes
 Imports Valvato.Vistable.TypeLibrary.Primitives
 Imports Valvato.Vistable.TypeLibrary.UserCellNames
-Imports Valvato.Vistable.Visio
 
 ''' <summary>Extension to IVisTableBasicObject interface and Shape objects.
 ''' Defines basic properties for all vistable objects.</summary>
@@ -195,8 +194,8 @@ Partial Public Class visTABLEBasicObject
             Catch ex As Exception
                 left = shp.CellsSRC(1, 1, 0).ResultIU
                 bottom = shp.CellsSRC(1, 1, 1).ResultIU
-                right = left + VistableBasicObjectProperties.WidthVisio(shp) * Math.Cos(Me.Angle)
-                top = bottom + VistableBasicObjectProperties.HeightVisio(shp) * Math.Cos(Me.Angle)
+                right = left + VistableBasicObjectProperties.WidthVisio(shp) * System.Math.Cos(Me.Angle)
+                top = bottom + VistableBasicObjectProperties.HeightVisio(shp) * System.Math.Cos(Me.Angle)
             End Try
         End If
 
@@ -219,10 +218,10 @@ Partial Public Class visTABLEBasicObject
                 top = Double.MinValue
                 bottom = Double.MaxValue
                 For Each pathPoint As System.Drawing.PointF In pathPoints
-                    left = Math.Min(left, pathPoint.X)
-                    right = Math.Max(right, pathPoint.X)
-                    top = Math.Max(top, pathPoint.Y)
-                    bottom = Math.Min(bottom, pathPoint.Y)
+                    left = System.Math.Min(left, pathPoint.X)
+                    right = System.Math.Max(right, pathPoint.X)
+                    top = System.Math.Max(top, pathPoint.Y)
+                    bottom = System.Math.Min(bottom, pathPoint.Y)
                 Next
             ' A node is treated as a point, so all four sides come from the pin cells and the
             ' box has zero width and height.
@@ -302,7 +301,7 @@ Partial Public Class visTABLEBasicObject
         End Set
     End Property
 
-    Friend ReadOnly Property Position As IvisTablePosition
+    Friend ReadOnly Property Position As IvisTablePosition Implements IVisioVisTABLEBasicObject.Position
         Get
             Return New visTablePosition(_VisioShape)
         End Get
@@ -335,7 +334,7 @@ Partial Public Class visTABLEBasicObject
 #Region "zHeight"
 
     Private Function RadToDegree(ByVal rad As Single) As Single
-        Dim result As Single = rad * 180 / Math.PI
+        Dim result As Single = rad * 180 / System.Math.PI
         ' Only results of 360 or more are set to 0, and they are not wrapped. For example 2π
         ' rad gives 360, which becomes 0. Negative results are returned as they are.
         If result >= 360 Then result = 0
@@ -343,7 +342,7 @@ Partial Public Class visTABLEBasicObject
     End Function
 
     Private Function DegreeToRad(ByVal degree As Single) As Single
-        Return degree * Math.PI / 180
+        Return degree * System.Math.PI / 180
     End Function
 
 #End Region
@@ -448,7 +447,7 @@ Partial Public Class visTABLEBasicObject
         End Set
     End Property
 
-    Private Property MeasureSourceShapeId(arrowType As MeasurementType) As String Implements IvisTABLEBasicObject(Of Shape).MeasureSourceShapeId
+    Private Property MeasureSourceShapeId(arrowType As MeasurementType) As String Implements IvisTABLEBasicObject(Of Shape).MeasureReferenceShapeId
         Get
             ' The measurement type picks which of the three source user cells is used. Quotes
             ' are removed from the stored value.
@@ -808,7 +807,11 @@ Partial Public Class visTABLEBasicObject
         End Set
     End Property
 
-    Private WriteOnly Property zHeight As Decimal Implements IDimensionType.zHeight
+    Private Property zHeight As Decimal Implements IDimensionType.zHeight
+        Get
+            ' Read from the height user cell (VistableBasicObjectProperties.zHeight).
+            Return New VistableBasicObjectProperties(shp).zHeight
+        End Get
         Set(value As Decimal)
             ' This setter always throws. The value has to be set through ILayoutObject.
             Throw New ReadOnlyException("Please use ILayoutObject to set zHeight. Property IVisTABLEBasicObject.zHeight ist ReadOnly and should only be accessed by a VisioEngineProxy.")

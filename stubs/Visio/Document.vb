@@ -3,7 +3,8 @@
 Imports System.Runtime.InteropServices
 
 Public Class Application
-    Friend ReadOnly Clipboard As New List(Of Shape)
+    ''' <summary>The system clipboard, shared by all instances as Windows shares it.</summary>
+    Friend Shared ReadOnly Clipboard As New List(Of Shape)
 
     Public Sub New()
         Documents = New Documents(Me)

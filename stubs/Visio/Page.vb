@@ -2,8 +2,13 @@
 ' Drop (copying a master's shapes), selections, paste, GetResults and export.
 Imports System.Runtime.InteropServices
 
+''' <summary>The page's interface as the PIA names it (021 casts a page to it to create a selection).</summary>
+Public Interface IVPage
+    Function CreateSelection(selType As VisSelectionTypes, Optional iterationMode As VisSelectMode = VisSelectMode.visSelModeSkipSuper, Optional data As Object = Nothing) As Selection
+End Interface
+
 Public Class Page
-    Implements IShapeHost
+    Implements IShapeHost, IVPage
     Private _lastId As Integer
 
     Friend Sub New(doc As Document)
@@ -69,7 +74,7 @@ Public Class Page
     End Sub
 
     ''' <summary>An empty selection, all top-level shapes, or the shapes on the layer named in Data.</summary>
-    Public Function CreateSelection(selType As VisSelectionTypes, Optional iterationMode As VisSelectMode = VisSelectMode.visSelModeSkipSuper, Optional data As Object = Nothing) As Selection
+    Public Function CreateSelection(selType As VisSelectionTypes, Optional iterationMode As VisSelectMode = VisSelectMode.visSelModeSkipSuper, Optional data As Object = Nothing) As Selection Implements IVPage.CreateSelection
         Dim sel As New Selection(Me)
         Select Case selType
             Case VisSelectionTypes.visSelTypeAll
@@ -228,6 +233,11 @@ Public Class Selection
             Return List(index - 1)
         End Get
     End Property
+
+    ''' <summary>The IDs of the selected shapes.</summary>
+    Public Sub GetIDs(ByRef idArray As Integer())
+        idArray = List.Select(Function(s) s.ID).ToArray()
+    End Sub
 
     Public Sub [Select](sheetObject As Shape, selectAction As Short)
         If selectAction = VisSelectArgs.visDeselect Then

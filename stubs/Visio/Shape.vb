@@ -27,6 +27,8 @@ Public Class Shape
     Public Property Data3 As String = ""
     Public Property OneD As Integer
     Public Property ForeignType As Integer
+    ''' <summary>The embedded data of a foreign (OLE, picture) shape, as a byte array.</summary>
+    Public Property ForeignData As Byte()
     Public Property Master As Master
     Public ReadOnly Property Shapes As Shapes
 

@@ -1,6 +1,5 @@
 Imports System.Drawing
 Imports Microsoft.Office.Interop.Visio
-Imports Visio = Microsoft.Office.Interop.Visio
 Imports Valvato.Vistable.TypeLibrary
 Imports Valvato.Vistable.TypeLibrary.LayoutObjectTypes
 Imports Valvato.Vistable.TypeLibrary.Primitives
@@ -8,7 +7,7 @@ Imports Valvato.Vistable.Touch.UserCell.UserCell
 Namespace Experimental
     Public Class ReadonlyVisioEngineProxy
         Implements ILegacyVisioProxy, IEngineProxy
-        Protected _shp As Visio.Shape
+        Protected _shp As Shape
         Protected _vto As IVisioVisTABLEBasicObject
         Private _Guid As Guid
         Private _visTabletype As String
@@ -169,7 +168,7 @@ Namespace Experimental
         ''' </summary>
         ''' <param name="shp"></param>
         ''' <returns></returns>
-        Private Function PolygonPointCount(shp As Visio.Shape) As Integer
+        Private Function PolygonPointCount(shp As Shape) As Integer
             If (shp Is Nothing) Then
                 Return 0
             Else
@@ -180,15 +179,15 @@ Namespace Experimental
             End If
         End Function
 
-        Private Function GetPolygonShape(shp As Visio.Shape) As Visio.Shape
+        Private Function GetPolygonShape(shp As Shape) As Shape
             ' The first subshape named "Polygon", ignoring case, wins. The result is Nothing when
             ' the shape is Nothing or no subshape has that name.
-            Dim shape As Visio.Shape = Nothing
+            Dim shape As Shape = Nothing
 
             If (shp Is Nothing) Then
                 shape = Nothing
             Else
-                For Each _shape As Visio.Shape In shp.Shapes
+                For Each _shape As Shape In shp.Shapes
                     If _shape.Name.ToLower = ("Polygon").ToString.ToLower Then
                         shape = _shape
                         Exit For
@@ -206,8 +205,8 @@ Namespace Experimental
         ''' <param name="shp">Shape containing the polygon.</param>
         ''' <param name="index">Index of polygon Point.</param>
         ''' <returns></returns>
-        Private Function GetPolygonPoint(shp As Visio.Shape, index As Integer) As PointF
-            Dim _polygonShape As Visio.Shape = GetPolygonShape(shp)
+        Private Function GetPolygonPoint(shp As Shape, index As Integer) As PointF
+            Dim _polygonShape As Shape = GetPolygonShape(shp)
 
             If (_polygonShape IsNot Nothing) Then
                 Dim x As New Double
@@ -230,7 +229,7 @@ Namespace Experimental
         ''' </summary>
         ''' <param name="shp"></param>
         ''' <returns></returns>
-        Private Function GetPolygonPointsRelative(shp As Visio.Shape) As List(Of Position)
+        Private Function GetPolygonPointsRelative(shp As Shape) As List(Of Position)
             Dim points As New List(Of Position)
 
             For i As Integer = 1 To PolygonPointCount(shp)
@@ -278,7 +277,7 @@ Namespace Experimental
         ''' Creates new readonly wrapper for given <c>Visio.Shape</c> wrapping given visio object into <c>Valvato.Vistable.TypeLibrary.IEngineProxy</c>.
         ''' </summary>
         ''' <param name="shp">Visio shape to be wrapped.</param>
-        Public Sub New(shp As Visio.Shape)
+        Public Sub New(shp As Shape)
             ' Both constructors reject Nothing up front so every member can dereference _vto and
             ' _shp without checks.
             If (shp Is Nothing) Then
@@ -523,7 +522,7 @@ Namespace Experimental
         '''' <inheritdoc />
         Public Property FontSize As Decimal Implements IEngineProxy.FontSize
             Get
-                Return CType(_vto, IvisTABLEBasicObject(Of Visio.Shape)).TextField.FontSize
+                Return CType(_vto, IvisTABLEBasicObject(Of Shape)).TextField.FontSize
             End Get
             Set(value As Decimal)
 

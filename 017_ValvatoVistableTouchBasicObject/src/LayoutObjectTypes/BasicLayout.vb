@@ -16,13 +16,14 @@ Namespace LayoutObjectTypes
     <DataContract(IsReference:=True, Name:="Layout")>
     <KnownType(GetType(PhysicalLayoutObject))>
     <KnownType(GetType(Image))>
-    <KnownType(GetType(TextField))>
+    <KnownType(GetType(Model.TextField))>
     <KnownType(GetType(NetworkNode))>
     <KnownType(GetType(FileAsset))>
     <KnownType(GetType(Polygon))>
     <KnownType(GetType(DxfObject))>
     <KnownType(GetType(Image))>
     <KnownType(GetType(Measurement))>
+    <KnownType(GetType(LayerForVisTableBasicObject))>
     Public Class BasicLayout
         Implements ILayout
 
@@ -480,7 +481,7 @@ Namespace LayoutObjectTypes
                             Case "Polygon"
                                 loc = New Polygon(vtoProxy)
                             Case "TextField"
-                                loc = New TextField(vtoProxy)
+                                loc = New Model.TextField(vtoProxy)
 
                             Case "PermanentMeasure"
                                 loc = New Measurement(vtoProxy)
