@@ -12,7 +12,11 @@ Public Class PublicSettingsProperty
     ''' <summary>Die aktuell gültigen Einstellungen.</summary>
     Public Shared ReadOnly Property Settings As PublicSettingsProperty
         Get
-            If _settings Is Nothing Then _settings = New PublicSettingsProperty
+            If _settings Is Nothing Then
+                _settings = New PublicSettingsProperty
+                ' Der Log-Ordner muss bestehen: WriteTextToFile legt keinen Ordner an.
+                Directory.CreateDirectory(_settings.LoggingPath)
+            End If
             Return _settings
         End Get
     End Property

@@ -284,7 +284,7 @@ Public Class CustomVisioAssetConverter
         ' There is one row per index of the longest list. Shorter columns stay blank because
         ' out-of-range reads are caught. For example, 3 found modules and 10 found machines give
         ' 10 rows, with module cells empty from row 4.
-        For i As Integer = 0 To Math.Max(Math.Max(Math.Max(_stat.ConvertedMachineAssets.Count, _stat.ConvertedModuleNames.Count), _stat.FoundMachineAssets.Count), _stat.FoundModuleNames.Count) - 1
+        For i As Integer = 0 To System.Math.Max(System.Math.Max(System.Math.Max(_stat.ConvertedMachineAssets.Count, _stat.ConvertedModuleNames.Count), _stat.FoundMachineAssets.Count), _stat.FoundModuleNames.Count) - 1
             Dim fm As String = ""
             Try
                 fm = _stat.FoundModuleNames(i)
@@ -675,13 +675,13 @@ Public Class CustomVisioAssetConverter
             If onlyModules Then
                 ' For example, stencil 3 of 6 gives 50 %, which is sent as 75 in the module pass
                 ' and as 25 at 593.
-                RaiseEvent ProgressEvent(CInt((Math.Round((ic / stencils.Count) * 100, 0) / 2) + 50))
+                RaiseEvent ProgressEvent(CInt((System.Math.Round((ic / stencils.Count) * 100, 0) / 2) + 50))
             Else
-                RaiseEvent ProgressEvent(CInt(Math.Round((ic / stencils.Count) * 100, 0) / 2))
+                RaiseEvent ProgressEvent(CInt(System.Math.Round((ic / stencils.Count) * 100, 0) / 2))
             End If
 
-            Log(Math.Round((ic / stencils.Count) * 100, 0) & " % " & ic.ToString & " of " & stencils.Count.ToString)
-            Console.WriteLine(Math.Round((ic / stencils.Count) * 100, 0) & " %")
+            Log(System.Math.Round((ic / stencils.Count) * 100, 0) & " % " & ic.ToString & " of " & stencils.Count.ToString)
+            Console.WriteLine(System.Math.Round((ic / stencils.Count) * 100, 0) & " %")
 
 #Region "UPDATE CATALOG"
 
@@ -1156,7 +1156,7 @@ Public Class CustomVisioAssetConverter
 
     End Function
 
-    Private Function InsertIntoLibrary(stencil As String, newMasters As List(Of TypeLibrary.Models.IMaster), modules As String) As Boolean
+    Private Function InsertIntoLibrary(stencil As String, newMasters As List(Of TypeLibrary.Models.IMaster), modules As Boolean) As Boolean
         Dim llib As TypeLibrary.Models.Library
         llib = GetUserLib()
 
@@ -1261,7 +1261,7 @@ Public Class CustomVisioAssetConverter
             If s.Data2.ToLower = "Sicherheitsabstand".ToLower Then
                 ' CInt(True) is -1 in VB, so Abs gives 1 (line pattern on) for True and 0 (no
                 ' line) for False.
-                s.Cells("linepattern").ResultIU = Math.Abs(CInt(value))
+                s.Cells("linepattern").ResultIU = System.Math.Abs(CInt(value))
                 Exit Sub
             End If
         Next
@@ -1380,6 +1380,14 @@ Public Class CustomVisioAssetConverter
 #Region "FACTORIES"
 
     Private Partial Class VisioVisTableBasicObjectFactory
+        Implements IVisioVisTABLEBasicObjectFactory
+
+        ''' <summary>
+        ''' Wraps the shape as 017's visTABLEBasicObject.
+        ''' </summary>
+        Public Function ManufactureAVisioVisTableBasicObject(value As Visio.Shape) As IVisioVisTABLEBasicObject Implements IVisioVisTABLEBasicObjectFactory.ManufactureAVisioVisTableBasicObject
+            Return New visTABLEBasicObject(value)
+        End Function
     End Class
 #End Region
 

@@ -7,7 +7,7 @@ Public Class BlockBuilderService
     End Sub
     Public Const SafetyAreaLayerName As String = "VALVATO_VISTABLE_SAFETY"
     Private Shared _rp As RegenParams = Nothing
-    Public Function GetBlockSizeMeters(model As devDept.Eyeshot.Environment, block As Block, ByRef midPoint As Point3D, Optional ignoreSALayer As Boolean = True) As Size3D
+    Public Function GetBlockSizeMeters(model As devDept.Eyeshot.Model, block As Block, ByRef midPoint As Point3D, Optional ignoreSALayer As Boolean = True) As Size3D
         Dim outMin As New Point3D, outMax As New Point3D
         Dim items As New List(Of Entity)
         If ignoreSALayer Then
@@ -32,7 +32,7 @@ Public Class BlockBuilderService
         midPoint = outMin + sz / 2.0
         Return sz
     End Function
-    Private Shared ReadOnly Property GetRegenParams(model As devDept.Eyeshot.Environment) As RegenParams
+    Private Shared ReadOnly Property GetRegenParams(model As devDept.Eyeshot.Model) As RegenParams
         Get
             ' Built from the first model passed and then reused for all later calls and models.
             If _rp Is Nothing Then _rp = New RegenParams(1.0, model)

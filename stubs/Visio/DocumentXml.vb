@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 Friend Module DocumentXml
     Friend Sub Save(doc As Document, fileName As String)
         Dim x As New XElement("VisioDocument", SheetXml(doc.DocumentSheet, "DocumentSheet"),
-            doc.Masters.List.Select(Function(m) New XElement("Master", New XAttribute("Name", If(m.Name, "")), New XAttribute("UniqueID", m.UniqueID), New XAttribute("BaseID", m.BaseID), HostXml(m))),
+            doc.Masters.List.Select(Function(m) New XElement("Master", New XAttribute("Name", If(m.Name, "")), New XAttribute("Prompt", m.Prompt), New XAttribute("UniqueID", m.UniqueID), New XAttribute("BaseID", m.BaseID), HostXml(m))),
             doc.Pages.List.Select(Function(p) New XElement("Page", New XAttribute("Name", If(p.Name, "")), SheetXml(p.PageSheet, "PageSheet"), HostXml(p))))
         x.Save(fileName)
     End Sub
@@ -34,7 +34,7 @@ Friend Module DocumentXml
         End Try
         ReadSheet(doc.DocumentSheet, x.Element("DocumentSheet"), Nothing)
         For Each mx In x.Elements("Master")
-            Dim m As New Master(doc) With {.Name = mx.@Name}
+            Dim m As New Master(doc) With {.Name = mx.@Name, .Prompt = If(mx.@Prompt, "")}
             If mx.@UniqueID IsNot Nothing Then m.UniqueID = mx.@UniqueID
             m.BaseID = If(mx.@BaseID, m.UniqueID)
             doc.Masters.List.Add(m)

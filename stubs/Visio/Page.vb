@@ -142,6 +142,8 @@ Public Class Master
         End Set
     End Property
     Friend Property BaseID As String
+    ''' <summary>The master's prompt (its description in the stencil).</summary>
+    Public Property Prompt As String = ""
 
     ''' <summary>Masters are numbered from 1 in their document.</summary>
     Public ReadOnly Property ID As Integer
