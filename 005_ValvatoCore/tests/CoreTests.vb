@@ -3,6 +3,8 @@ Imports System.Threading
 Imports Valvato.Core
 Imports Valvato.Core.IO
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class CoreTests
 
     Private ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "coretests", Guid.NewGuid.ToString)).FullName

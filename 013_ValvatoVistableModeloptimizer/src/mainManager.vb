@@ -1212,7 +1212,7 @@ End Function
 ''' them back and must follow every LockBits. Pixels holds Width*Height*Depth/8 bytes, so 10x10 at
 ''' 24 bpp is 300 bytes.
 ''' </summary>
-Private Class LockBitmap
+Public Class LockBitmap
     Private source As Bitmap = Nothing
     Private Iptr As IntPtr = IntPtr.Zero
     Private bitmapData As BitmapData = Nothing

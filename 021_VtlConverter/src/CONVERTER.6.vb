@@ -115,7 +115,7 @@ Partial Public Class Converter
             Dim path = Get2DAssetFile(repoProvider, po)
             ' A Model2d_v1 asset that resolves to a .dxf is treated as having no path. Its
             ' geometry is then taken through the extraction branch instead.
-            If (po.GetAsset(FileAssetTypes.Model2d_v1) IsNot Nothing) AndAlso System.IO.Path.GetExtension(path).ToLower = ".dxf" Then
+            If (FileAsset.GetAsset(po, FileAssetTypes.Model2d_v1) IsNot Nothing) AndAlso System.IO.Path.GetExtension(path).ToLower = ".dxf" Then
                 path = ""
             End If
 

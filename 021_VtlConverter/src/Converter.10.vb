@@ -140,7 +140,7 @@ Partial Public Class Converter
                     Dim imagepath = GetAssetFileName(outputdir, masterId, fa.Path)
                     If System.IO.File.Exists(imagepath) Then
                         ' check if asset is ole and extract
-                        Dim shp As Visio.Shape = Nothing
+                        Dim shp As Microsoft.Office.Interop.Visio.Shape = Nothing
                         Try
                             ' The shape is looked up by its name, which is the Guid upper-cased in
                             ' braces. A missing shape throws, and the object is skipped.
@@ -177,7 +177,7 @@ Partial Public Class Converter
         ' add pixmaps where FXO had only shape images and no file assets
         Dim toRemove As New List(Of Guid)
         For Each item In physicalWithoutAsset
-            Dim shp As Visio.Shape = Nothing
+            Dim shp As Microsoft.Office.Interop.Visio.Shape = Nothing
             Try
                 shp = page.Shapes.Item("{" & item.Key.ToString.ToUpper & "}")
             Catch ex As Exception

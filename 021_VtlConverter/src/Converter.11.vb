@@ -125,8 +125,8 @@ Partial Public Class Converter
                 Case TypeOf lo Is INetworkObject
                 Case TypeOf lo Is IMeasurement
                     ' A measurement only counts as matched when a dimension's XData holds a
-                    ' 1001 entry whose value is this object's guid.
-                    If (Not entities.OfType(Of LinearDim)().Any(Function(x) x.AutodeskProperties.XData.Contains(New KeyValuePair(Of Short, Object)(1001, lo.Guid)))) Then
+                    ' 1000 entry whose value is this object's guid, as DrawDimensionings writes it.
+                    If (Not entities.OfType(Of LinearDim)().Any(Function(x) x.AutodeskProperties.XData.Contains(New KeyValuePair(Of Short, Object)(1000, lo.Guid.ToString)))) Then
                         fail = "entity not found for: " & lo.Guid.ToString()
                         Return False
                     End If
@@ -199,12 +199,12 @@ Partial Public Class Converter
     End Property
 
     Public Function GetLegacyViewData(outputdir As String) As ViewDataService
-        Dim fileName As String = IO.Path.Combine(outputdir, ViewDataFile)
+        Dim fileName As String = System.IO.Path.Combine(outputdir, ViewDataFile)
         ' Returns Nothing when the file is missing or, further down, when reading fails; the
         ' error is only logged.
         If Not System.IO.File.Exists(fileName) Then Return Nothing
-        Using fs As IO.FileStream = System.IO.File.OpenRead(fileName)
-            Using sr As New IO.StreamReader(fs)
+        Using fs As System.IO.FileStream = System.IO.File.OpenRead(fileName)
+            Using sr As New System.IO.StreamReader(fs)
                 ' Arguments are unlimited object graph size, extension data kept, and object
                 ' references preserved.
                 Dim dcs As New DataContractSerializer(GetType(ViewDataService),
@@ -249,7 +249,7 @@ Partial Public Class Converter
         End If
 
         Dim dcs As New System.Runtime.Serialization.DataContractSerializer(GetType(ViewDataService))
-        Dim fileName As String = IO.Path.Combine(outputdir, ViewDataFile)
+        Dim fileName As String = System.IO.Path.Combine(outputdir, ViewDataFile)
         Dim xws As New Xml.XmlWriterSettings
         xws.Indent = True
 
@@ -372,13 +372,13 @@ Partial Public Class Converter
         Get
             ' A new random file name is built on each access, so callers must read this once
             ' and reuse the value.
-            Return IO.Path.Combine(PublicSettingsProperty.Settings.LoggingPath, "vtlconverter_" & Guid.NewGuid().ToString().Substring(0, 5) & ".log")
+            Return System.IO.Path.Combine(PublicSettingsProperty.Settings.LoggingPath, "vtlconverter_" & Guid.NewGuid().ToString().Substring(0, 5) & ".log")
         End Get
     End Property
 
     Public Sub WritePartialLog(outputDir As String)
         Try
-            Valvato.Core.IO.File.WriteTextFile(IO.Path.Combine(outputDir, "vtlconverter-partial.log"), _content)
+            Valvato.Core.IO.File.WriteTextFile(System.IO.Path.Combine(outputDir, "vtlconverter-partial.log"), _content)
         Catch ex As Exception
             ' ignore
         End Try

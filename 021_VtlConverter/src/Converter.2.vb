@@ -16,7 +16,7 @@ Imports VtlConverter.Converter
 
 Partial Public Class Converter
 
-    Private _VTT_GUID As String
+    Private _VTT_GUID As String = "VTT_GUID"
 
     ''' <summary>
     ''' calculates the bounding box of entities by computing the min max points which get recreated

@@ -185,16 +185,16 @@ Partial Public Class Converter
     ''' Packs a version into one comparable integer: major and minor digits followed by a
     ''' three-digit build. For example, 2.6.0 gives 26000, 2.7.3 gives 27003 and 2.3.6 gives 23006.
     ''' </summary>
-    Private Function VersionNormalized(version As Version) As Integer
+    Private Function VersionNormalized(version As System.Version) As Integer
         Return Val($"{version.Major}{version.Minor}{version.Build.ToString("D3")}")
     End Function
 
     ''' <summary>
     ''' change the converted layout to match the target version
     ''' </summary>
-    Private Sub EnforceLayoutCompat(metaDataVersion As Version, page As Visio.Page, ByRef layoutObjects As ILayoutObjectCollection, tmpDir As String)
+    Private Sub EnforceLayoutCompat(metaDataVersion As System.Version, page As Visio.Page, ByRef layoutObjects As ILayoutObjectCollection, tmpDir As String)
 
-        Dim tempVersion As New Version(0, 0, 0)
+        Dim tempVersion As New System.Version(0, 0, 0)
         If page.PageSheet.CellExists("User.Version", 0) Then
             Dim user_Version As String = page.PageSheet.Cells("User.Version").ResultStrU(0)
 
@@ -202,12 +202,12 @@ Partial Public Class Converter
             Log($"Vtl version page sheet: {user_Version}")
             ' The page-sheet value must have at least three numeric dot-separated parts, or
             ' parsing throws.
-            tempVersion = New Version(CInt(parts(0)), CInt(parts(1)), CInt(parts(2)))
+            tempVersion = New System.Version(CInt(parts(0)), CInt(parts(1)), CInt(parts(2)))
         Else
             Log($"Vtl version page sheet is not available.")
         End If
 
-        Dim effectiveVersion As Version
+        Dim effectiveVersion As System.Version
         ' A metadata version with a major above zero wins over the page sheet. If neither is
         ' available, 0.0.0 normalizes to 0 and every legacy step below runs.
         If metaDataVersion.Major > 0 Then
@@ -255,8 +255,8 @@ Partial Public Class Converter
                             lo.Proxy = New Experimental.VisioEngineProxy(shp)
                             lo.UseProxy = True
 
-                            CType(lo, DxfObject).RetrieveDataFromProxy()
-                            CType(lo, DxfObject).RetrieveLegacyDataFromProxy()
+                            CType(lo, Valvato.Vistable.Model.DxfObject).RetrieveDataFromProxy()
+                            CType(lo, Valvato.Vistable.Model.DxfObject).RetrieveLegacyDataFromProxy()
 
                             RelocateDxfAssets(lo, page, tmpDir)
                             lo.Proxy = Nothing
@@ -488,7 +488,7 @@ Partial Public Class Converter
     Public Sub CreateMaster(lo As LayoutObjectTypes.ILayoutObject, assets As List(Of String), tempDir As String)
         ' The check compares exact runtime types, so subclasses of DxfObject or Image are rejected
         ' too.
-        If lo.GetType IsNot GetType(DxfObject) AndAlso lo.GetType IsNot GetType(Image) Then Throw New ArgumentException("image or dxf required")
+        If lo.GetType IsNot GetType(Valvato.Vistable.Model.DxfObject) AndAlso lo.GetType IsNot GetType(Image) Then Throw New ArgumentException("image or dxf required")
 
         'workaround
         Try
@@ -501,8 +501,8 @@ Partial Public Class Converter
 
 
         Select Case lo.GetType
-            Case GetType(DxfObject)
-                Dim dxf = CType(lo, DxfObject)
+            Case GetType(Valvato.Vistable.Model.DxfObject)
+                Dim dxf = CType(lo, Valvato.Vistable.Model.DxfObject)
 
                 ' A master ID is assigned only when the object has none. It is written back to the
                 ' object, so later calls reuse the same master folder.

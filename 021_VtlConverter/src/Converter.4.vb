@@ -107,7 +107,7 @@ Partial Public Class Converter
 
 #Region "Userfriendly XML"
 
-    Public Property FfpPolygonList As List(Of IPolygon)
+    Public Property FfpPolygonList As New List(Of IPolygon)
 
     Private ReadOnly Property FfpFile As String
         Get
@@ -121,8 +121,7 @@ Partial Public Class Converter
         Dim ser As New Runtime.Serialization.DataContractSerializer(GetType(FloorspaceFootprintData))
 
         Dim refAreas = New List(Of ReferenceArea)
-        ' FfpPolygonList must be set before calling. An empty list writes a file with no reference
-        ' areas.
+        ' An empty list writes a file with no reference areas.
         For Each p In FfpPolygonList
             Dim ra = New ReferenceArea(p)
             refAreas.Add(ra)
@@ -376,10 +375,7 @@ Partial Public Class Converter
 
 #Region "Dependencies"
 
-    ''' <summary>
-    ''' Must be assigned before AddToValidLayoutObjects is called.
-    ''' </summary>
-    Public Property ValidLayoutObjects As Dictionary(Of Guid, ILayoutObject)
+    Public Property ValidLayoutObjects As New Dictionary(Of Guid, ILayoutObject)
     Public Sub AddToValidLayoutObjects(lo As ILayoutObject)
 
         ' Dxf objects and images with an empty MasterId throw before anything is added, while
@@ -685,7 +681,7 @@ Partial Public Class Converter
         ' Name
         For Each en As INamedType In los.OfType(Of INamedType)
             ' Text fields keep their name as it is, even when blank.
-            If TypeOf en Is ITextField Then
+            If TypeOf en Is LayoutObjectTypes.ITextField Then
                 Continue For
             End If
 

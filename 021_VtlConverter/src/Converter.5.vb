@@ -195,6 +195,15 @@ Partial Public Class Converter
         WritePartialLog(outputdir)
         ' The exit code is set before shutdown so the process ends with it.
         System.Environment.ExitCode = exitCode
+        ShutdownApplication()
+    End Sub
+
+    ''' <summary>
+    ''' Ends the WPF application. Kept apart and not inlined, so FailWithCode also runs where WPF
+    ''' is missing (Mono) up to this call.
+    ''' </summary>
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Sub ShutdownApplication()
         Application.Current.Shutdown()
     End Sub
 

@@ -204,7 +204,7 @@ Partial Public Class Converter
     Private Function GetPositionMillimeters(visioValueX As Double, visioValueY As Double) As Position
         ' Rounded to whole millimetres with the default banker's rounding, so 12.5 becomes 12 and
         ' 13.5 becomes 14.
-        Return New Position(Math.Round(Units.InternalToMm(visioValueX), 0), Math.Round(Units.InternalToMm(visioValueY), 0))
+        Return New Position(System.Math.Round(Units.InternalToMm(visioValueX), 0), System.Math.Round(Units.InternalToMm(visioValueY), 0))
     End Function
 
     Private Function GetPointMillimeters(visioValueX As Double, visioValueY As Double) As Point3D
@@ -262,7 +262,7 @@ Partial Public Class Converter
                         Dim max As New Point3D
                         Utility.BoundingBox(ptList, min, max)
 
-                        If Math.Abs((max.X - min.X) - shape.Cells("width").ResultIU) <= 0.001 AndAlso Math.Abs((max.Y - min.Y) - shape.Cells("height").ResultIU) <= 0.001 Then
+                        If System.Math.Abs((max.X - min.X) - shape.Cells("width").ResultIU) <= 0.001 AndAlso System.Math.Abs((max.Y - min.Y) - shape.Cells("height").ResultIU) <= 0.001 Then
                             Continue For
                         End If
                     End If
@@ -302,6 +302,7 @@ Partial Public Class Converter
         For Each nodeShape In nodeShapeList
 
             Dim node As New NetworkNode(Guid.Parse(nodeShape.UniqueID(1)), "KNOTEN", Nothing)
+            node.LoiReference = nodeShape.UniqueID(1)
 
             If nodeShape.CellExists("user.netzname", 0) <> 0 Then
                 node.NetworkName = nodeShape.Cells("user.netzname").ResultStr(0)

@@ -174,7 +174,7 @@ Partial Public Class Converter
         If layoutColor.R <> visioColor.R OrElse
            layoutColor.G <> visioColor.G OrElse
            layoutColor.B <> visioColor.B Then
-            Dim c = RGB(visioColor.R, visioColor.G, visioColor.B)
+            Dim c = Information.RGB(visioColor.R, visioColor.G, visioColor.B)
             lo.Color2D = Win32ToHex(c)
         End If
     End Sub
@@ -183,7 +183,7 @@ Partial Public Class Converter
         Dim deleteObjs = New List(Of ILayoutObject)
         Dim addObjs = New List(Of ILayoutObject)
 
-        For Each dxfObject In layoutObjects.OfType(Of DxfObject)
+        For Each dxfObject As Valvato.Vistable.Model.DxfObject In layoutObjects.OfType(Of Valvato.Vistable.Model.DxfObject)
             Dim shape As Microsoft.Office.Interop.Visio.Shape = Nothing
             Try
                 shape = page.Shapes($"{{{dxfObject.Guid.ToString.ToUpper}}}")
@@ -202,9 +202,9 @@ Partial Public Class Converter
 
             ' The front piece is keyed by the group name, the rear by the front shape's ID, and
             ' the object to keep by the rear shape's NameU as master id.
-            Dim shFront = layoutObjects.OfType(Of DxfObject).Where(Function(d) d.ClusterId = shape.Name).FirstOrDefault
-            Dim shRear = layoutObjects.OfType(Of DxfObject).Where(Function(d) d.ClusterId = front.ID.ToString()).FirstOrDefault
-            Dim shLo = layoutObjects.OfType(Of DxfObject).Where(Function(d) d.MasterId.ToString = rear.NameU).FirstOrDefault
+            Dim shFront = layoutObjects.OfType(Of Valvato.Vistable.Model.DxfObject).Where(Function(d) d.ClusterId = shape.Name).FirstOrDefault
+            Dim shRear = layoutObjects.OfType(Of Valvato.Vistable.Model.DxfObject).Where(Function(d) d.ClusterId = front.ID.ToString()).FirstOrDefault
+            Dim shLo = layoutObjects.OfType(Of Valvato.Vistable.Model.DxfObject).Where(Function(d) d.MasterId.ToString = rear.NameU).FirstOrDefault
 
             If shLo Is Nothing AndAlso shFront IsNot Nothing Then
                 shLo = shFront
@@ -322,7 +322,7 @@ Partial Public Class Converter
 
         ' Deletions run before additions, so an object that is both deleted and recovered (for
         ' example shFront standing in for shLo) ends up in the collection.
-        For Each dxf In deleteObjs
+        For Each dxf As ILayoutObject In deleteObjs
             If layoutObjects.Contains(dxf) Then
                 Log("invalid dxf object: " & dxf.Guid.ToString)
                 layoutObjects.Remove(dxf)
@@ -339,8 +339,8 @@ Partial Public Class Converter
             If CType(obj, IFileAssetType).Files.Count > 0 AndAlso
                 CType(obj, IFileAssetType).Files.First.Path.Length > 100 Then
                 'path => rename with file delta
-                Dim source = Path.Combine(Me(workdir), CType(obj, DxfObject).MasterId.ToString, CType(obj, IFileAssetType).Files.First.Path)
-                Dim target = Path.Combine(Me(workdir), CType(obj, DxfObject).MasterId.ToString, Path.GetFileNameWithoutExtension(CType(obj, IFileAssetType).Files.First.Path).Substring(0, 100) & Path.GetExtension(CType(obj, IFileAssetType).Files.First.Path))
+                Dim source = Path.Combine(Me(workdir), CType(obj, Valvato.Vistable.Model.DxfObject).MasterId.ToString, CType(obj, IFileAssetType).Files.First.Path)
+                Dim target = Path.Combine(Me(workdir), CType(obj, Valvato.Vistable.Model.DxfObject).MasterId.ToString, Path.GetFileNameWithoutExtension(CType(obj, IFileAssetType).Files.First.Path).Substring(0, 100) & Path.GetExtension(CType(obj, IFileAssetType).Files.First.Path))
                 CType(obj, IFileAssetType).Files.First.Path = Path.GetFileName(target)
                 File.Move(source, target)
             End If
@@ -395,12 +395,12 @@ Partial Public Class Converter
                     isFixed = True
 
                     Using strm = New MemoryStream(child.ForeignData)
-                        Dim document As New CompoundFile(strm)
-                        Dim c As CFStream = document.RootStorage.GetStream("Contents")
+                        Dim document As RootStorage = RootStorage.Open(strm)
+                        Dim c As CfbStream = document.OpenStream("Contents")
                         ' VB array bounds are inclusive, so this buffer is one byte longer than
                         ' the stream and its last byte stays zero.
-                        Dim b(c.Size) As Byte
-                        c.Read(b, 0, c.Size)
+                        Dim b(c.Length) As Byte
+                        c.Read(b, 0, c.Length)
                         Using sx As New MemoryStream(b)
                             Dim dr As New ReadAutodesk(sx, Nothing, , True)
 

@@ -85,10 +85,10 @@ Partial Public Class Converter
                 Dim xMax = Double.MinValue
                 Dim yMax = Double.MinValue
                 For Each pt In verts
-                    xMin = Math.Min(xMin, pt.X)
-                    xMax = Math.Max(xMax, pt.X)
-                    yMin = Math.Min(yMin, pt.Y)
-                    yMax = Math.Max(yMax, pt.Y)
+                    xMin = System.Math.Min(xMin, pt.X)
+                    xMax = System.Math.Max(xMax, pt.X)
+                    yMin = System.Math.Min(yMin, pt.Y)
+                    yMax = System.Math.Max(yMax, pt.Y)
                 Next
                 ' Position is the bounding-box centre and vertices are stored relative to it. For
                 ' (0,0), (10,0), (10,4) the position is (5,2) and the vertices are (-5,-2),
@@ -171,7 +171,7 @@ Partial Public Class Converter
         End Get
     End Property
 
-    Private Function VisioWriteBlocksAndConvertLegacyObjects(metaDataVersion As Version,
+    Private Function VisioWriteBlocksAndConvertLegacyObjects(metaDataVersion As System.Version,
                                          outputdir As String,
                                          vsd As String,
                                          toExtractViaVisio As List(Of Guid),

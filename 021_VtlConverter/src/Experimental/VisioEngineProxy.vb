@@ -91,7 +91,7 @@ Namespace Experimental
                     ' The network name is read from the AusschnittName user cell. Any failure
                     ' while reading it, such as a missing cell, gives an empty string.
                     Return Valvato.Vistable.Touch.UserCell.UserCell.LeseNutzerZelle(_vto.GivenObject,
-                           UserCellNames.UserCellName(UserCellNames.UserCells.AusschnittName))
+                           UserCellNames.UserCellName(UserCellNames.UserCells.AusschnittName), True, "")
                 Catch ex As Exception
                     Return ""
                 End Try
@@ -580,7 +580,7 @@ Namespace Experimental
 
         Public ReadOnly Property Area As Decimal Implements IDxfObjectProxy.Area, IEngineProxy.Area
             Get
-                Return _vto.Area ' DimensionType.Area
+                Return CType(_vto, Primitives.IDimensionType).Area ' DimensionType.Area
             End Get
         End Property
 
@@ -701,6 +701,16 @@ Namespace Experimental
 
         ''' <inheritdoc />
         Public Sub [Delete]() Implements IEngineProxy.Delete
+            ' Do nothing on purpose
+        End Sub
+
+        ''' <inheritdoc />
+        Public Sub Lock() Implements IEngineProxy.Lock
+            ' Do nothing on purpose
+        End Sub
+
+        ''' <inheritdoc />
+        Public Sub Unlock() Implements IEngineProxy.Unlock
             ' Do nothing on purpose
         End Sub
 
