@@ -1,5 +1,6 @@
 ' Stand-in for Microsoft.Office.Interop.Visio: exports. Drawing formats (.dwg, .dxf) get a plain ASCII DXF
-' of the shapes' outlines (a block per master, inserted at each shape's place); raster formats a blank image.
+' of the shapes' outlines (a block per master, inserted at each shape's place, named as a DWG name: letters, digits,
+' $, - and _ only, others turned to _, at most 31 characters); raster formats a blank image.
 Imports System.Drawing
 
 Friend Module Exporter
@@ -31,7 +32,7 @@ Friend Module Exporter
         Dim masters = shapes.Where(Function(s) s.Master IsNot Nothing).GroupBy(Function(s) s.Master.Name).ToList()
         pair(0, "SECTION") : pair(2, "BLOCKS")
         For Each g In masters
-            pair(0, "BLOCK") : pair(2, g.Key) : pair(70, 0) : pair(10, 0) : pair(20, 0) : pair(30, 0)
+            pair(0, "BLOCK") : pair(2, BlockName(g.Key)) : pair(70, 0) : pair(10, 0) : pair(20, 0) : pair(30, 0)
             outline(g.First(), False)
             pair(0, "ENDBLK")
         Next
@@ -42,12 +43,17 @@ Friend Module Exporter
             Else
                 Dim x, y As Double
                 s.XYToPage(0, 0, x, y)
-                pair(0, "INSERT") : pair(2, s.Master.Name) : pair(8, If(s.LayerCount > 0, s.Layer(1).Name, "0"))
+                pair(0, "INSERT") : pair(2, BlockName(s.Master.Name)) : pair(8, If(s.LayerCount > 0, s.Layer(1).Name, "0"))
                 pair(10, x) : pair(20, y) : pair(30, 0) : pair(50, s.Cells("Angle").ResultIU * 180 / Math.PI)
             End If
         Next
         pair(0, "ENDSEC") : pair(0, "EOF")
         Return sb.ToString()
+    End Function
+
+    ''' <summary>A master's name as a DWG block name: "{12B0A186-F406-…}" gives "_12B0A186-F406-…" cut at 31 characters.</summary>
+    Private Function BlockName(name As String) As String
+        Return New String(name.Select(Function(c) If(Char.IsLetterOrDigit(c) OrElse "$-_".Contains(c), c, "_"c)).Take(31).ToArray())
     End Function
 
     Private Sub Raster(fileName As String, ext As String, shapes As List(Of Shape), app As Application)
