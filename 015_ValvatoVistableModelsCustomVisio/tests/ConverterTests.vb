@@ -18,7 +18,7 @@ Public Class ConverterTests
         Dim home As String = NewDir()
         Dim logDir As String = Path.Combine(home, "Valvato", "visTABLEtouch", "log")
         Dim start = Function(source As String) As Integer
-                        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Valvato.Vistable.Models.CustomVisioAssetConverter.exe")
+                        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(Converter).Assembly.Location), "Valvato.Vistable.Models.CustomVisioAssetConverter.exe")
                         Dim psi As New ProcessStartInfo("mono", String.Format("""{0}"" -source ""{1}"" -output ""{2}""", exe, source, NewDir())) With {.UseShellExecute = False}
                         psi.EnvironmentVariables("XDG_CONFIG_HOME") = home
                         Using p As Process = Process.Start(psi)
