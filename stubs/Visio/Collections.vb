@@ -10,11 +10,13 @@ Friend Interface IShapeHost
     Function NextShapeId() As Integer
 End Interface
 
-Public Class Shapes
+''' <summary>
+''' Base of the collections: a list read by 1-based index or by name (each collection says how a name matches);
+''' a missing item throws as Visio does.
+''' </summary>
+Public MustInherit Class VisioCollection(Of T As Class)
     Implements IEnumerable
-    Friend ReadOnly List As New List(Of Shape)
-    Friend Sub New(owner As Object)
-    End Sub
+    Friend ReadOnly List As New List(Of T)
 
     Public ReadOnly Property Count As Short
         Get
@@ -22,28 +24,39 @@ Public Class Shapes
         End Get
     End Property
 
-    ''' <summary>By 1-based index, by unique ID "{GUID}" ("*{GUID}" also searches inside groups) or by name.</summary>
-    Default Public ReadOnly Property Item(nameOrIndex As Object) As Shape
-        Get
-            Dim s As Shape = Nothing
-            If TypeOf nameOrIndex Is String Then
-                Dim key = CStr(nameOrIndex)
-                Dim deep = key.StartsWith("*")
-                If deep Then key = key.Substring(1)
-                Dim candidates = If(deep, All(List), List)
-                s = candidates.FirstOrDefault(Function(x) x.StoredGuid.Length > 0 AndAlso String.Equals(x.StoredGuid, key, StringComparison.OrdinalIgnoreCase))
-                If s Is Nothing Then s = candidates.FirstOrDefault(Function(x) String.Equals(x.Name, key, StringComparison.OrdinalIgnoreCase))
-            ElseIf CInt(nameOrIndex) >= 1 AndAlso CInt(nameOrIndex) <= List.Count Then
-                s = List(CInt(nameOrIndex) - 1)
-            End If
-            If s Is Nothing Then Throw New COMException("Object name not found.", &H86DB03F0)
-            Return s
-        End Get
-    End Property
+    Protected Function ItemBy(nameOrIndex As Object, byName As Func(Of String, T)) As T
+        Dim item As T = Nothing
+        If TypeOf nameOrIndex Is String Then
+            item = byName(CStr(nameOrIndex))
+        ElseIf CInt(nameOrIndex) >= 1 AndAlso CInt(nameOrIndex) <= List.Count Then
+            item = List(CInt(nameOrIndex) - 1)
+        End If
+        If item Is Nothing Then Throw New COMException("Object name not found.", &H86DB03F0)
+        Return item
+    End Function
 
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return List.ToList().GetEnumerator()
     End Function
+End Class
+
+Public Class Shapes
+    Inherits VisioCollection(Of Shape)
+    Friend Sub New(owner As Object)
+    End Sub
+
+    ''' <summary>By 1-based index, by unique ID "{GUID}" ("*{GUID}" also searches inside groups) or by name.</summary>
+    Default Public ReadOnly Property Item(nameOrIndex As Object) As Shape
+        Get
+            Return ItemBy(nameOrIndex, Function(key)
+                                           Dim deep = key.StartsWith("*")
+                                           If deep Then key = key.Substring(1)
+                                           Dim candidates = If(deep, All(List), List)
+                                           Return If(candidates.FirstOrDefault(Function(x) x.StoredGuid.Length > 0 AndAlso String.Equals(x.StoredGuid, key, StringComparison.OrdinalIgnoreCase)),
+                                                     candidates.FirstOrDefault(Function(x) String.Equals(x.Name, key, StringComparison.OrdinalIgnoreCase)))
+                                       End Function)
+        End Get
+    End Property
 
     ''' <summary>The shapes and all their sub-shapes.</summary>
     Friend Shared Function All(shapes As IEnumerable(Of Shape)) As IEnumerable(Of Shape)
@@ -114,30 +127,16 @@ Public Class Layer
 End Class
 
 Public Class Layers
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Layer)
+    Inherits VisioCollection(Of Layer)
     Friend ReadOnly Host As IShapeHost
 
     Friend Sub New(host As IShapeHost)
         Me.Host = host
     End Sub
 
-    Public ReadOnly Property Count As Short
-        Get
-            Return CShort(List.Count)
-        End Get
-    End Property
-
     Default Public ReadOnly Property Item(nameOrIndex As Object) As Layer
         Get
-            Dim l As Layer
-            If TypeOf nameOrIndex Is String Then
-                l = Find(CStr(nameOrIndex))
-            Else
-                l = If(CInt(nameOrIndex) >= 1 AndAlso CInt(nameOrIndex) <= List.Count, List(CInt(nameOrIndex) - 1), Nothing)
-            End If
-            If l Is Nothing Then Throw New COMException("Object name not found.", &H86DB03F0)
-            Return l
+            Return ItemBy(nameOrIndex, AddressOf Find)
         End Get
     End Property
 
@@ -163,33 +162,19 @@ Public Class Layers
             Next
         Next
     End Sub
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
-    End Function
 End Class
 
 Public Class Pages
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Page)
+    Inherits VisioCollection(Of Page)
     Private ReadOnly _doc As Document
 
     Friend Sub New(doc As Document)
         _doc = doc
     End Sub
 
-    Public ReadOnly Property Count As Short
-        Get
-            Return CShort(List.Count)
-        End Get
-    End Property
-
     Default Public ReadOnly Property Item(nameOrIndex As Object) As Page
         Get
-            Dim p = If(TypeOf nameOrIndex Is String, List.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(nameOrIndex), StringComparison.OrdinalIgnoreCase)),
-                       If(CInt(nameOrIndex) >= 1 AndAlso CInt(nameOrIndex) <= List.Count, List(CInt(nameOrIndex) - 1), Nothing))
-            If p Is Nothing Then Throw New COMException("Object name not found.", &H86DB03F0)
-            Return p
+            Return ItemBy(nameOrIndex, Function(n) List.FirstOrDefault(Function(x) String.Equals(x.Name, n, StringComparison.OrdinalIgnoreCase)))
         End Get
     End Property
 
@@ -198,33 +183,19 @@ Public Class Pages
         List.Add(p)
         Return p
     End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
-    End Function
 End Class
 
 Public Class Masters
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Master)
+    Inherits VisioCollection(Of Master)
     Private ReadOnly _doc As Document
 
     Friend Sub New(doc As Document)
         _doc = doc
     End Sub
 
-    Public ReadOnly Property Count As Short
-        Get
-            Return CShort(List.Count)
-        End Get
-    End Property
-
     Default Public ReadOnly Property Item(nameOrIndex As Object) As Master
         Get
-            Dim m = If(TypeOf nameOrIndex Is String, List.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(nameOrIndex), StringComparison.OrdinalIgnoreCase) OrElse x.UniqueID = CStr(nameOrIndex)),
-                       If(CInt(nameOrIndex) >= 1 AndAlso CInt(nameOrIndex) <= List.Count, List(CInt(nameOrIndex) - 1), Nothing))
-            If m Is Nothing Then Throw New COMException("Object name not found.", &H86DB03F0)
-            Return m
+            Return ItemBy(nameOrIndex, Function(n) List.FirstOrDefault(Function(x) String.Equals(x.Name, n, StringComparison.OrdinalIgnoreCase) OrElse x.UniqueID = n))
         End Get
     End Property
 
@@ -251,10 +222,6 @@ Public Class Masters
             l.Layers.Attach(names)
         End If
         Return l
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
     End Function
 End Class
 

@@ -175,26 +175,16 @@ Public Class Document
 End Class
 
 Public Class Documents
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Document)
+    Inherits VisioCollection(Of Document)
     Private ReadOnly _app As Application
 
     Friend Sub New(app As Application)
         _app = app
     End Sub
 
-    Public ReadOnly Property Count As Short
-        Get
-            Return CShort(List.Count)
-        End Get
-    End Property
-
     Default Public ReadOnly Property Item(nameOrIndex As Object) As Document
         Get
-            Dim d = If(TypeOf nameOrIndex Is String, List.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(nameOrIndex), StringComparison.OrdinalIgnoreCase) OrElse String.Equals(x.FullName, CStr(nameOrIndex), StringComparison.OrdinalIgnoreCase)),
-                       If(CInt(nameOrIndex) >= 1 AndAlso CInt(nameOrIndex) <= List.Count, List(CInt(nameOrIndex) - 1), Nothing))
-            If d Is Nothing Then Throw New COMException("Object name not found.", &H86DB03F0)
-            Return d
+            Return ItemBy(nameOrIndex, Function(n) List.FirstOrDefault(Function(x) String.Equals(x.Name, n, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(x.FullName, n, StringComparison.OrdinalIgnoreCase)))
         End Get
     End Property
 
@@ -220,9 +210,5 @@ Public Class Documents
         DocumentXml.Load(d, fileName)
         List.Add(d)
         Return d
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
     End Function
 End Class
