@@ -60,31 +60,35 @@ Public Class LayerForVisTableBasicObject
 
     Public Property IsVisible As Boolean Implements TypeLibrary.ILayer.IsVisible
         Get
-            Dim pageLayerItem As Layer = PageLayer
-            If pageLayerItem Is Nothing Then Return False
-            Return pageLayerItem.CellsC(VisCellIndices.visLayerVisible).ResultIU <> 0
+            Return LayerFlag(VisCellIndices.visLayerVisible)
         End Get
         Set(value As Boolean)
-            Dim pageLayerItem As Layer = PageLayer
-            If pageLayerItem Is Nothing Then Return
-            pageLayerItem.CellsC(VisCellIndices.visLayerVisible).FormulaU = If(value, "1", "0")
-            If _afterVisibilityChanged IsNot Nothing Then _afterVisibilityChanged(Me)
+            If SetLayerFlag(VisCellIndices.visLayerVisible, value) AndAlso _afterVisibilityChanged IsNot Nothing Then _afterVisibilityChanged(Me)
         End Set
     End Property
 
     Public Property IsLocked As Boolean Implements TypeLibrary.ILayer.IsLocked
         Get
-            Dim pageLayerItem As Layer = PageLayer
-            If pageLayerItem Is Nothing Then Return False
-            Return pageLayerItem.CellsC(VisCellIndices.visLayerLock).ResultIU <> 0
+            Return LayerFlag(VisCellIndices.visLayerLock)
         End Get
         Set(value As Boolean)
-            Dim pageLayerItem As Layer = PageLayer
-            If pageLayerItem Is Nothing Then Return
-            pageLayerItem.CellsC(VisCellIndices.visLayerLock).FormulaU = If(value, "1", "0")
-            If _afterLockChanged IsNot Nothing Then _afterLockChanged(Me)
+            If SetLayerFlag(VisCellIndices.visLayerLock, value) AndAlso _afterLockChanged IsNot Nothing Then _afterLockChanged(Me)
         End Set
     End Property
+
+    ''' <summary>A flag cell of the page layer; False when the page has no such layer.</summary>
+    Private Function LayerFlag(cell As VisCellIndices) As Boolean
+        Dim pageLayerItem As Layer = PageLayer
+        Return pageLayerItem IsNot Nothing AndAlso pageLayerItem.CellsC(cell).ResultIU <> 0
+    End Function
+
+    ''' <summary>Writes a flag cell of the page layer; False (nothing written) when the page has no such layer.</summary>
+    Private Function SetLayerFlag(cell As VisCellIndices, value As Boolean) As Boolean
+        Dim pageLayerItem As Layer = PageLayer
+        If pageLayerItem Is Nothing Then Return False
+        pageLayerItem.CellsC(cell).FormulaU = If(value, "1", "0")
+        Return True
+    End Function
 
     Public Property IsLockStateDirty As Boolean Implements TypeLibrary.ILayer.IsLockStateDirty
     Public Property IsVisibleStateDirty As Boolean Implements TypeLibrary.ILayer.IsVisibleStateDirty
