@@ -1,5 +1,5 @@
 ''' <summary>
-''' Die Argumente der Kommandozeile: Schlüssel wie "-source" und der Wert, der ihnen folgt.
+''' The command-line arguments: keys such as "-source" and the value that follows them.
 ''' </summary>
 Public Class CommandLineArgs
 
@@ -9,14 +9,14 @@ Public Class CommandLineArgs
         _args = If(args, New String() {})
     End Sub
 
-    ''' <summary>True, wenn der Schlüssel (ohne Beachtung der Groß-/Kleinschreibung) unter den Argumenten steht.</summary>
+    ''' <summary>True when the key (ignoring case) is among the arguments.</summary>
     Public ReadOnly Property Contains(key As String) As Boolean
         Get
             Return IndexOf(key) >= 0
         End Get
     End Property
 
-    ''' <summary>Der Wert nach dem Schlüssel, oder Nothing, wenn der Schlüssel fehlt oder das letzte Argument ist.</summary>
+    ''' <summary>The value after the key, or Nothing when the key is missing or is the last argument.</summary>
     Default Public ReadOnly Property Item(key As String) As String
         Get
             Dim i = IndexOf(key)

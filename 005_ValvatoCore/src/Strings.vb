@@ -12,10 +12,10 @@ Public NotInheritable Class Strings
     End Function
 
     ''' <summary>
-    ''' Ersetzt Umlaute und ß im Text: ä → ae, ö → oe, ü → ue, Ä → Ae, Ö → Oe, Ü → Ue, ß → ss.
+    ''' Replaces umlauts and ß in the text: ä → ae, ö → oe, ü → ue, Ä → Ae, Ö → Oe, Ü → Ue, ß → ss.
     ''' </summary>
-    ''' <param name="text">Der Text; er wird an Ort und Stelle geändert.</param>
-    ''' <param name="upperCase">True schreibt die Ersetzung großer Umlaute ganz groß (Ä → AE).</param>
+    ''' <param name="text">The text; it is changed in place.</param>
+    ''' <param name="upperCase">True writes the replacement of capital umlauts all in capitals (Ä → AE).</param>
     Public Shared Sub ReplaceUmlaute(ByRef text As String, upperCase As Boolean)
         If text Is Nothing Then Return
         text = text.Replace("ä", "ae").Replace("ö", "oe").Replace("ü", "ue").Replace("ß", "ss")

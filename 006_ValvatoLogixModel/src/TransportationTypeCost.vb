@@ -3,12 +3,11 @@ Imports System.Runtime.Serialization
 <DataContract(Name:="TransportationTypeCost")>
 Public Class TransportationTypeCost
     Inherits ModelBase
-    Implements ITransportationTypeCost
 
     <OptionalField>
     Private _costPerMeter As Double = 0
     <DataMember>
-    Public Property CostPerMeter As Double Implements ITransportationTypeCost.CostPerMeter
+    Public Property CostPerMeter As Double
         Get
             Return _costPerMeter
         End Get
@@ -21,7 +20,7 @@ Public Class TransportationTypeCost
     <OptionalField>
     Private _fixedInvestmentCosts As Double = 0
     <DataMember>
-    Public Property FixedInvestmentCosts As Double Implements ITransportationTypeCost.FixedInvestmentCosts
+    Public Property FixedInvestmentCosts As Double
         Get
             Return _fixedInvestmentCosts
         End Get
@@ -37,7 +36,7 @@ Public Class TransportationTypeCost
     <OptionalField>
     Private _HasFixedInvestmentCosts As Boolean = True
     <DataMember>
-    Public Property HasFixedInvestmentCosts As Boolean Implements ITransportationTypeCost.HasFixedInvestmentCosts
+    Public Property HasFixedInvestmentCosts As Boolean
         Get
             Return _HasFixedInvestmentCosts
         End Get
@@ -50,7 +49,7 @@ Public Class TransportationTypeCost
     <OptionalField>
     Private _HasVariableInvestmentCosts As Boolean = True
     <DataMember>
-    Public Property HasVariableInvestmentCosts As Boolean Implements ITransportationTypeCost.HasVariableInvestmentCosts
+    Public Property HasVariableInvestmentCosts As Boolean
         Get
             Return _HasVariableInvestmentCosts
         End Get
@@ -64,7 +63,7 @@ Public Class TransportationTypeCost
     Private _variableInvestmentCosts As Double = 0
 
     <DataMember>
-    Public Property VariableInvestmentCosts As Double Implements ITransportationTypeCost.VariableInvestmentCosts
+    Public Property VariableInvestmentCosts As Double
         Get
             Return _variableInvestmentCosts
         End Get

@@ -163,7 +163,7 @@ namespace Valvato.Vistable.BasicObjectProperties
                 try {
                     if (~VisioShape.get_CellExists("User." + Vistable.TypeLibrary.UserCellNames.UserCellName(Vistable.TypeLibrary.UserCellNames.UserCells.is_flow_object), (short) 0) != 0) {
                         try {
-                            rValue = false;
+                            rValue = true;
                             return rValue;
                         }
                         catch (Exception ex) {

@@ -263,7 +263,7 @@ Public Class RepositoryProviderService
     ''' Keeps one entry per master guid, with each catalog listed once. Calling it again with
     ''' the same pair changes nothing.
     ''' </summary>
-    Private Sub LinkMasterToCatalog(masterGuid As Guid, catalog As ICatalog)
+    Private Sub LinkMasterToCatalog(masterGuid As Guid, catalog as Catalog)
         Dim masterCatalogs As List(Of ICatalog) = New List(Of ICatalog)()
         If _catalogs.ContainsKey(masterGuid) Then
             masterCatalogs = _catalogs(masterGuid)

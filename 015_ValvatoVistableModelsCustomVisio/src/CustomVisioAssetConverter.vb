@@ -1156,7 +1156,7 @@ Public Class CustomVisioAssetConverter
 
     End Function
 
-    Private Function InsertIntoLibrary(stencil As String, newMasters As List(Of TypeLibrary.Models.IMaster), modules As Boolean) As Boolean
+    Private Function InsertIntoLibrary(stencil As String, newMasters As List(Of TypeLibrary.Models.IMaster), modules As String) As Boolean
         Dim llib As TypeLibrary.Models.Library
         llib = GetUserLib()
 

@@ -83,7 +83,7 @@ Public Class ConverterTests
         Assert.True(CBool([step]("CreatePreviewAsset", {item, ""})))
         Assert.True(CBool([step]("CreateObjAsset", {shp.Data3, item})))
         item.Serialize(Path.Combine(repo, item.Guid.ToString, "master.xml"))
-        Assert.True(CBool([step]("InsertIntoLibrary", {machines, New List(Of IMaster) From {item}, False})))
+        Assert.True(CBool([step]("InsertIntoLibrary", {machines, New List(Of IMaster) From {item}, CStr(False)})))
         Assert.Equal({"00042k.jpg", "Press.obj", Path.GetFileName(blockFile), "master.xml"},
                      Directory.GetFiles(item.BasePath).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
         Assert.Contains("LINE", File.ReadAllText(blockFile))
@@ -111,7 +111,7 @@ Public Class ConverterTests
             Assert.Contains("PresentationCore", ex.ToString())
             modItem = CType([step]("BuildNewMasterFromLegacyModule", {mm}), IMaster)
         End If
-        Assert.True(CBool([step]("InsertIntoLibrary", {mods, New List(Of IMaster) From {modItem}, True})))
+        Assert.True(CBool([step]("InsertIntoLibrary", {mods, New List(Of IMaster) From {modItem}, CStr(True)})))
 
         Dim userLib As Library = Library.Deserialize(Path.Combine(repo, "user.models.library.xml"), Nothing)
         Assert.Equal({"machines", "mods (modules)"}, userLib.Catalogs.Select(Function(c) c.Name))

@@ -3,17 +3,17 @@ Imports System.Windows
 Namespace Global.Valvato.UI.Wpf.Bugreport
 
   ''' <summary>
-  ''' Was das Berichtsfenster zeigt und was der Benutzer darin wählt.
+  ''' What the report window shows and what the user chooses in it.
   ''' </summary>
   Public Class BugreportViewModel
 
-    ''' <summary>True, wenn die Anwendung nach dem Bericht beendet wird.</summary>
+    ''' <summary>True when the application ends after the report.</summary>
     Public Property AppWillQuit As Boolean
-    ''' <summary>True, wenn der Benutzer den Neustart wählen darf.</summary>
+    ''' <summary>True when the user may choose a restart.</summary>
     Public Property ProvideOptionRestart As Boolean
     Public Property Restart As Boolean
     Public Property BugDetails As String
-    ''' <summary>OK heißt: den Bericht senden.</summary>
+    ''' <summary>OK means: send the report.</summary>
     Public Property Result As MessageBoxResult = MessageBoxResult.None
     Public Property Comment As String = ""
     Public Property SendPersonalInfo As Boolean

@@ -4,8 +4,8 @@ Imports System.Windows.Controls
 Namespace Global.Valvato.UI.Wpf.Bugreport
 
   ''' <summary>
-  ''' Das Berichtsfenster: zeigt die Fehlerdetails, nimmt einen Kommentar und die Wahl des Benutzers auf und setzt
-  ''' <see cref="BugreportViewModel.Result"/> (OK = senden, Cancel = nicht senden).
+  ''' The report window: shows the error details, takes a comment and the user's choice, and sets
+  ''' <see cref="BugreportViewModel.Result"/> (OK = send, Cancel = don't send).
   ''' </summary>
   Public Class MainWindow
     Inherits Window

@@ -2,25 +2,25 @@ Imports System.IO
 Imports System.Reflection
 
 ''' <summary>
-''' Angaben über die laufende Anwendung, die die Fehlerbehandlung braucht.
+''' Facts about the running application that the exception handling needs.
 ''' </summary>
 Public NotInheritable Class ApplicationExtensions
 
     Private Sub New()
     End Sub
 
-    ''' <summary>Build-Datum der Assembly: die letzte Änderung ihrer Datei.</summary>
+    ''' <summary>The assembly's build date: the last change of its file.</summary>
     Public Shared Function GetBuildDate(assembly As Assembly) As Date
         Return System.IO.File.GetLastWriteTime(assembly.Location)
     End Function
 
-    ''' <summary>Firmenname aus dem AssemblyCompany-Attribut, "" ohne Attribut.</summary>
+    ''' <summary>Company name from the AssemblyCompany attribute, "" without the attribute.</summary>
     Public Shared Function GetCompanyName(assembly As Assembly) As String
         Dim company = assembly.GetCustomAttribute(Of AssemblyCompanyAttribute)()
         Return If(company Is Nothing, "", company.Company)
     End Function
 
-    ''' <summary>Lokaler Anwendungsdatenordner des Benutzers für diese Anwendung (LocalAppData\Firma); wird angelegt.</summary>
+    ''' <summary>The user's local application-data folder for this application (LocalAppData\Company); created if missing.</summary>
     Public Shared Function GetLocalUserAppDataPath() As String
         Dim entry = If(Assembly.GetEntryAssembly(), Assembly.GetExecutingAssembly())
         Return Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), GetCompanyName(entry))).FullName
@@ -29,7 +29,7 @@ Public NotInheritable Class ApplicationExtensions
 End Class
 
 ''' <summary>
-''' Schaltet für den ganzen Prozess ab, dass die Fehlerbehandlung die Anwendung oder den Updater neu startet.
+''' Turns off, for the whole process, that the exception handling restarts the application or the updater.
 ''' </summary>
 Public NotInheritable Class GlobalRestartBehaviour
 

@@ -8,7 +8,7 @@ Imports System.Web.Script.Serialization
 Namespace ExceptionHandling
 
   ''' <summary>
-  ''' Schreibt Fehlerprotokolle und sendet Fehlerberichte an <see cref="PublicSettingsProperty.BugReportUrl"/>.
+  ''' Writes error logs and sends bug reports to <see cref="PublicSettingsProperty.BugReportUrl"/>.
   ''' </summary>
   Public NotInheritable Class BugReporter
 
@@ -17,8 +17,8 @@ Namespace ExceptionHandling
     Private Sub New()
     End Sub
 
-    ''' <summary>Hängt den Text mit Zeitstempel an das Fehlerprotokoll unter LoggingPath an.</summary>
-    ''' <returns>Der Pfad des Fehlerprotokolls.</returns>
+    ''' <summary>Appends the text with a time stamp to the error log under LoggingPath.</summary>
+    ''' <returns>The error log's path.</returns>
     Public Shared Function WriteErrorLog(text As String) As String
       Dim logPath = Path.Combine(Directory.CreateDirectory(PublicSettingsProperty.Settings.LoggingPath).FullName, "error.log")
       System.IO.File.AppendAllText(logPath, Date.UtcNow.ToString("dd.MM.yyyy HH:mm:ss.fff", Globalization.CultureInfo.InvariantCulture) & " - " & text & vbCrLf, Encoding.UTF8)
@@ -26,9 +26,9 @@ Namespace ExceptionHandling
     End Function
 
     ''' <summary>
-    ''' Typ, Meldung und Stack jeder Ausnahme der Kette (die äußere zuerst, dann die inneren), danach info.
+    ''' Type, message and stack of each exception in the chain (the outer one first, then the inner ones), then info.
     ''' </summary>
-    ''' <returns>Der Text und die Wichtigkeit: die Zahl der inneren Ausnahmen, die zur äußeren geführt haben.</returns>
+    ''' <returns>The text and the importance: the number of inner exceptions that led to the outer one.</returns>
     Public Shared Function DetailsFromException(ex As Exception, info As String) As Tuple(Of String, Integer)
       If ex Is Nothing Then Throw New ArgumentNullException(NameOf(ex))
       Dim sb As New StringBuilder
@@ -45,7 +45,7 @@ Namespace ExceptionHandling
       Return Tuple.Create(sb.ToString, inner)
     End Function
 
-    ''' <summary>Kurzer Text für das Berichtsfenster: Meldung der Ausnahme und die Zusatzangaben.</summary>
+    ''' <summary>Short text for the report window: the exception's message and the additional details.</summary>
     Public Shared Function BugDetailsForUser(ex As Exception, infos As Dictionary(Of String, String)) As String
       Dim sb As New StringBuilder(ex.GetType.Name & ": " & ex.Message & vbCrLf)
       If infos IsNot Nothing Then
@@ -57,10 +57,10 @@ Namespace ExceptionHandling
     End Function
 
     ''' <summary>
-    ''' Sendet den Bericht als JSON per POST an die Berichtsadresse; derselbe Fehler wird je Prozess nur einmal gesendet.
-    ''' Ohne Zustimmung bleiben Benutzername und E-Mail-Adresse weg.
+    ''' Posts the report as JSON to the report address; the same error is sent only once per process.
+    ''' Without consent, user name and e-mail address are left out.
     ''' </summary>
-    ''' <returns>True, wenn der Server den Bericht annahm oder er schon gesendet war.</returns>
+    ''' <returns>True when the server accepted the report or it had been sent already.</returns>
     Public Shared Function ReportBugOnceJson(ex As Exception, infos As Dictionary(Of String, String), sendUserName As Boolean, sendEmail As Boolean, comment As String, importance As Integer) As Boolean
       Dim details = DetailsFromException(ex, Nothing).Item1
       SyncLock _reported
@@ -95,7 +95,7 @@ Namespace ExceptionHandling
     End Function
 
     ''' <summary>
-    ''' Öffnet über Windows' Simple MAPI (mapi32.dll) eine neue E-Mail mit Empfängern und Anhängen im Mailprogramm.
+    ''' Opens a new e-mail with recipients and attachments in the mail program through Windows' Simple MAPI (mapi32.dll).
     ''' </summary>
     Public Class MAPI
 
@@ -110,7 +110,7 @@ Namespace ExceptionHandling
         _attachments.Add(path)
       End Sub
 
-      ''' <summary>Zeigt die E-Mail im Mailprogramm an (MAPI_DIALOG); gibt den MAPI-Rückgabewert zurück.</summary>
+      ''' <summary>Shows the e-mail in the mail program (MAPI_DIALOG); returns MAPI's return value.</summary>
       Public Function SendMailPopup(subject As String, body As String) As Integer
         Dim allocated As New List(Of IntPtr)
         Dim message As New MapiMessage With {.Subject = subject, .NoteText = body,

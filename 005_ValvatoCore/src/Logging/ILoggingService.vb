@@ -1,6 +1,6 @@
 Namespace Logging
     ''' <summary>
-    ''' Schreibt Meldungen in das Debug-Log der Anwendung.
+    ''' Writes messages to the application's debug log.
     ''' </summary>
     Public Interface ILoggingService
         Sub WriteToLogFile(description As String, source As String)
