@@ -12,14 +12,14 @@ namespace Valvato.Vistable.BasicObjectProperties
 
 		public double PinX
 		{
-			get { return _shp.get_CellsSRC(1, 1, 0).ResultIU; }
-			set { _shp.get_CellsSRC(1, 1, 0).ResultIU = value; }
+			get { return Valvato.Core.Units.InternalToMm(_shp.get_CellsSRC(1, 1, 0).ResultIU); }
+			set { _shp.get_CellsSRC(1, 1, 0).ResultIU = Valvato.Core.Units.MmToInternal(value); }
 		}
 
 		public double PinY
 		{
-			get { return _shp.get_CellsSRC(1, 1, 1).ResultIU; }
-			set { _shp.get_CellsSRC(1, 1, 1).ResultIU = value; }
+			get { return Valvato.Core.Units.InternalToMm(_shp.get_CellsSRC(1, 1, 1).ResultIU); }
+			set { _shp.get_CellsSRC(1, 1, 1).ResultIU = Valvato.Core.Units.MmToInternal(value); }
 		}
 	}
 	public class VistableBasicObjectProperties

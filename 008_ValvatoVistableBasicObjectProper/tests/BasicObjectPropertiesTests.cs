@@ -71,11 +71,11 @@ namespace Valvato.Vistable.BasicObjectProperties.Tests
         {
             Visio.Shape shp = OpenShape();
             IvisTablePosition pos = new visTablePosition(shp);
-            pos.PinX = 3.5;
-            pos.PinY = 1.25;
+            pos.PinX = 254; // millimetres: 10 inches in the cell
+            pos.PinY = 31.75;
 
-            Assert.Equal(3.5, shp.get_Cells("PinX").ResultIU);
-            Assert.Equal(1.25, new visTablePosition(shp).PinY);
+            Assert.Equal(10, shp.get_Cells("PinX").ResultIU, 9);
+            Assert.Equal(31.75, new visTablePosition(shp).PinY, 9);
         }
     }
 }

@@ -35,8 +35,8 @@ Public Class BasicObjectTests
         Assert.Equal(1200, dimension.Width)
         Assert.Equal(800, dimension.Length)
         Assert.Equal(30.0, dimension.Angle, 3)
-        Assert.Equal(2.0, vto.Position.PinX)
-        Assert.Equal(3.0, vto.Position.PinY)
+        Assert.Equal(50.8, vto.Position.PinX, 6) ' mm
+        Assert.Equal(76.2, vto.Position.PinY, 6)
         Assert.True(vto.Caption.Visible)
         Assert.False(vto.Area.Visible)
         Assert.Equal(255, vto.Color.LongValue)
@@ -47,7 +47,7 @@ Public Class BasicObjectTests
         Assert.True(vto.Layer.IsVisible)
 
         dimension.Width = 2000
-        CType(vto, IPositionType).PosX = 5
+        CType(vto, IPositionType).PosX = 127
         Assert.Equal(2000 / 25.4, shp.Cells("Width").ResultIU, 6)
         Assert.Equal(5.0, shp.Cells("PinX").ResultIU)
     End Sub
