@@ -546,7 +546,7 @@ Namespace Experimental
         Public Property Angle As Double Implements IDxfObjectProxy.Angle, IEngineProxy.Angle
             Get
                 ' The angle is rounded to two decimals, for example 12.3456 gives 12.35.
-                Return Math.Round(_vto.Angle, 2) ' DimensionType.Angle
+                Return Math.Round(CType(_vto, Primitives.IDimensionType).Angle, 2) ' DimensionType.Angle
             End Get
             Set(value As Double)
             End Set
