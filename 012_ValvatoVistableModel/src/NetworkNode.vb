@@ -33,7 +33,7 @@ Partial Public Class NetworkNode
     <Browsable(False)>
     Public Overloads Property Layer() As ILayer Implements INode.Layer
         Get
-            Return _Layer
+            Return TryCast(_Layer, ILayer)
         End Get
         Set(ByVal value As ILayer)
             _Layer = value
