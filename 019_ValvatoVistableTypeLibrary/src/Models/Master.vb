@@ -230,7 +230,7 @@ Namespace Models
         ''' </summary>
         Public Property BasePath As String Implements IMaster.BasePath
         <DataMember()> Public Property ImportRotation As RotationValue Implements IMaster.ImportRotation
-        Public Property ModelsId As Integer Implements IMaster.ModelsId
+        <DataMember()> Public Property ModelsId As Integer Implements IMaster.ModelsId
         <DataMember()> Public Property Tags As New List(Of String) Implements IMaster.Tags
         <DataMember()> Public Property OffsetPosZ As Integer Implements IMaster.OffsetPosZ
 #End Region
