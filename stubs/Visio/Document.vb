@@ -94,7 +94,7 @@ Public Class Addons
     End Property
 End Class
 
-''' <summary>An add-on; only "Export to AutoCAD DWG" runs: it exports the active page to the file given.</summary>
+''' <summary>An add-on; only "Export to AutoCAD DWG" runs: it exports the active page (and its document's masters) to the file given.</summary>
 Public Class Addon
     Private ReadOnly _app As Application
     Friend Sub New(app As Application, name As String)

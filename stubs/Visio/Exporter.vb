@@ -1,19 +1,20 @@
 ' Stand-in for Microsoft.Office.Interop.Visio: exports. Drawing formats (.dwg, .dxf) get a plain ASCII DXF
-' of the shapes' outlines (a block per master, inserted at each shape's place, named as a DWG name: letters, digits,
-' $, - and _ only, others turned to _, at most 31 characters); raster formats a blank image.
+' of the shapes' outlines (a block per master of the page's document, or of the shape's own master, inserted at each
+' shape's place, named as a DWG name: letters, digits, $, - and _ only, others turned to _, at most 31 characters);
+' raster formats a blank image.
 Imports System.Drawing
 
 Friend Module Exporter
-    Friend Sub Export(fileName As String, shapes As IEnumerable(Of Shape), app As Application)
+    Friend Sub Export(fileName As String, shapes As IEnumerable(Of Shape), app As Application, Optional masters As IEnumerable(Of Master) = Nothing)
         Dim ext = IO.Path.GetExtension(fileName).ToLowerInvariant()
         Select Case ext
-            Case ".dwg", ".dxf" : IO.File.WriteAllText(fileName, Dxf(shapes.ToList()))
+            Case ".dwg", ".dxf" : IO.File.WriteAllText(fileName, Dxf(shapes.ToList(), If(masters, shapes.Where(Function(s) s.Master IsNot Nothing).Select(Function(s) s.Master))))
             Case ".png", ".jpg", ".jpeg", ".bmp", ".gif", ".tif", ".tiff" : Raster(fileName, ext, shapes.ToList(), app)
             Case Else : Throw New NotSupportedException("Export format " & ext)
         End Select
     End Sub
 
-    Private Function Dxf(shapes As List(Of Shape)) As String
+    Private Function Dxf(shapes As List(Of Shape), masters As IEnumerable(Of Master)) As String
         Dim sb As New System.Text.StringBuilder()
         Dim pair = Sub(code As Integer, value As Object) sb.Append(code).Append(vbLf).Append(Convert.ToString(value, CultureInfo.InvariantCulture)).Append(vbLf)
         Dim outline = Sub(s As Shape, toPage As Boolean)
@@ -29,11 +30,10 @@ Friend Module Exporter
                               pair(11, pts((i + 1) Mod 4)(0)) : pair(21, pts((i + 1) Mod 4)(1)) : pair(31, 0)
                           Next
                       End Sub
-        Dim masters = shapes.Where(Function(s) s.Master IsNot Nothing).GroupBy(Function(s) s.Master.Name).ToList()
         pair(0, "SECTION") : pair(2, "BLOCKS")
-        For Each g In masters
+        For Each g In masters.GroupBy(Function(m) m.Name)
             pair(0, "BLOCK") : pair(2, BlockName(g.Key)) : pair(70, 0) : pair(10, 0) : pair(20, 0) : pair(30, 0)
-            outline(g.First(), False)
+            g.First().Shapes.List.ForEach(Sub(s) outline(s, False))
             pair(0, "ENDBLK")
         Next
         pair(0, "ENDSEC") : pair(0, "SECTION") : pair(2, "ENTITIES")

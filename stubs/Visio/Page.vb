@@ -111,9 +111,9 @@ Public Class Page
         PageSheet.Cells("PageWidth").ResultIU = r - l : PageSheet.Cells("PageHeight").ResultIU = t - b
     End Sub
 
-    ''' <summary>Writes a DXF text of the shapes' outlines (.dwg/.dxf) or a blank image (raster formats).</summary>
+    ''' <summary>Writes a DXF text of the shapes' outlines and the document's masters (.dwg/.dxf) or a blank image (raster formats).</summary>
     Public Sub Export(fileName As String)
-        Exporter.Export(fileName, Shapes.List, Application)
+        Exporter.Export(fileName, Shapes.List, Application, Document.Masters.List)
     End Sub
 End Class
 
