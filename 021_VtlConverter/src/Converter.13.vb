@@ -1,7 +1,7 @@
 Partial Public Class Converter
 
     ''' <summary>
-    ''' Inserts one block reference per physical object: its block is found through GetBlockName,
+    ''' Inserts one block reference per physical object: its block is the one of its path group,
     ''' scaled to the object's width and length and rotated by its angle at its position, as
     ''' RestoreDxfObjects does. Objects whose block is not in the model get no reference.
     ''' </summary>
@@ -19,7 +19,11 @@ Partial Public Class Converter
         Next
 
         For Each lo In layoutObjects
-            Dim blockName As String = GetBlockName(lo, filePathsToExtract, filePathsExisting, filePathsData3)
+            ' An object of a path group takes the group's block, named after its first Guid (WriteBlocksForExistingFiles,
+            ' the Visio masters of ExportShapesToNamedBlocks); the others (legacy primitives) go through GetBlockName.
+            Dim paths = If(filePathsExisting.ContainsKey(lo.Key), filePathsExisting, filePathsToExtract)
+            Dim blockName As String = If(paths.ContainsKey(lo.Key), NormalizeBlockName(paths.First(Function(p) p.Value = paths(lo.Key)).Key.ToString),
+                                         GetBlockName(lo, filePathsToExtract, filePathsExisting, filePathsData3))
             If Not vpl.Blocks.Contains(blockName) Then
                 Log("no block for layout object: " & lo.Key.ToString & " " & blockName)
                 Continue For

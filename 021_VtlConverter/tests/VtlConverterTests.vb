@@ -188,6 +188,39 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub StepsBehindTheLicence_GiveEachMachineTheBlockItsGroupWasWrittenUnder()
+        Dim c As New Converter, m As New devDept.Eyeshot.Model, bbs As New BlockBuilderService
+        ' two machines sharing a repository file: one block, named after the group's first Guid
+        Dim asset As New devDept.Eyeshot.Model
+        asset.Entities.Add(New LinearPath(New Point3D(0, 0, 0), New Point3D(2000, 0, 0), New Point3D(2000, 1000, 0)))
+        Dim dxf = Path.Combine(_dir, "press.dxf")
+        Call New devDept.Eyeshot.Translators.WriteAutodesk(New devDept.Eyeshot.Translators.WriteAutodeskParams(asset), dxf).DoWork()
+        Dim g1 = Guid.NewGuid, g2 = Guid.NewGuid
+        Dim existing As New Dictionary(Of Guid, String) From {{g1, dxf}, {g2, dxf}}
+        Invoke(c, "WriteBlocksForExistingFiles", existing, m, bbs)
+        ' the machine on the page: exported through Visio as a master named after it
+        c.InitVisio()
+        Dim file = Path.Combine(_dir, "m.vsd")
+        IO.File.WriteAllText(file, VsdXml())
+        Dim page = c.vApp.Documents.Open(file).Pages(1)
+        Dim machines As New Dictionary(Of Guid, PhysicalLayoutObject)
+        For Each g In {gMachine, g1, g2}
+            machines.Add(g, CType(Obj(New PhysicalLayoutObject(g, "Unbekannt"), "Objekte"), PhysicalLayoutObject))
+            machines(g).Width = 2000 : machines(g).Length = 1000
+        Next
+        c.ShapeFromLo(machines(gMachine), page)
+        Dim dwgFiles = Invoke(c, "ExportShapesToNamedBlocks", New List(Of Guid) From {gMachine}, page)
+        Invoke(c, "MergeBlocks", bbs, m, dwgFiles, New List(Of String), _dir)
+
+        Invoke(c, "CreateBlockRefsForPhysicalObjects", machines, New Dictionary(Of Guid, String) From {{gMachine, Guid.NewGuid.ToString}}, existing,
+               New Dictionary(Of String, List(Of Guid)), m, bbs)
+        Dim blocks = m.Entities.OfType(Of BlockReference).ToDictionary(Function(b) b.Attributes("VTT_GUID").Value, Function(b) b.BlockName)
+        Assert.Equal(3, blocks.Count)
+        Assert.Equal(g1.ToString.Substring(0, 30), blocks(g2.ToString))
+        Assert.Equal(gMachine.ToString.Substring(0, 30), blocks(gMachine.ToString))
+    End Sub
+
+    <Fact>
     Public Sub SaveDwg_FailsTheSyncCheckForAnObjectWithoutEntity()
         Dim c As New Converter, m As New devDept.Eyeshot.Model
         GetType(Converter).GetField("_IsBatchMode", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(c, True)
