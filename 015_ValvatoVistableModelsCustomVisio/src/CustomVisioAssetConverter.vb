@@ -510,7 +510,8 @@ Public Class CustomVisioAssetConverter
 
                         'for each block in this dir we need to create a geo asset
 
-                        Dim blockFile As String = System.IO.Path.Combine(TmpDir, "_" + item.Guid.ToString.Substring(0, 30).Replace("{", "") & ".dxf")
+                        ' The block was exported under the master's upper-case UniqueID.
+                        Dim blockFile As String = System.IO.Path.Combine(TmpDir, "_" + item.Guid.ToString.ToUpper.Substring(0, 30).Replace("{", "") & ".dxf")
                         If System.IO.File.Exists(blockFile) Then
                             Log("2d file found " & blockFile)
                         Else

@@ -75,9 +75,8 @@ Public Class ConverterTests
         Dim item As Master = CType([step]("BuildNewMasterFromLegacyMaster", {m, shp}), Master)
         Assert.True(CBool([step]("ExportPageToDwgAndExtractBlocks", {page, Path.Combine(tmp, "machines.dwg")})))
         page.Layers("valvato_vistable_safety").Delete(1)
-        ' The block file ProcessStencils looks for, matched ignoring case as on Windows (the block is named from the upper-case UniqueID).
-        Dim blockName As String = "_" + item.Guid.ToString.Substring(0, 30).Replace("{", "") & ".dxf"
-        Dim blockFile As String = Directory.GetFiles(tmp).Single(Function(f) String.Equals(Path.GetFileName(f), blockName, StringComparison.OrdinalIgnoreCase))
+        ' The block file ProcessStencils looks for.
+        Dim blockFile As String = Path.Combine(tmp, "_" + item.Guid.ToString.ToUpper.Substring(0, 30).Replace("{", "") & ".dxf")
         item.BasePath = Directory.CreateDirectory(Path.Combine(repo, item.Guid.ToString)).FullName
         Assert.True(CBool([step]("CreateGeoAsset", {item, blockFile})))
         Assert.True(CBool([step]("CreatePreviewAsset", {item, ""})))
