@@ -1093,7 +1093,7 @@ Public Class CAt3dData
             ' Everything up to the last "." is kept and "-maps\" appended. For example,
             ' "C:\out\scene.wrl" becomes "C:\out\scene-maps\".
             Dim newRelativeDir As String = outName.Substring(0, InStrRev(outName, ".") - 1) & "-maps\"
-            Dim newRelativeByte() As Byte = textEncoding.GetBytes(newRelativeDir)
+            Dim newRelativeByte() As Byte = textEncoding.GetBytes(newRelativeDir & vbNullChar)
             ' newDirExists becomes True only when this call created the folder. The cleanup below
             ' therefore never removes a folder that existed before. A failed creation is swallowed
             ' and leaves newDirExists False.
@@ -1105,8 +1105,8 @@ Public Class CAt3dData
                 End Try
             End If
 
-            ' The directory goes to the native side as ANSI bytes, passed through the first
-            ' element of the byte array.
+            ' The directory goes to the native side as zero-terminated ANSI bytes, passed through
+            ' the first element of the byte array.
             At3dPrototypes.At3d_Relocate_Textures(newRelativeByte(0), 0, 0)
 
             ' If nothing was placed in the new folder, it is removed so that an export without
