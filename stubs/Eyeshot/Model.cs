@@ -129,9 +129,8 @@ namespace devDept.Eyeshot
 
     public class RegenParams
     {
-        public double Tolerance { get; }
         public Model Model { get; }
-        public RegenParams(double tolerance, Model model = null) { Tolerance = tolerance; Model = model; }
+        public RegenParams(double tolerance, Model model = null) { Model = model; }
     }
 
     public class TraversalParams

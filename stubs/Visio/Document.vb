@@ -18,7 +18,6 @@ Public Class Application
     Public Property AutoRecoverInterval As Integer
     Public Property UndoEnabled As Boolean = True
     Public Property ShowChanges As Boolean = True
-    Public Property ScreenUpdating As Short = -1
     Public Property Visible As Boolean
 
     Public ReadOnly Property Version As String
@@ -27,9 +26,10 @@ Public Class Application
         End Get
     End Property
 
+    ''' <summary>The major version that Version states (16 for "16.0").</summary>
     Public ReadOnly Property TypelibMinorVersion As Short
         Get
-            Return 6
+            Return CShort(Version.Split("."c)(0))
         End Get
     End Property
 

@@ -6,7 +6,6 @@ Public Enum VisSectionIndices As Short
     visSectionControls = 9
     visSectionFirstComponent = 10
     visSectionUser = 242
-    visSectionProp = 243
 End Enum
 
 Public Enum VisRowIndices As Short
@@ -31,7 +30,6 @@ Public Enum VisShapeTypes As Short
 End Enum
 
 Public Enum VisUniqueIDArgs As Short
-    visGetGUID = 0
     visGetOrMakeGUID = 1
     visDeleteGUID = 2
 End Enum
@@ -76,7 +74,6 @@ Public Enum VisMeasurementSystem
 End Enum
 
 Public Enum VisUnitCodes
-    visInches = 65
     visMillimeters = 70
     visNoCast = 252
 End Enum

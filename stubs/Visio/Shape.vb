@@ -303,8 +303,27 @@ Public Class Shape
         owner.List(i) = owner.List(i + 1) : owner.List(i + 1) = Me
     End Sub
 
-    ''' <summary>No alignment box is kept here, so there is nothing to recalculate.</summary>
+    ''' <summary>Refits a group's box (Width, Height, pin) to its sub-shapes' corners, which keep their place; other shapes keep theirs.</summary>
     Public Sub UpdateAlignmentBox()
+        If Shapes.List.Count = 0 Then Return
+        Dim l = Double.MaxValue, b = Double.MaxValue, r = Double.MinValue, t = Double.MinValue
+        For Each s In Shapes.List
+            Dim w = s.Cells("Width").ResultIU, h = s.Cells("Height").ResultIU
+            For Each c In {New Double() {0, 0}, New Double() {w, 0}, New Double() {w, h}, New Double() {0, h}}
+                Dim x, y As Double
+                s.XYToParent(c(0), c(1), x, y)
+                l = Math.Min(l, x) : r = Math.Max(r, x) : b = Math.Min(b, y) : t = Math.Max(t, y)
+            Next
+        Next
+        Dim ox, oy As Double
+        XYToParent(l, b, ox, oy)
+        Cells("Width").ResultIU = r - l : Cells("Height").ResultIU = t - b
+        For Each s In Shapes.List
+            s.Cells("PinX").ResultIU -= l : s.Cells("PinY").ResultIU -= b
+        Next
+        Dim a = Cells("Angle").ResultIU, px = Cells("LocPinX").ResultIU, py = Cells("LocPinY").ResultIU
+        Cells("PinX").ResultIU = ox + px * Math.Cos(a) - py * Math.Sin(a)
+        Cells("PinY").ResultIU = oy + px * Math.Sin(a) + py * Math.Cos(a)
     End Sub
 
     ''' <summary>The area enclosed by the first geometry path (its box outline when it has none), in internal units.</summary>

@@ -2,8 +2,8 @@
    through At3dPrototypes (Declare ... Lib "at3d"; built by 013's project as libat3d.so). It keeps one
    scene of layers (name, vertices, polygons, material values), reads the VRML 2 IndexedFaceSet subset
    (one layer per Shape, DEF name, diffuseColor, transparency, point, coordIndex) and Wavefront OBJ
-   (v, f, o/g, usemtl, mtllib with newmtl/Kd/d), writes OBJ (+ .mtl) and VRML 2 (nothing for an empty scene), answers layer, polygon
-   and bounds queries, applies scale, rotations, merge and centring to the vertices and reduces
+   (v, f, o/g, usemtl, mtllib with newmtl/Kd/d), writes OBJ (+ .mtl) and VRML 2 (nothing for an empty scene), answers layer, polygon,
+   2D edge (faces through two points) and bounds queries, applies scale, rotations, merge and centring to the vertices and reduces
    polygons by dropping faces down to the asked number. Views, windows, flags and snapshots are
    no-ops or blank images. Numbers of types and material ids are those of At3dPrototypes. */
 #include <ctype.h>
@@ -243,7 +243,20 @@ int At3d_Get_Layer_MinMax(const char *name, int *counts, double *d) {
     for (int k = 0; k < 3; k++) d[2 * k] = b[k], d[2 * k + 1] = b[k + 3];
     return 1;
 }
-int At3d_2DEdgeCount(const char *name) { return 0; }
+/* 2D edges: the layer's faces through two distinct points only ("0 1" or "0 0 1 1") */
+int At3d_2DEdgeCount(const char *name) {
+    int i = find(name), n = 0;
+    for (int f = 0, k = 0; i >= 0 && f < L[i].nf; k += L[i].fc[f++]) {
+        int d = 0;
+        for (int a = k; a < k + L[i].fc[f]; a++) {
+            int b = k;
+            while (b < a && L[i].ix[b] != L[i].ix[a]) b++;
+            d += b == a;
+        }
+        n += d == 2;
+    }
+    return n;
+}
 int At3d_ExtrudePseudo2D_SetLayer(const char *name) { return (sel = find(name)) >= 0; }
 int At3d_ExtrudePseudo2D_Get_Mesh_Size(double *d) { return sel >= 0 && sel < nl ? box(sel, d), 1 : 0; }
 int At3d_GetObjectMinMax(double *d) {
