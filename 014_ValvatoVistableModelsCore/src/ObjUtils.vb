@@ -82,7 +82,7 @@ Public NotInheritable Class ObjUtils
 
         ' The trailing space requires an argument after the keyword.
         Dim mtlToSearch As New List(Of String)({"map_Ka ", "map_Kd ", "map_Ks ", "map_Ns ", "map_d ", "disp ", "decal ", "bump ", "refl "})
-        Dim search = New Dictionary(Of String, String)
+        Dim search = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
         Dim foundFiles As List(Of String)
 
@@ -99,9 +99,9 @@ Public NotInheritable Class ObjUtils
                             Dim textureFileName As String = ""
                             Try
                                 ' The last token is the file name, which skips options written
-                                ' before it. Lowercasing makes the duplicate check below
-                                ' case-insensitive.
-                                textureFileName = Path.GetFullPath(Path.Combine(mtlDir, tokens.Last)).ToLower
+                                ' before it. The path keeps its case; the duplicate check below
+                                ' ignores case.
+                                textureFileName = Path.GetFullPath(Path.Combine(mtlDir, tokens.Last))
                             Catch ex As Exception
 
                             End Try

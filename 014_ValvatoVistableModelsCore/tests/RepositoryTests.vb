@@ -118,7 +118,7 @@ End Class
 Public Class FileTests
     <Fact>
     Public Sub CopiesObjWithMtlAndTextures()
-        Dim src = TestEnv.NewDir("obj")
+        Dim src = TestEnv.NewDir("Obj")
         Directory.CreateDirectory(Path.Combine(src, "tex"))
         File.WriteAllText(Path.Combine(src, "m.obj"), "mtllib m.mtl" & vbLf & "v 0 0 0")
         File.WriteAllText(Path.Combine(src, "m.mtl"), "newmtl a" & vbLf & "map_Kd tex/a.png" & vbLf & "bump -bm 1 tex/b.png")
