@@ -8,17 +8,19 @@ Imports Valvato.Vistable.TypeLibrary.Primitives
 Imports Valvato.Vistable.TypeLibrary.Storage
 
 ''' <summary>
-''' RepositoryProviderService calls PublicSettingsProperty.Reset, which drops set paths, so the
-''' default application-data folder itself is pointed at a temp folder (XDG_CONFIG_HOME, Mono).
+''' RepositoryProviderService re-reads the settings file (PublicSettingsProperty.Reset), so the
+''' file names the test's folders: the local repository, one more repository, the OBJ and log folders.
 ''' </summary>
 Friend Module TestEnv
     Friend ReadOnly Root As String = Init()
 
     Private Function Init() As String
         Dim r = Path.Combine(Path.GetTempPath(), "mc014_" & Guid.NewGuid().ToString("N"))
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", r)
+        Directory.CreateDirectory(Path.GetDirectoryName(PublicSettingsProperty.SettingsFile))
+        File.WriteAllText(PublicSettingsProperty.SettingsFile, $"<PublicSettingsProperty><VttAppDataPath>{r}</VttAppDataPath><LoggingPath>{r}/log</LoggingPath>" &
+                          $"<LocalModelRepoPath>{r}/models</LocalModelRepoPath><ModelRepoPaths><string>{r}/shared</string></ModelRepoPaths><WavefrontPath>{r}/obj</WavefrontPath></PublicSettingsProperty>")
         PublicSettingsProperty.Reset()
-        Directory.CreateDirectory(PublicSettingsProperty.Settings.VttAppDataPath)
+        Directory.CreateDirectory(Path.Combine(r, "shared"))
         Return r
     End Function
 
@@ -33,9 +35,7 @@ Public Class RepositoryTests
 
     ''' <summary>A local repository: valvato library with one catalog of two masters, no user library.</summary>
     Public Sub New()
-        TestEnv.NewDir("init")
-        PublicSettingsProperty.Reset()
-        local = PublicSettingsProperty.Settings.LocalModelRepoPath
+        local = Path.Combine(TestEnv.Root, "models")
         If Directory.Exists(local) Then Directory.Delete(local, True)
         Directory.CreateDirectory(local)
         DataStorage(Of MasterCollection).Save(New MasterCollection(), Path.Combine(local, "masters.xml"))
@@ -60,6 +60,7 @@ Public Class RepositoryTests
     Public Sub LoadsRepositoryWithMastersCatalogsAndAssets()
         Dim rps As New RepositoryProviderService()
         Try
+            Assert.Equal({local, Path.Combine(TestEnv.Root, "shared")}, rps.Repositories.Select(Function(r) r.BasePath))
             Assert.True(File.Exists(Path.Combine(local, "user.models.library.xml")))
             Assert.Equal(2, rps.Repositories.First().Libraries.Count)
 

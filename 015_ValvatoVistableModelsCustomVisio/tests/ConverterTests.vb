@@ -12,15 +12,22 @@ Public Class ConverterTests
         Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
     End Function
 
+    ''' <summary>The settings file names folders under home (the converter's start reads it too); the settings are read anew.</summary>
+    Private Shared Sub PointSettings(home As String)
+        Directory.CreateDirectory(Path.GetDirectoryName(PublicSettingsProperty.SettingsFile))
+        File.WriteAllText(PublicSettingsProperty.SettingsFile, $"<PublicSettingsProperty><VttAppDataPath>{home}</VttAppDataPath><LoggingPath>{home}/log</LoggingPath>" &
+                          $"<LocalModelRepoPath>{home}/models</LocalModelRepoPath><WavefrontPath>{home}/obj</WavefrontPath><VssPath>{home}/vss</VssPath></PublicSettingsProperty>")
+        PublicSettingsProperty.Reset()
+    End Sub
+
     <Fact>
     Public Sub StartStopsAtTheLicenceCallOrAMissingSourceFolder()
-        ' Settings' default folders lie under the application-data folder (XDG_CONFIG_HOME under Mono).
         Dim home As String = NewDir()
-        Dim logDir As String = Path.Combine(home, "Valvato", "visTABLEtouch", "log")
+        PointSettings(home)
+        Dim logDir As String = Path.Combine(home, "log")
         Dim start = Function(source As String) As Integer
                         Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(Converter).Assembly.Location), "Valvato.Vistable.Models.CustomVisioAssetConverter.exe")
                         Dim psi As New ProcessStartInfo("mono", String.Format("""{0}"" -source ""{1}"" -output ""{2}""", exe, source, NewDir())) With {.UseShellExecute = False}
-                        psi.EnvironmentVariables("XDG_CONFIG_HOME") = home
                         Using p As Process = Process.Start(psi)
                             p.WaitForExit()
                             Return p.ExitCode
@@ -35,8 +42,7 @@ Public Class ConverterTests
 
     <Fact>
     Public Sub StencilsBecomeRepositoryMastersAndCatalogsBehindTheLicenceCall()
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", NewDir())
-        PublicSettingsProperty.Reset()
+        PointSettings(NewDir())
         Dim settings = PublicSettingsProperty.Settings
         Directory.CreateDirectory(settings.WavefrontPath)
         File.WriteAllText(Path.Combine(settings.WavefrontPath, "Press.obj"), "v 0 0 0" & vbLf & "v 1 0 0" & vbLf & "v 0 1 0" & vbLf & "f 1 2 3" & vbLf)

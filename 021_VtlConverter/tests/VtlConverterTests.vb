@@ -10,8 +10,10 @@ Public Class VtlConverterTests
     Public Sub New()
         gArea = Guid.NewGuid : gMachine = Guid.NewGuid : gText = Guid.NewGuid : gDim = Guid.NewGuid
         gNode1 = Guid.NewGuid : gNode2 = Guid.NewGuid : gEdge = Guid.NewGuid
-        ' The repository provider resets the settings, so their defaults are pointed here (Mono's application data).
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _dir)
+        ' The repository provider re-reads the settings file, so the file points the settings here.
+        Dim settingsFile = Valvato.Core.PublicSettingsProperty.SettingsFile
+        Directory.CreateDirectory(Path.GetDirectoryName(settingsFile))
+        File.WriteAllText(settingsFile, $"<PublicSettingsProperty><VttAppDataPath>{_dir}</VttAppDataPath><LoggingPath>{_dir}/log</LoggingPath><LocalModelRepoPath>{_dir}/models</LocalModelRepoPath></PublicSettingsProperty>")
         Valvato.Core.PublicSettingsProperty.Reset()
         Directory.CreateDirectory(Valvato.Core.PublicSettingsProperty.Settings.LoggingPath)
     End Sub
