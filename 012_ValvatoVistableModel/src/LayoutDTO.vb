@@ -8,8 +8,9 @@ Imports Valvato.Vistable.TypeLibrary.Primitives
 
 ''' <summary>
 ''' The stored form of a layout (LayoutData.v1.xml): its layout objects, layers and area types.
+''' Its contract is 017's BasicLayout's (name Layout, same namespace, Objects), so each reads what the other writes.
 ''' </summary>
-<DataContract(IsReference:=True)>
+<DataContract(IsReference:=True, Name:="Layout")>
 <KnownType(GetType(LayoutObjectCollection)), KnownType(GetType(LayerImplementation)), KnownType(GetType(FileAsset)), KnownType(GetType(Structures.Attribute))>
 <KnownType(GetType(PhysicalLayoutObject)), KnownType(GetType(Polygon)), KnownType(GetType(Sign)), KnownType(GetType(TextField)), KnownType(GetType(Image)), KnownType(GetType(DxfObject))>
 <KnownType(GetType(LayoutCamera)), KnownType(GetType(Measurement)), KnownType(GetType(NetworkNode)), KnownType(GetType(NetworkEdge))>

@@ -198,12 +198,15 @@ Public MustInherit Class LayoutObjectBase
     ''' A copy of the stored values under the given Guid, without proxy.
     ''' </summary>
     Public Function CopyToNew(newGuid As Guid) As ILayoutObject Implements ILayoutObject.CopyToNew
-        Dim serializer As New DataContractSerializer(Me.GetType())
+        Dim layer = TryCast(_layer, ILayer)
+        Dim serializer As New DataContractSerializer(Me.GetType(), If(layer Is Nothing, Type.EmptyTypes, {layer.GetType()}))
         Using ms As New MemoryStream()
             serializer.WriteObject(ms, Me)
             ms.Position = 0
             Dim copy = CType(serializer.ReadObject(ms), LayoutObjectBase)
             copy._guid = newGuid
+            ' A layer of another kind (017's over a page layer) is carried as the LayerImplementation it stands for.
+            If TypeOf copy._layer Is ILayer AndAlso TypeOf copy._layer IsNot LayerImplementation Then copy._layer = New LayerImplementation(layer.Name) With {.Color = layer.Color, .IsVisible = layer.IsVisible, .IsLocked = layer.IsLocked}
             Return copy
         End Using
     End Function
