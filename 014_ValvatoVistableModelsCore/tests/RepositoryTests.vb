@@ -160,7 +160,7 @@ Public Class FileTests
 
     <Fact>
     Public Sub NamesAssetsAndKeepsTheCache()
-        Assert.NotNull(TestEnv.Root)
+        Dim cacheFile = Path.Combine(TestEnv.Root, "atvccache.xml") ' the cache lies in the settings' application-data folder
         Assert.Equal("visioAsset.binl", DataObjectSerializer.VisioAssetFileName(14))
         Assert.Equal("visioAsset.bin", DataObjectSerializer.VisioAssetFileName(16))
         Assert.Equal("", DataObjectSerializer.VisioAssetFileName(12))
@@ -171,6 +171,7 @@ Public Class FileTests
         Assert.False(DataObjectSerializer.CacheEntryIsValid(m))
         DataObjectSerializer.EnforceCacheEntry(m)
         Assert.True(DataObjectSerializer.CacheEntryIsValid(m))
+        Assert.Contains(DataObjectSerializer.MasterHash(m), File.ReadAllText(cacheFile))
         m.Width = 1600
         Assert.False(DataObjectSerializer.CacheEntryIsValid(m))
     End Sub

@@ -56,4 +56,25 @@ Public Class LayoutTests
         Assert.Equal(layout.Objects.Select(Function(o) o.Guid), fromLegacy.Objects.Select(Function(o) o.Guid))
     End Sub
 
+    <Fact>
+    Public Sub OldLayoutWithAttributesLoads()
+        Dim dir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
+        Dim layout As New BasicLayout(dir)
+        layout.Load()
+        Dim machine As New Model.PhysicalLayoutObject(Guid.NewGuid(), "Unbekannt") With {.Attributes = New Dictionary(Of String, TypeLibrary.Primitives.ILayoutObjectAttribute)}
+        machine.Attributes.Add("Farbe", New TypeLibrary.Structures.Attribute With {.Name = "Farbe", .Value = "rot"})
+        layout.Objects.Add(machine)
+        layout.Save()
+
+        ' The old namespaces, longest first; the size is left out, as in the test above.
+        Dim legacy As String = Text.RegularExpressions.Regex.Replace(IO.File.ReadAllText(IO.Path.Combine(dir, BasicLayout.XmlZipEntryName)), "<OriginalSafetySize.*?</OriginalSafetySize>", "", Text.RegularExpressions.RegexOptions.Singleline).
+            Replace("http://schemas.valvato.de/vistable/typeLibrary/structures", "http://schemas.datacontract.org/2004/07/Valvato.Vistable.visTABLEtouch.Infrastructure.Structures").
+            Replace("http://schemas.valvato.de/vistable/typeLibrary/primitives", "http://schemas.datacontract.org/2004/07/Valvato.Vistable.visTABLEtouch.Infrastructure.Primitives").
+            Replace("http://schemas.valvato.de/vistable/typeLibrary", "http://schemas.datacontract.org/2004/07/Valvato.Vistable.visTABLEtouch.Infrastructure").
+            Replace("http://schemas.valvato.de/vistable/v1/model", "http://schemas.datacontract.org/2004/07/visTABLEtouch.NET")
+        Dim fromLegacy As New BasicLayout()
+        fromLegacy.DeserializeFromContent(legacy)
+        Assert.Equal("rot", fromLegacy.Objects.OfType(Of Model.PhysicalLayoutObject).Single().Attributes("Farbe").Value)
+    End Sub
+
 End Class

@@ -2,5 +2,4 @@
 ''' (LegacyXmlReader) map the old namespaces to these.
 <Assembly: Runtime.Serialization.ContractNamespace("http://schemas.valvato.de/vistable/typeLibrary", ClrNamespace:="Valvato.Vistable.TypeLibrary")>
 <Assembly: Runtime.Serialization.ContractNamespace("http://schemas.valvato.de/vistable/typeLibrary/primitives", ClrNamespace:="Valvato.Vistable.TypeLibrary.Primitives")>
-''' Structures sits where 017's BasicLayout reader maps the old Infrastructure.Structures namespace.
-<Assembly: Runtime.Serialization.ContractNamespace("http://schemas.valvato.de/vistable/typeLibrary.Structures", ClrNamespace:="Valvato.Vistable.TypeLibrary.Structures")>
+<Assembly: Runtime.Serialization.ContractNamespace("http://schemas.valvato.de/vistable/typeLibrary/structures", ClrNamespace:="Valvato.Vistable.TypeLibrary.Structures")>

@@ -295,10 +295,11 @@ Namespace LayoutObjectTypes
                 Get
                     ' The order of the replacements matters. The Infrastructure namespace is first
                     ' rewritten to the TypeLibrary one so the later steps map it onward. The
-                    ' longer ".Primitives" and ".LayoutObjectTypes" namespaces must be replaced
+                    ' longer ".Structures", ".Primitives" and ".LayoutObjectTypes" namespaces must be replaced
                     ' before their shorter prefixes. Otherwise the shorter rule would fire first
                     ' and leave a trailing suffix.
                     Return inner.NamespaceURI.Replace("Valvato.Vistable.visTABLEtouch.Infrastructure", "Valvato.Vistable.TypeLibrary").
+                    Replace("http://schemas.datacontract.org/2004/07/Valvato.Vistable.TypeLibrary.Structures", "http://schemas.valvato.de/vistable/typeLibrary/structures").
                     Replace("http://schemas.datacontract.org/2004/07/Valvato.Vistable.TypeLibrary.Primitives", "http://schemas.valvato.de/vistable/typeLibrary/primitives").
                     Replace("http://schemas.datacontract.org/2004/07/Valvato.Vistable.TypeLibrary", "http://schemas.valvato.de/vistable/typeLibrary").
                     Replace("http://schemas.datacontract.org/2004/07/visTABLEtouch.NET.LayoutObjectTypes", "http://schemas.valvato.de/vistable/v1/model").
@@ -361,6 +362,7 @@ Namespace LayoutObjectTypes
                 ' such as xsi:type values are resolved through this lookup, and they have to land
                 ' in the same namespaces as element names.
                 Return inner.LookupNamespace(prefix).Replace("Valvato.Vistable.visTABLEtouch.Infrastructure", "Valvato.Vistable.TypeLibrary").
+                    Replace("http://schemas.datacontract.org/2004/07/Valvato.Vistable.TypeLibrary.Structures", "http://schemas.valvato.de/vistable/typeLibrary/structures").
                     Replace("http://schemas.datacontract.org/2004/07/Valvato.Vistable.TypeLibrary.Primitives", "http://schemas.valvato.de/vistable/typeLibrary/primitives").
                     Replace("http://schemas.datacontract.org/2004/07/Valvato.Vistable.TypeLibrary", "http://schemas.valvato.de/vistable/typeLibrary").
                     Replace("http://schemas.datacontract.org/2004/07/visTABLEtouch.NET.LayoutObjectTypes", "http://schemas.valvato.de/vistable/v1/model").
