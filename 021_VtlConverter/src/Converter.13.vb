@@ -49,7 +49,7 @@ Partial Public Class Converter
 
     ''' <summary>
     ''' The program's run on one layout: unzips the .vtl into the temp path's
-    ''' vtlconverter\&lt;name of the .vtl&gt; folder,
+    ''' vtlconverter\&lt;name of the .vtl&gt; folder, emptied first,
     ''' then InitVisio, InitRepoProvider, CheckForPreconditions, ConvertVtlToDwg (the .dwg and the
     ''' .vtlx next to the .vtl), ShutdownVisio and WriteAndShowLog. A conversion that throws is
     ''' logged and fails with code 1.
@@ -60,6 +60,7 @@ Partial Public Class Converter
         Dim vtl As String = IO.Path.GetFullPath(cla("-vtl"))
         Dim ignoreVersion As Boolean = cla.Contains("-ignoreversion")
         Dim outputdir As String = IO.Path.Combine(IO.Path.GetTempPath, "vtlconverter", IO.Path.GetFileNameWithoutExtension(vtl))
+        If IO.Directory.Exists(outputdir) Then IO.Directory.Delete(outputdir, True) ' a folder with only this .vtl's files
         Valvato.Core.IO.Zip.DecompressFile(vtl, outputdir)
 
         Dim c As New Converter With {._IsBatchMode = cla.Contains("-batch")}

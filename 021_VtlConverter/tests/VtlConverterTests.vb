@@ -115,6 +115,18 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub Run_UnpacksEachVtlIntoAnEmptiedFolder()
+        ' The first .vtl of this name holds a LayoutExplorerData.xml in the new form, the second none.
+        Dim name = "zweimal" & Guid.NewGuid.ToString("N")
+        Directory.CreateDirectory(Path.Combine(_dir, name))
+        File.WriteAllText(Path.Combine(_dir, name, "LayoutExplorerData.xml"), "<Layout/>")
+        RunLog(MakeVtl(name, "2.7.002"))
+        File.Delete(Path.Combine(_dir, name, "LayoutExplorerData.xml"))
+        RunLog(MakeVtl(name, "2.7.002"))
+        Assert.Null(New Converter().GetLegacyLEData(Path.Combine(Path.GetTempPath, "vtlconverter", name)))
+    End Sub
+
+    <Fact>
     Public Sub Run_StopsBeforeConvertingWhenTheVersionIsOldOrMissing_UnlessIgnored()
         Dim old = MakeVtl("old" & Guid.NewGuid.ToString("N"), "2.6.000")
         Dim oldLog = RunLog(old)
