@@ -206,7 +206,7 @@ Public MustInherit Class LayoutObjectBase
             Dim copy = CType(serializer.ReadObject(ms), LayoutObjectBase)
             copy._guid = newGuid
             ' A layer of another kind (017's over a page layer) is carried as the LayerImplementation it stands for.
-            If TypeOf copy._layer Is ILayer AndAlso TypeOf copy._layer IsNot LayerImplementation Then copy._layer = New LayerImplementation(layer.Name) With {.Color = layer.Color, .IsVisible = layer.IsVisible, .IsLocked = layer.IsLocked}
+            If layer IsNot Nothing AndAlso TypeOf layer IsNot LayerImplementation Then copy._layer = New LayerImplementation(layer.Name) With {.Color = layer.Color, .IsVisible = layer.IsVisible, .IsLocked = layer.IsLocked}
             Return copy
         End Using
     End Function

@@ -55,7 +55,7 @@ Partial Public Class Converter
     ''' logged and fails with code 1.
     ''' </summary>
     ''' <param name="args">-vtl &lt;file&gt;, optionally -ignoreversion and -batch</param>
-    Public Shared Function Run(args As String()) As Converter
+    Public Shared Sub Run(args As String())
         Dim cla As New Valvato.Core.CommandLineArgs(args)
         Dim vtl As String = IO.Path.GetFullPath(cla("-vtl"))
         Dim ignoreVersion As Boolean = cla.Contains("-ignoreversion")
@@ -77,7 +77,6 @@ Partial Public Class Converter
         End If
         c.ShutdownVisio()
         c.WriteAndShowLog(ignoreVersion)
-        Return c
-    End Function
+    End Sub
 
 End Class

@@ -45,10 +45,7 @@ Namespace Global.Valvato.Vistable.UI.Wpf.LayoutExplorer
     ''' </summary>
     Public Class BasicLayoutExplorerDataProvider
 
-        Protected ReadOnly EventAggregator As Prism.Events.IEventAggregator
-
         Public Sub New(eventAggregator As Prism.Events.IEventAggregator)
-            Me.EventAggregator = eventAggregator
         End Sub
 
         ''' <summary>
