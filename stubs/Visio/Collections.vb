@@ -42,7 +42,7 @@ End Class
 
 Public Class Shapes
     Inherits VisioCollection(Of Shape)
-    Friend Sub New(owner As Object)
+    Friend Sub New()
     End Sub
 
     ''' <summary>By 1-based index, by unique ID "{GUID}" ("*{GUID}" also searches inside groups) or by name.</summary>
@@ -61,6 +61,12 @@ Public Class Shapes
     ''' <summary>The shapes and all their sub-shapes.</summary>
     Friend Shared Function All(shapes As IEnumerable(Of Shape)) As IEnumerable(Of Shape)
         Return shapes.SelectMany(Function(s) {s}.Concat(All(s.Shapes.List)))
+    End Function
+
+    ''' <summary>A host's next shape ID: one above both the last one given (lastId, which it updates) and every ID in its shapes.</summary>
+    Friend Shared Function NextId(owner As Shapes, ByRef lastId As Integer) As Integer
+        lastId = Math.Max(lastId, All(owner.List).Select(Function(s) s.ID).DefaultIfEmpty(0).Max()) + 1
+        Return lastId
     End Function
 End Class
 
@@ -203,8 +209,7 @@ Public Class Masters
     Public Function Drop(objectToDrop As Object, xPos As Double, yPos As Double) As Master
         Dim m As New Master(_doc) With {.Name = "Master." & (List.Count + 1)}
         List.Add(m)
-        Dim s = m.Place(objectToDrop)
-        s.Cells("PinX").ResultIU = xPos : s.Cells("PinY").ResultIU = yPos
+        Master.PlaceCopy(m, objectToDrop, xPos, yPos)
         Return m
     End Function
 

@@ -54,11 +54,7 @@ Friend Module DocumentXml
             l.CellsC(VisCellIndices.visLayerVisible).ResultIU = CDbl(If(lx.@Visible, "1"))
             l.CellsC(VisCellIndices.visLayerLock).ResultIU = CDbl(If(lx.@Lock, "0"))
         Next
-        For Each sx In hx.Elements("Shape")
-            Dim s As New Shape(h, CType(CShort(If(sx.@Type, "3")), VisShapeTypes))
-            h.Shapes.List.Add(s)
-            ReadSheet(s, sx, doc)
-        Next
+        ReadShapes(h, h.Shapes, hx, doc)
     End Sub
 
     Private Sub ReadSheet(s As Shape, sx As XElement, doc As Document)
@@ -81,9 +77,14 @@ Friend Module DocumentXml
             If cx.@V IsNot Nothing Then c.SetStored(Double.Parse(cx.@V, CultureInfo.InvariantCulture), cx.@S)
             s.PutCell(c)
         Next
-        For Each childX In sx.Elements("Shape")
-            Dim child As New Shape(s, CType(CShort(If(childX.@Type, "3")), VisShapeTypes))
-            s.Shapes.List.Add(child)
+        ReadShapes(s, s.Shapes, sx, doc)
+    End Sub
+
+    ''' <summary>Reads the Shape elements of px into shapes of parent (a page, master or group shape), added to children.</summary>
+    Private Sub ReadShapes(parent As Object, children As Shapes, px As XElement, doc As Document)
+        For Each childX In px.Elements("Shape")
+            Dim child As New Shape(parent, CType(CShort(If(childX.@Type, "3")), VisShapeTypes))
+            children.List.Add(child)
             ReadSheet(child, childX, doc)
         Next
     End Sub

@@ -60,14 +60,7 @@ Friend Module Exporter
         Dim w = app?.Settings.RasterWidth, h = app?.Settings.RasterHeight
         If Not w > 0 OrElse Not h > 0 Then
             Dim l = 0.0, b = 0.0, r = 0.0, t = 0.0
-            If shapes.Count > 0 Then
-                l = Double.MaxValue : b = Double.MaxValue : r = Double.MinValue : t = Double.MinValue
-                For Each s In shapes
-                    Dim sl, sb, sr, st As Double
-                    s.BoundingBox(0, sl, sb, sr, st)
-                    l = Math.Min(l, sl) : b = Math.Min(b, sb) : r = Math.Max(r, sr) : t = Math.Max(t, st)
-                Next
-            End If
+            If shapes.Count > 0 Then Shape.BoxOf(shapes, l, b, r, t)
             w = (r - l) * 96 : h = (t - b) * 96
         End If
         Using bmp As New Bitmap(Math.Max(1, CInt(w)), Math.Max(1, CInt(h)))

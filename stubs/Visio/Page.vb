@@ -13,7 +13,7 @@ Public Class Page
 
     Friend Sub New(doc As Document)
         Document = doc
-        Shapes = New Shapes(Me)
+        Shapes = New Shapes()
         Layers = New Layers(Me)
         PageSheet = New Shape(Me, VisShapeTypes.visTypePage)
     End Sub
@@ -52,16 +52,13 @@ Public Class Page
     End Property
 
     Friend Function NextShapeId() As Integer Implements IShapeHost.NextShapeId
-        _lastId = Math.Max(_lastId, Shapes.All(Shapes.List).Select(Function(s) s.ID).DefaultIfEmpty(0).Max()) + 1
-        Return _lastId
+        Return Shapes.NextId(Shapes, _lastId)
     End Function
 
     ''' <summary>Drops a copy of a master (as the document's local master) or of a shape; its pin goes to (x, y).</summary>
     Public Function Drop(objectToDrop As Object, xPos As Double, yPos As Double) As Shape
         Dim m = TryCast(objectToDrop, Master)
-        Dim s = Master.PlaceCopy(Me, If(m IsNot Nothing, Document.Masters.Local(m), objectToDrop))
-        s.Cells("PinX").ResultIU = xPos : s.Cells("PinY").ResultIU = yPos
-        Return s
+        Return Master.PlaceCopy(Me, If(m IsNot Nothing, Document.Masters.Local(m), objectToDrop), xPos, yPos)
     End Function
 
     ''' <summary>Pastes copies of the application's clipboard shapes, in place.</summary>
@@ -101,12 +98,8 @@ Public Class Page
 
     ''' <summary>Sets the page size to the box around its shapes.</summary>
     Public Sub ResizeToFitContents()
-        Dim l = Double.MaxValue, b = Double.MaxValue, r = Double.MinValue, t = Double.MinValue
-        For Each s In Shapes.List
-            Dim sl, sb, sr, st As Double
-            s.BoundingBox(0, sl, sb, sr, st)
-            l = Math.Min(l, sl) : b = Math.Min(b, sb) : r = Math.Max(r, sr) : t = Math.Max(t, st)
-        Next
+        Dim l, b, r, t As Double
+        Shape.BoxOf(Shapes.List, l, b, r, t)
         If Shapes.List.Count = 0 Then Return
         PageSheet.Cells("PageWidth").ResultIU = r - l : PageSheet.Cells("PageHeight").ResultIU = t - b
     End Sub
@@ -124,7 +117,7 @@ Public Class Master
 
     Friend Sub New(doc As Document)
         Document = doc
-        Shapes = New Shapes(Me)
+        Shapes = New Shapes()
         Layers = New Layers(Me)
         BaseID = _guid
     End Sub
@@ -174,17 +167,11 @@ Public Class Master
     End Property
 
     Friend Function NextShapeId() As Integer Implements IShapeHost.NextShapeId
-        _lastId = Math.Max(_lastId, Shapes.All(Shapes.List).Select(Function(s) s.ID).DefaultIfEmpty(0).Max()) + 1
-        Return _lastId
+        Return Shapes.NextId(Shapes, _lastId)
     End Function
 
-    ''' <summary>Puts a copy of a shape or of a master's shapes into this master.</summary>
-    Friend Function Place(objectToDrop As Object) As Shape
-        Return PlaceCopy(Me, objectToDrop)
-    End Function
-
-    ''' <summary>Copies a shape, or a master's shapes (grouped when more than one), into a page or master.</summary>
-    Friend Shared Function PlaceCopy(host As IShapeHost, objectToDrop As Object) As Shape
+    ''' <summary>Copies a shape, or a master's shapes (grouped when more than one), into a page or master; its pin goes to (xPos, yPos).</summary>
+    Friend Shared Function PlaceCopy(host As IShapeHost, objectToDrop As Object, xPos As Double, yPos As Double) As Shape
         Dim names As New Dictionary(Of Shape, List(Of String))
         Dim m = TryCast(objectToDrop, Master), result As Shape
         If m Is Nothing Then
@@ -204,6 +191,7 @@ Public Class Master
             Next
         End If
         host.Layers.Attach(names)
+        result.Cells("PinX").ResultIU = xPos : result.Cells("PinY").ResultIU = yPos
         Return result
     End Function
 End Class
@@ -267,12 +255,8 @@ Public Class Selection
     End Function
 
     Friend Shared Function MakeGroup(host As IShapeHost, shapes As List(Of Shape)) As Shape
-        Dim l = Double.MaxValue, b = Double.MaxValue, r = Double.MinValue, t = Double.MinValue
-        For Each s In shapes
-            Dim sl, sb, sr, st As Double
-            s.BoundingBox(0, sl, sb, sr, st)
-            l = Math.Min(l, sl) : b = Math.Min(b, sb) : r = Math.Max(r, sr) : t = Math.Max(t, st)
-        Next
+        Dim l, b, r, t As Double
+        Shape.BoxOf(shapes, l, b, r, t)
         Dim g As New Shape(host, VisShapeTypes.visTypeGroup)
         g.Cells("Width").ResultIU = r - l : g.Cells("Height").ResultIU = t - b
         g.Cells("PinX").ResultIU = (l + r) / 2 : g.Cells("PinY").ResultIU = (b + t) / 2

@@ -14,7 +14,7 @@ Public Class Shape
     Friend Sub New(parent As Object, type As VisShapeTypes)
         _parent = parent
         Me.Type = type
-        Shapes = New Shapes(Me)
+        Shapes = New Shapes()
         Dim host = TryCast(Me.Host, IShapeHost)
         If host IsNot Nothing AndAlso type <> VisShapeTypes.visTypePage Then ID = host.NextShapeId()
     End Sub
@@ -260,6 +260,16 @@ Public Class Shape
         Next
     End Sub
 
+    ''' <summary>The page-coordinate box around the shapes' boxes (Double.MaxValue/MinValue bounds when there are none).</summary>
+    Friend Shared Sub BoxOf(list As IEnumerable(Of Shape), ByRef l As Double, ByRef b As Double, ByRef r As Double, ByRef t As Double)
+        l = Double.MaxValue : b = Double.MaxValue : r = Double.MinValue : t = Double.MinValue
+        For Each s In list
+            Dim sl, sb, sr, st As Double
+            s.BoundingBox(0, sl, sb, sr, st)
+            l = Math.Min(l, sl) : b = Math.Min(b, sb) : r = Math.Max(r, sr) : t = Math.Max(t, st)
+        Next
+    End Sub
+
     ''' <summary>The geometry path's points in the parent's coordinates.</summary>
     Public ReadOnly Property Paths(index As Short) As Path
         Get
@@ -287,17 +297,24 @@ Public Class Shape
     End Function
 #End Region
 
+    ''' <summary>The shapes of this shape's parent (a group shape, page or master); Nothing for a sheet of no such parent.</summary>
+    Private ReadOnly Property Siblings As Shapes
+        Get
+            Return If(TryCast(_parent, Shape)?.Shapes, TryCast(_parent, IShapeHost)?.Shapes)
+        End Get
+    End Property
+
     ''' <summary>The shape's place in its parent's z-order (1 is the back).</summary>
     Public ReadOnly Property Index As Short
         Get
-            Dim owner = If(TryCast(_parent, Shape)?.Shapes, TryCast(_parent, IShapeHost)?.Shapes)
+            Dim owner = Siblings
             Return CShort(If(owner Is Nothing, 0, owner.List.IndexOf(Me) + 1))
         End Get
     End Property
 
     ''' <summary>Moves the shape one step forward in its parent's z-order.</summary>
     Public Sub BringForward()
-        Dim owner = If(TryCast(_parent, Shape)?.Shapes, TryCast(_parent, IShapeHost)?.Shapes)
+        Dim owner = Siblings
         Dim i = If(owner Is Nothing, -1, owner.List.IndexOf(Me))
         If i < 0 OrElse i >= owner.List.Count - 1 Then Return
         owner.List(i) = owner.List(i + 1) : owner.List(i + 1) = Me
@@ -344,13 +361,12 @@ Public Class Shape
         For Each l In MemberOf.ToList()
             l.Remove(Me, 0)
         Next
-        Dim owner = If(TryCast(_parent, Shape)?.Shapes, TryCast(_parent, IShapeHost)?.Shapes)
-        owner?.List.Remove(Me)
+        Siblings?.List.Remove(Me)
     End Sub
 
     ''' <summary>Moves the sub-shapes into the group's parent (keeping their place) and deletes the group.</summary>
     Public Sub Ungroup()
-        Dim owner = If(TryCast(_parent, Shape)?.Shapes, TryCast(_parent, IShapeHost)?.Shapes)
+        Dim owner = Siblings
         For Each s In Shapes.List.ToList()
             Dim x, y As Double
             XYToParent(s.Cells("PinX").ResultIU, s.Cells("PinY").ResultIU, x, y)
