@@ -200,8 +200,9 @@ namespace devDept.Eyeshot.Entities
 
         internal override IEnumerable<Point3D> Points(BlockKeyedCollection blocks)
         {
-            double w = Width > 0 ? Width : Lines.Max(l => l.Length) * CharWidth;
-            return new[] { InsertionPoint, new Point3D(InsertionPoint.X + w, InsertionPoint.Y - Lines.Length * LineSpacing, InsertionPoint.Z) };
+            var lines = Lines;
+            double w = Width > 0 ? Width : lines.Max(l => l.Length) * CharWidth;
+            return new[] { InsertionPoint, new Point3D(InsertionPoint.X + w, InsertionPoint.Y - lines.Length * LineSpacing, InsertionPoint.Z) };
         }
         internal override void Transform(Transformation t) { double s = t.ScaleX; base.Transform(t); Width *= s; LineSpacing *= s; }
     }
@@ -259,9 +260,6 @@ namespace devDept.Eyeshot.Entities
             double k = ((p.X - DimLinePosition.X) * x.X + (p.Y - DimLinePosition.Y) * x.Y + (p.Z - DimLinePosition.Z) * x.Z) / len2;
             return new Point3D(DimLinePosition.X + k * x.X, DimLinePosition.Y + k * x.Y, DimLinePosition.Z + k * x.Z);
         }
-
-        /// <summary>Measured value in drawing units times LinearScale.</summary>
-        internal double Distance => OnDimLine(ExtLine1).DistanceTo(OnDimLine(ExtLine2)) * LinearScale;
 
         internal override IEnumerable<Point3D> Points(BlockKeyedCollection blocks) => base.Points(blocks).Concat(new[] { ExtLine1, ExtLine2, OnDimLine(ExtLine1), OnDimLine(ExtLine2) });
         internal override void Transform(Transformation t) { base.Transform(t); ExtLine1 = t.Apply(ExtLine1); ExtLine2 = t.Apply(ExtLine2); }
@@ -390,9 +388,10 @@ namespace devDept.Eyeshot.Entities
         public Entity[] Explode(BlockKeyedCollection blocks, bool nested, bool attributesToText, Transformation transformation)
         {
             var result = new List<Entity>();
-            var place = Placement(blocks[BlockName]);
+            var block = blocks[BlockName];
+            var place = Placement(block);
             if (transformation != null) place = transformation.After(place);
-            foreach (var e in blocks[BlockName].Entities)
+            foreach (var e in block.Entities)
             {
                 var c = e.CloneEntity();
                 if (c.LayerName == "0") c.LayerName = LayerName;
@@ -413,9 +412,10 @@ namespace devDept.Eyeshot.Entities
 
         internal override IEnumerable<Point3D> Points(BlockKeyedCollection blocks)
         {
-            if (blocks == null || !blocks.Contains(BlockName)) return new[] { InsertionPoint };
-            var place = Placement(blocks[BlockName]);
-            return blocks[BlockName].Entities.SelectMany(e => e.Points(blocks)).Select(place.Apply).ToList();
+            var block = blocks?.Find(BlockName);
+            if (block == null) return new[] { InsertionPoint };
+            var place = Placement(block);
+            return block.Entities.SelectMany(e => e.Points(blocks)).Select(place.Apply).ToList();
         }
 
         /// <summary>Moves the insertion point; scales multiply by the transformation's X scale and the

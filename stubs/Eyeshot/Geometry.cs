@@ -23,7 +23,6 @@ namespace devDept.Geometry
         public object Clone() => new Point3D(X, Y, Z);
         public double DistanceTo(Point3D other) => Math.Sqrt((X - other.X) * (X - other.X) + (Y - other.Y) * (Y - other.Y) + (Z - other.Z) * (Z - other.Z));
 
-        public static Point3D operator +(Point3D a, Point3D b) => new Point3D(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
         public static Point3D operator +(Point3D a, Vector3D v) => new Point3D(a.X + v.X, a.Y + v.Y, a.Z + v.Z);
         public static Point3D operator +(Point3D a, Size3D s) => new Point3D(a.X + s.X, a.Y + s.Y, a.Z + s.Z);
         public static Vector3D operator -(Point3D a, Point3D b) => new Vector3D(a.X - b.X, a.Y - b.Y, a.Z - b.Z);

@@ -51,8 +51,8 @@ namespace devDept.Eyeshot
                 entities++;
                 vertices += e is Entities.Point ? 1 : e is Line ? 2 : e is LinearPath lp ? lp.Vertices.Length : e is Mesh m ? m.Vertices.Length : 0;
                 triangles += e is Mesh mesh ? mesh.Triangles.Length / 3 : 0;
-                if (e is BlockReference br && blocks != null && blocks.Contains(br.BlockName))
-                    foreach (var be in blocks[br.BlockName].Entities) pending.Push(be);
+                if (e is BlockReference br && blocks?.Find(br.BlockName) is Block b)
+                    foreach (var be in b.Entities) pending.Push(be);
             }
         }
     }
@@ -62,10 +62,19 @@ namespace devDept.Eyeshot
     {
         internal abstract string KeyOf(T item);
 
-        public T this[string name] => this.FirstOrDefault(i => string.Equals(KeyOf(i), name, StringComparison.OrdinalIgnoreCase))
-            ?? throw new KeyNotFoundException(name);
+        internal T Find(string name) => this.FirstOrDefault(i => string.Equals(KeyOf(i), name, StringComparison.OrdinalIgnoreCase));
 
-        public bool Contains(string name) => this.Any(i => string.Equals(KeyOf(i), name, StringComparison.OrdinalIgnoreCase));
+        public T this[string name] => Find(name) ?? throw new KeyNotFoundException(name);
+
+        public bool Contains(string name) => Find(name) != null;
+
+        /// <summary>Adds the item unless one of its name is already there; true when added.</summary>
+        internal bool TryAdd(T item)
+        {
+            if (Contains(KeyOf(item))) return false;
+            Add(item);
+            return true;
+        }
 
         protected override void InsertItem(int index, T item)
         {
@@ -136,9 +145,8 @@ namespace devDept.Eyeshot
     public class TraversalParams
     {
         public BlockKeyedCollection Blocks { get; }
-        public Transformation Transformation { get; }
         public TraversalParams(BlockKeyedCollection blocks) { Blocks = blocks; }
-        public TraversalParams(Transformation transformation, Model model) { Transformation = transformation; Blocks = model?.Blocks; }
+        public TraversalParams(Transformation transformation, Model model) { Blocks = model?.Blocks; }
     }
 
     /// <summary>A CAD model: entities (the root block's), blocks, layers, materials and text styles.</summary>
@@ -169,9 +177,9 @@ namespace devDept.Eyeshot
         /// skipping names it already holds; with <paramref name="cloneEntities"/> entities are copies.</summary>
         public void CopyTo(Model other, bool cloneEntities)
         {
-            foreach (var l in Layers.Where(l => !other.Layers.Contains(l.Name))) other.Layers.Add(l);
-            foreach (var s in TextStyles.Where(s => !other.TextStyles.Contains(s.Name))) other.TextStyles.Add(s);
-            foreach (var m in Materials.Where(m => !other.Materials.Contains(m.Name))) other.Materials.Add(m);
+            foreach (var l in Layers) other.Layers.TryAdd(l);
+            foreach (var s in TextStyles) other.TextStyles.TryAdd(s);
+            foreach (var m in Materials) other.Materials.TryAdd(m);
             Func<IEnumerable<Entity>, IEnumerable<Entity>> copy = list => cloneEntities ? list.Select(e => e.CloneEntity()).ToList() : list;
             foreach (var b in Blocks.Where(b => !other.Blocks.Contains(b.Name)))
             {
@@ -217,11 +225,12 @@ namespace devDept.Eyeshot
             var flat = entities.SelectMany(e => e is BlockReference br && blocks != null ? br.Explode(blocks, true, false, null) : new[] { e });
             foreach (var e in flat)
             {
-                List<Segment2D> target; IList<Point3D> pts;
-                if (e is LinearPath lp) { target = lp.IsClosed ? silhouettes : edges; pts = lp.Vertices; }
-                else if (e is Line l) { target = edges; pts = new[] { l.StartPoint, l.EndPoint }; }
-                else if (e is Circle || e is Ellipse) { target = wires; pts = e.Points(null).ToList(); }
+                List<Segment2D> target;
+                if (e is LinearPath lp) target = lp.IsClosed ? silhouettes : edges;
+                else if (e is Line) target = edges;
+                else if (e is Circle || e is Ellipse) target = wires;
                 else continue;
+                var pts = e.Points(null).ToList();
                 for (int i = 1; i < pts.Count; i++) target.Add(new Segment(pts[i - 1], pts[i], e));
             }
         }

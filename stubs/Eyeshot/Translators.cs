@@ -62,7 +62,7 @@ namespace devDept.Eyeshot.Translators
                     case "TABLE": table = r.S(2); continue;
                     case "ENDTAB": table = null; continue;
                     case "BLOCK": block = new Block(r.S(2)) { BasePoint = r.P(10) }; continue;
-                    case "ENDBLK": if (block != null && !Blocks.Contains(block.Name)) Blocks.Add(block); block = null; continue;
+                    case "ENDBLK": if (block != null) Blocks.TryAdd(block); block = null; continue;
                     case "SEQEND": lastInsert = null; continue;
                 }
                 if (section == "TABLES" && table == "LAYER" && r.Type == "LAYER")
@@ -70,11 +70,11 @@ namespace devDept.Eyeshot.Translators
                     int aci = (int)r.D(62, 7);
                     var layer = new Layer(r.S(2), r.Has(420) ? Color.FromArgb(255, Color.FromArgb((int)r.D(420))) : Aci(Math.Abs(aci)))
                     { Visible = aci >= 0, Locked = ((int)r.D(70) & 4) != 0, LineTypeName = r.S(6) };
-                    if (!Layers.Contains(layer.Name)) Layers.Add(layer);
+                    Layers.TryAdd(layer);
                 }
                 else if (section == "TABLES" && table == "STYLE" && r.Type == "STYLE")
                 {
-                    if (!TextStyles.Contains(r.S(2))) TextStyles.Add(new TextStyle(r.S(2)) { FileName = r.S(3), FontFamilyName = r.S(1000) });
+                    TextStyles.TryAdd(new TextStyle(r.S(2)) { FileName = r.S(3), FontFamilyName = r.S(1000) });
                 }
                 else if (r.Type == "ATTRIB" && lastInsert != null)
                 {
@@ -95,8 +95,8 @@ namespace devDept.Eyeshot.Translators
             Entities = top.ToArray();
         }
 
-        public void FillLayers(Model model) { foreach (var l in Layers.Where(l => !model.Layers.Contains(l.Name))) model.Layers.Add(l); }
-        public void FillTextStyles(Model model) { foreach (var s in TextStyles.Where(s => !model.TextStyles.Contains(s.Name))) model.TextStyles.Add(s); }
+        public void FillLayers(Model model) { foreach (var l in Layers) model.Layers.TryAdd(l); }
+        public void FillTextStyles(Model model) { foreach (var s in TextStyles) model.TextStyles.TryAdd(s); }
 
         /// <summary>The stand-in reads no line type table and no hatch patterns: these add nothing.</summary>
         public void FillLineTypes(Model model) { }
@@ -174,7 +174,11 @@ namespace devDept.Eyeshot.Translators
 
             public bool Has(int code) => Pairs.Any(p => p.Key == code);
             public string S(int code) => Pairs.Where(p => p.Key == code).Select(p => p.Value).FirstOrDefault();
-            public double D(int code, double fallback = 0) => Has(code) ? double.Parse(S(code).Trim(), CultureInfo.InvariantCulture) : fallback;
+            public double D(int code, double fallback = 0)
+            {
+                var s = S(code);
+                return s != null ? double.Parse(s.Trim(), CultureInfo.InvariantCulture) : fallback;
+            }
             public List<double> All(int code) => Pairs.Where(p => p.Key == code).Select(p => double.Parse(p.Value.Trim(), CultureInfo.InvariantCulture)).ToList();
             public Point3D P(int code) => new Point3D(D(code), D(code + 10), D(code + 20));
         }
