@@ -131,7 +131,7 @@ namespace Valvato.Vistable.ConvertToObj
                     {
                         AggregateException e = ex;
                         // Keeps the failed count from the start value and replaces the message
-                        // with the first inner exception. The exit code below is still 0.
+                        // with the first inner exception. The exit code below is then 1.
                         lastState = Tuple.Create(lastState.Item1, e.InnerException.ToString());
                     }
                     catch (Exception)
@@ -150,7 +150,7 @@ namespace Valvato.Vistable.ConvertToObj
                     }
 
                     // ok, done.
-                    Environment.ExitCode = 0;
+                    Environment.ExitCode = t.IsFaulted ? 1 : 0;
 
                     // Shutting down the program
                     Shutdown();
