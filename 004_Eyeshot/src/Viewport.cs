@@ -275,10 +275,9 @@ internal sealed class CursorCache : Dictionary<cursorType, System.Windows.Input.
             long position = stream.Position;
             stream.CopyTo(memory);
             stream.Position = position;
-            // The copy is read from the same offset the source was at. For example, if the source
-            // sat at 10, the first 10 copied bytes are skipped, just as a direct read would skip
-            // them.
-            memory.Position = position;
+            // The copy holds only the bytes from the source's offset onward, so it is read from
+            // its start, just as a direct read would begin at that offset.
+            memory.Position = 0;
         }
 
         public virtual void Dispose()
