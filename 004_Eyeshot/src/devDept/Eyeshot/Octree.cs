@@ -331,15 +331,15 @@ namespace devDept.Eyeshot
 
             for (int i = 0; i < 8; ++i)
             {
-                if (parent.Children[i]._elements.Count > maxTriCount)
+                if (parent.Children[i]._elements.Count > maxTriCount && !SameBox((Octant)parent, (Octant)parent.Children[i]))
                 {
                     // Flags are cleared so that the recursive split can place these triangles
                     // again, and restored afterwards; triangles that no grandchild contains stay
                     // in this child.
                     foreach (int j in parent.Children[i]._elements)
                         _assigned[j] = false;
-                    // This recursion has no depth limit, so a cluster of more than maxTriCount
-                    // triangles in one tiny spot keeps splitting.
+                    // This recursion stops once a child's box no longer shrinks, so a cluster of
+                    // more than maxTriCount triangles in one tiny spot stays in a single cell.
                     SpatialSubdivision(parent.Children[i], parent.Children[i]._elements, maxTriCount, ref trCount, worker);
                     foreach (int h in parent.Children[i]._elements)
                         _assigned[h] = true;
@@ -352,6 +352,14 @@ namespace devDept.Eyeshot
                     UpdateProgress(trCount, _elementCount, Serializer.Dey(-395581828), worker, false);
                 }
             }
+        }
+
+        private static bool SameBox(Octant a, Octant b)
+        {
+            a.GetBoudingBox(out var aMin, out var aMax);
+            b.GetBoudingBox(out var bMin, out var bMax);
+            Point3D p = (Point3D)aMin, q = (Point3D)bMin, r = (Point3D)aMax, s = (Point3D)bMax;
+            return p.X == q.X && p.Y == q.Y && p.Z == q.Z && r.X == s.X && r.Y == s.Y && r.Z == s.Z;
         }
 
         #endregion
