@@ -161,9 +161,9 @@ namespace Valvato.Vistable.BasicObjectProperties
             {
                 bool rValue;
                 try {
-                    if (~VisioShape.get_CellExists("User." + Vistable.TypeLibrary.UserCellNames.UserCellName(Vistable.TypeLibrary.UserCellNames.UserCells.is_flow_object), (short) 0) != 0) {
+                    if (VisioShape.get_CellExists("User." + Vistable.TypeLibrary.UserCellNames.UserCellName(Vistable.TypeLibrary.UserCellNames.UserCells.is_flow_object), (short) 0) == 0) {
                         try {
-                            rValue = true;
+                            rValue = false;
                             return rValue;
                         }
                         catch (Exception ex) {

@@ -45,7 +45,7 @@ namespace Valvato.Vistable.BasicObjectProperties.Tests
 
             Assert.Equal(0, p.zHeight);
             Assert.False(p.IsCollisionObject);
-            Assert.True(p.IsFlowObject);
+            Assert.False(p.IsFlowObject);
             Assert.True(p.CaptionVisible);
             Assert.False(p.AreaTxtVisible);
             Assert.True(p.ShadowVisible);
