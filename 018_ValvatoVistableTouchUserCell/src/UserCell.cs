@@ -23,7 +23,7 @@ namespace Valvato.Vistable.Touch.UserCell
             {
                 // Any failure, including a null shape, yields an empty string instead of an
                 // exception.
-                return shp[1];
+                return shp.get_UniqueID(1);
             }
             catch (Exception exc)
             {

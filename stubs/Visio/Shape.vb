@@ -95,7 +95,7 @@ Public Class Shape
     End Property
 
     ''' <summary>The shape's unique ID as "{GUID}"; visGetOrMakeGUID makes one when it has none.</summary>
-    Default Public ReadOnly Property UniqueID(flags As Short) As String
+    Public ReadOnly Property UniqueID(flags As Short) As String
         Get
             If flags = VisUniqueIDArgs.visGetOrMakeGUID AndAlso _guid.Length = 0 Then _guid = "{" & Guid.NewGuid().ToString().ToUpperInvariant() & "}"
             If flags = VisUniqueIDArgs.visDeleteGUID Then _guid = ""
