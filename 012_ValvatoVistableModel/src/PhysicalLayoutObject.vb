@@ -118,7 +118,7 @@ Public Class PhysicalLayoutObject
 			' Reading with allowNullableRead False stores (0,0) in the field. After that,
 			' RetrieveLegacyDataFromProxy no longer takes the drawing's value. Pass True to see an
 			' unset point.
-			If _flowPointInRelative Is Nothing AndAlso Not allowNullableRead Then _flowPointInRelative = New Position(0, 0) 'Bugfix QS:2152
+			If _flowPointInRelative Is Nothing AndAlso Not allowNullableRead Then _flowPointInRelative = New Position(0, 0)
 			Return _flowPointInRelative
 		End Get
 		Set(value As Position)
@@ -141,7 +141,7 @@ Public Class PhysicalLayoutObject
 		Get
 			' Same rule as FlowPointInRelative: a plain read stores (0,0) and blocks the legacy
 			' load.
-			If _flowPointOutRelative Is Nothing AndAlso Not allowNullableRead Then _flowPointOutRelative = New Position(0, 0) 'Bugfix QS:2152
+			If _flowPointOutRelative Is Nothing AndAlso Not allowNullableRead Then _flowPointOutRelative = New Position(0, 0)
 			Return _flowPointOutRelative
 		End Get
 		Set(value As Position)
@@ -332,7 +332,7 @@ Public Class PhysicalLayoutObject
 
 		If _attributes Is Nothing Then _attributes = New Dictionary(Of String, ILayoutObjectAttribute)()
 		' An attribute with the same name replaces the earlier one.
-		If _attributes.ContainsKey(value.Name) Then  ' Overwrites: Es soll gehen QS:2072
+		If _attributes.ContainsKey(value.Name) Then
 			_attributes.Remove(value.Name)
 		End If
 		_attributes.Add(value.Name, value)
