@@ -166,7 +166,7 @@ Public Class DxfObject : Inherits PositionDimension3DLayoutObjectBase : Implemen
         ''' <returns>A List(Of FileAsset)</returns>
         ''' <remarks></remarks>
         Get
-            Return CType(_files, List(Of IFileAsset))
+            Return _files
         End Get
         Set(value As List(Of IFileAsset))
             ' The given list is stored as it is, so the caller and this object share it.

@@ -66,7 +66,7 @@ Public Class Image
         ' Throws InvalidCastException if the proxy does not implement ILegacyVisioProxy.
         Dim legacyProxy = CType(MyBase.Proxy, ILegacyVisioProxy)
         ' Appends rather than replaces, so each call adds another entry for the same path.
-        _files.Add(CType(New FileAsset(legacyProxy.PathTo3DFile), IFileAsset))
+        _files.Add(New FileAsset(legacyProxy.PathTo3DFile))
     End Sub
 #End Region
 
