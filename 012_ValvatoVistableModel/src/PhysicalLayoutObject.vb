@@ -296,16 +296,12 @@ Public Class PhysicalLayoutObject
 #Region "Font Resizing Implementation"
 	Public Sub DecreaseFontSize() Implements INamedType.DecreaseFontSize
 		' Change local data:
-		Dim tempDouble As Double? = CType(FontSize, Double?)
-		Dim tempDouble2 As Double? = ( tempDouble / 1.4 )
-		FontSize = CType(tempDouble2, Decimal?)
+		FontSize = CType(CType(FontSize, Double?) / 1.4, Decimal?)
 	End Sub
 
 	Public Sub IncreaseFontSize() Implements INamedType.IncreaseFontSize
 		' Change local data:
-		Dim tempDouble As Double? = CType(FontSize, Double?)
-		Dim tempDouble2 As Double? = ( tempDouble * 1.4 )
-		FontSize = CType(tempDouble2, Decimal?)
+		FontSize = CType(CType(FontSize, Double?) * 1.4, Decimal?)
 	End Sub
 
 	Public Sub EqualizeFontSize() Implements INamedType.EqualizeFontSize
