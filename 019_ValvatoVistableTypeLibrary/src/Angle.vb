@@ -40,8 +40,7 @@ Public Structure Angle
 
     Public Function ToDegrees() As Double
         ' A stored value of 3.14159265 gives about 180.
-        Dim tmp = Me._angle * 180
-        Return Tmp / Math.PI
+        Return Me._angle * 180 / Math.PI
     End Function
 
     Public Sub SetDegrees(value As Double)
