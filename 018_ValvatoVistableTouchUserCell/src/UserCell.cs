@@ -47,11 +47,9 @@ namespace Valvato.Vistable.Touch.UserCell
             string resultOnError = "1",
             bool universalSyntax = false)
         {
-            string LeseNutzerZelleRet;
             if (shp == null)
             {
-                LeseNutzerZelleRet = resultOnError;
-                return LeseNutzerZelleRet;
+                return resultOnError;
             }
             
             try
@@ -59,8 +57,7 @@ namespace Valvato.Vistable.Touch.UserCell
                 // passiert manchmal!
                 if (shp.ID < 1 && (shp.Type != (int)Microsoft.Office.Interop.Visio.VisShapeTypes.visTypePage) && (shp.Type != (int)Microsoft.Office.Interop.Visio.VisShapeTypes.visTypeDoc))
                 {
-                    LeseNutzerZelleRet = resultOnError;
-                    return LeseNutzerZelleRet;
+                    return resultOnError;
                 }
             }
             catch (Exception exc)
@@ -75,8 +72,7 @@ namespace Valvato.Vistable.Touch.UserCell
                 result = resultOnError;
             }
             
-            LeseNutzerZelleRet = result;
-            return LeseNutzerZelleRet;
+            return result;
         }
         
         // Schreibe nun umgekehrt den String 'value' als String in die Zelle 'cellName' der Form 'shp'.
@@ -90,11 +86,9 @@ namespace Valvato.Vistable.Touch.UserCell
         {
             // Returns a boxed bool: false for a null or rejected shape, otherwise the result of
             // the write.
-            object SchreibeNutzerZelleRet;
             if (shp == null)
             {
-                SchreibeNutzerZelleRet = false;
-                return SchreibeNutzerZelleRet;
+                return false;
             }
             
             try
@@ -102,8 +96,7 @@ namespace Valvato.Vistable.Touch.UserCell
                 // passiert manchmal!
                 if (shp.ID < 1 && (shp.Type != (int)Microsoft.Office.Interop.Visio.VisShapeTypes.visTypePage) && (shp.Type != (int)Microsoft.Office.Interop.Visio.VisShapeTypes.visTypeDoc))
                 {
-                    SchreibeNutzerZelleRet = false;
-                    return SchreibeNutzerZelleRet;
+                    return false;
                 }
             }
             catch (Exception exc)
@@ -112,8 +105,7 @@ namespace Valvato.Vistable.Touch.UserCell
             
             bool result = WriteUserCellByName(shp, cellName, useFormula, value, forceFormula, universalSyntax);
             
-            SchreibeNutzerZelleRet = result;
-            return SchreibeNutzerZelleRet;
+            return result;
         }
 
         private static string ReadUserCellByName(
@@ -287,7 +279,6 @@ namespace Valvato.Vistable.Touch.UserCell
             // "width".
             category = category.ToLower().Replace("get_", "").Replace("set_", "");
             
-            bool vbopReadCacheItemRet;
             if (_vbopCache.ContainsKey(category))
             {
                 var cacheDict = _vbopCache[category];
@@ -297,19 +288,16 @@ namespace Valvato.Vistable.Touch.UserCell
                     // unchanged.
                     result = cacheDict[id];
                     
-                    vbopReadCacheItemRet = true;
-                    return vbopReadCacheItemRet;
+                    return true;
                 }
                 
-                vbopReadCacheItemRet = false;
-                return vbopReadCacheItemRet;
+                return false;
             }
             
             {
                 var newCacheDict = new Dictionary<string, object>();
                 _vbopCache.Add(category, newCacheDict);
-                vbopReadCacheItemRet = false;
-                return vbopReadCacheItemRet;
+                return false;
             }
         }
 
