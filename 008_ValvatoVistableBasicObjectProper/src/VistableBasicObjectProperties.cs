@@ -42,12 +42,12 @@ namespace Valvato.Vistable.BasicObjectProperties
 		/// </summary>
 		public static double WidthVisio(Microsoft.Office.Interop.Visio.Shape shp)
 		{
-			return shp.get_CellsSRC(1, 1, 2).ResultIU;
+			return shp.get_CellsSRC((short)Microsoft.Office.Interop.Visio.VisSectionIndices.visSectionObject, (short)Microsoft.Office.Interop.Visio.VisRowIndices.visRowXFormOut, (short)Microsoft.Office.Interop.Visio.VisCellIndices.visXFormWidth).ResultIU;
 		}
 
 		public static void SetWidthVisio(Microsoft.Office.Interop.Visio.Shape shp, double value)
 		{
-			shp.get_CellsSRC(1, 1, 2).ResultIU = value;
+			shp.get_CellsSRC((short)Microsoft.Office.Interop.Visio.VisSectionIndices.visSectionObject, (short)Microsoft.Office.Interop.Visio.VisRowIndices.visRowXFormOut, (short)Microsoft.Office.Interop.Visio.VisCellIndices.visXFormWidth).ResultIU = value;
 		}
 
 		/// <summary>
@@ -55,12 +55,12 @@ namespace Valvato.Vistable.BasicObjectProperties
 		/// </summary>
 		public static double HeightVisio(Microsoft.Office.Interop.Visio.Shape shp)
 		{
-			return shp.get_CellsSRC(1, 1, 3).ResultIU;
+			return shp.get_CellsSRC((short)Microsoft.Office.Interop.Visio.VisSectionIndices.visSectionObject, (short)Microsoft.Office.Interop.Visio.VisRowIndices.visRowXFormOut, (short)Microsoft.Office.Interop.Visio.VisCellIndices.visXFormHeight).ResultIU;
 		}
 
 		public static void SetHeightVisio(Microsoft.Office.Interop.Visio.Shape shp, double value)
 		{
-			shp.get_CellsSRC(1, 1, 3).ResultIU = value;
+			shp.get_CellsSRC((short)Microsoft.Office.Interop.Visio.VisSectionIndices.visSectionObject, (short)Microsoft.Office.Interop.Visio.VisRowIndices.visRowXFormOut, (short)Microsoft.Office.Interop.Visio.VisCellIndices.visXFormHeight).ResultIU = value;
 		}
 		#region Custom General Properties
 
@@ -161,7 +161,7 @@ namespace Valvato.Vistable.BasicObjectProperties
             {
                 bool rValue;
                 try {
-                    if (VisioShape.get_CellExists("User." + Vistable.TypeLibrary.UserCellNames.UserCellName(Vistable.TypeLibrary.UserCellNames.UserCells.is_flow_object), (short) 0) == 0) {
+                    if (VisioShape.get_CellExists("User." + Vistable.TypeLibrary.UserCellNames.UserCellName(Vistable.TypeLibrary.UserCellNames.UserCells.is_flow_object), (short)Microsoft.Office.Interop.Visio.VisExistsFlags.visExistsAnywhere) == 0) {
                         try {
                             rValue = false;
                             return rValue;

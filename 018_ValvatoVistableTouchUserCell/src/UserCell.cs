@@ -23,7 +23,7 @@ namespace Valvato.Vistable.Touch.UserCell
             {
                 // Any failure, including a null shape, yields an empty string instead of an
                 // exception.
-                return shp.get_UniqueID(1);
+                return shp.get_UniqueID((short)Microsoft.Office.Interop.Visio.VisUniqueIDArgs.visGetOrMakeGUID);
             }
             catch (Exception exc)
             {
