@@ -163,8 +163,7 @@ namespace Valvato.Vistable.BasicObjectProperties
                 try {
                     if (VisioShape.get_CellExists("User." + Vistable.TypeLibrary.UserCellNames.UserCellName(Vistable.TypeLibrary.UserCellNames.UserCells.is_flow_object), (short)Microsoft.Office.Interop.Visio.VisExistsFlags.visExistsAnywhere) == 0) {
                         try {
-                            rValue = false;
-                            return rValue;
+                            return false;
                         }
                         catch (Exception ex) {
                         }
