@@ -87,23 +87,23 @@ Public NotInheritable Class Utils
 
         'I3DType
         If TypeOf source Is I3DType AndAlso TypeOf target Is I3DType Then
-            Dim _3dType = CType(target, I3DType)
+            Dim type3D = CType(target, I3DType)
 
-            _3dType.Visible = If(CType(source, I3DType).Visible, _3dType.Visible)
-            _3dType.Transparent = If(CType(source, I3DType).Transparent, _3dType.Transparent)
-            _3dType.Shadow = If(CType(source, I3DType).Shadow, _3dType.Shadow)
+            type3D.Visible = If(CType(source, I3DType).Visible, type3D.Visible)
+            type3D.Transparent = If(CType(source, I3DType).Transparent, type3D.Transparent)
+            type3D.Shadow = If(CType(source, I3DType).Shadow, type3D.Shadow)
         End If
 
         'IFileAssetType (3D Objects)
         If TypeOf source Is IFileAssetType AndAlso TypeOf target Is IFileAssetType Then
-            Dim _fileAssetType = CType(target, IFileAssetType)
+            Dim fileAssetType = CType(target, IFileAssetType)
 
             ' Files are appended to the target's existing list, and the same asset instances are
             ' shared, not copied. A second call adds duplicates. Paths that are empty or only
             ' whitespace are skipped.
             For Each file In CType(source, IFileAssetType).Files
                 If (file.Path.Trim.Length > 0) Then
-                    _fileAssetType.Files.Add(file)
+                    fileAssetType.Files.Add(file)
                 End If
             Next
 
@@ -111,13 +111,13 @@ Public NotInheritable Class Utils
 
         'IAttributesType (Attributes, Properties)
         If TypeOf source Is IAttributeType AndAlso TypeOf target Is IAttributeType Then
-            Dim _attributeTYpe = CType(target, IAttributeType)
+            Dim attributeType = CType(target, IAttributeType)
 
             If CType(source, IAttributeType).Attributes IsNot Nothing Then
                 For Each item As ILayoutObjectAttribute In CType(source, IAttributeType).Attributes.Values
                     ' Attributes are cloned, so editing the target's attributes does not change
                     ' the source.
-                    _attributeTYpe.AttributesAdd(CType(item.Clone, ILayoutObjectAttribute))
+                    attributeType.AttributesAdd(CType(item.Clone, ILayoutObjectAttribute))
                 Next
             End If
 
