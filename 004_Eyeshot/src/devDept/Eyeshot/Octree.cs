@@ -289,8 +289,8 @@ namespace devDept.Eyeshot
         void RemoveChildrenIndices(Octant node, BackgroundWorker worker)
         {
             // Remove Set of indices stored in children from its parent's list
-            HashSet<int> cellsToRemove = GetChildrenIndices(node);
-            node._elements.ExceptWith(cellsToRemove);
+            HashSet<int> childIndices = GetChildrenIndices(node);
+            node._elements.ExceptWith(childIndices);
 
             _processedNodes++;
 

@@ -279,10 +279,10 @@ namespace devDept.Eyeshot
 			wasOverToolbarButton = false;
 			// Every visible toolbar is offered the click, not only the first hit. The result is
 			// ORed so that any click on a button suppresses MouseUpAction.
-			foreach(ToolBar toolbars in viewport.ToolBars)
+			foreach(ToolBar toolbar in viewport.ToolBars)
 			{
-				if (toolbars.Visible)
-                    wasOverToolbarButton |= toolbars.OnClickButton(this, e, OnToolBarButtonClick);
+				if (toolbar.Visible)
+                    wasOverToolbarButton |= toolbar.OnClickButton(this, e, OnToolBarButtonClick);
 
 			}
 			
@@ -762,9 +762,9 @@ namespace devDept.Eyeshot
 
                 AddLogicalChild(value);
 
-                // The name is misleading: this is true when the new list differs from the old one.
-                // In that case the collection-changed handler is attached to the new list.
-                bool sameValue = viewports != value;
+                // True when the new list differs from the old one. In that case the
+                // collection-changed handler is attached to the new list.
+                bool viewportsChanged = viewports != value;
 				// Viewports are initialized only when an existing empty list is replaced by a
 				// non-empty one. A null old or new list skips initialization.
 				bool initializeViewports = viewports != null && value != null && viewports.Count == 0 && value.Count > 0;
@@ -777,7 +777,7 @@ namespace devDept.Eyeshot
                 // Init runs on every assignment, including when the same list is assigned again.
                 viewports.Init(this);
 
-				if (sameValue)
+				if (viewportsChanged)
 					viewports.CollectionChanged += OnViewportsCollectionChanged;
 			}
 		}
@@ -949,16 +949,16 @@ namespace devDept.Eyeshot
             if (Viewports.Count == 0 || renderContext == null)
                 return;
 
-            IList<Entity> eL = Entities.GetEntityList();
+            IList<Entity> entityList = Entities.GetEntityList();
 
             // Render content is built only when there are entities, some viewport has shadows, and
             // both the entities and the context are ready. Errors are reported to the window and
             // to ErrorOccurred instead of being thrown.
-            if (eL.Count > 0 && AnyViewportHasShadow() && IsEntitiesReady() && IsContextReady())
+            if (entityList.Count > 0 && AnyViewportHasShadow() && IsEntitiesReady() && IsContextReady())
             {
                 try
                 {
-                    renderer.CreateContent(RendererVersion, eL, entities.boxMin, entities.boxMax, this);
+                    renderer.CreateContent(RendererVersion, entityList, entities.boxMin, entities.boxMax, this);
 
                     SuppressFirstWait();
                     
