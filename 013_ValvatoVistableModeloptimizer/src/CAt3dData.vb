@@ -1025,7 +1025,7 @@ Public Class CAt3dData
         ' the conversion to the bytes handed to the native side.
         Dim textEncoding As Encoding = Encoding.Default
         Dim relative As Double
-        Dim write3dX As Integer
+        Dim writeMetafile As Integer
 
         ' With nothing loaded there is nothing to write, so the method only clears the buffer flag
         ' and returns.
@@ -1067,10 +1067,10 @@ Public Class CAt3dData
         End If
 
         ' The 3D Metafile options apply to both the ASCII and the binary variant.
-        write3dX = 0
-        If writeType = At3dPrototypes.At3d_OutType.OUTTYPE_3DMETAFILE_ASCII Then write3dX = 1
-        If writeType = At3dPrototypes.At3d_OutType.OUTTYPE_3DMETAFILE_BINARY Then write3dX = 1
-        If write3dX = 1 Then
+        writeMetafile = 0
+        If writeType = At3dPrototypes.At3d_OutType.OUTTYPE_3DMETAFILE_ASCII Then writeMetafile = 1
+        If writeType = At3dPrototypes.At3d_OutType.OUTTYPE_3DMETAFILE_BINARY Then writeMetafile = 1
+        If writeMetafile = 1 Then
             At3dPrototypes.At3d_WriteFlag(80, outType3dmf)
             At3dPrototypes.At3d_WriteFlag(119, pixelFlag3dmf)
         End If

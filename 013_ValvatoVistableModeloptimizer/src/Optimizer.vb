@@ -17,7 +17,7 @@ Public Class Optimizer
     ''' Shared, so all Optimizer instances see the data from the most recent Analyse call.
     ''' </summary>
     Private Shared _at3dData As CAt3dData
-    Private Shared AE As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
+    Private Shared ascii As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
     Private _TotalPolygons As Long
     Private __layers As List(Of ILayer)
     Private __smallLayers As List(Of ILayer)
@@ -142,7 +142,7 @@ Public Class Optimizer
 
         For Each l As ILayer In _layers
             If l.TransparencySet Then
-                data3D(1).name = AE.GetString(l.LayerName)
+                data3D(1).name = ascii.GetString(l.LayerName)
                 Transfer_Material_FromDll(1, data3D)
                 data3D(1).transparency1 = l.Transparency
                 l.TransparencyReset()
@@ -170,7 +170,7 @@ Public Class Optimizer
 
             If Not smallLayer.Contains(l) Then
                 If l.RGBSet Then
-                    data3D(1).name = AE.GetString(l.LayerName)
+                    data3D(1).name = ascii.GetString(l.LayerName)
                     Transfer_Material_FromDll(1, data3D)
                     If l.RGBSet Then
                         data3D(1).colorRGB = l.ColorRGB
@@ -215,7 +215,7 @@ Public Class Optimizer
                 Exit For
             End If
 
-            data3D(i).name = AE.GetString(l.LayerName)
+            data3D(i).name = ascii.GetString(l.LayerName)
 
             ' Layers below 0.02% of the scene extent on the tested axes are left as they are.
             ' Layers that are already coloured are skipped, so the saved original colour is never
@@ -252,7 +252,7 @@ Public Class Optimizer
                 If Not l.TransparencySet Then
                     ' Shrinks the buffer back to two elements; only slot 1 is used from here on.
                     ReDim data3D(1)
-                    data3D(1).name = AE.GetString(l.LayerName)
+                    data3D(1).name = ascii.GetString(l.LayerName)
                     Transfer_Material_FromDll(1, data3D)
                     ' The original transparency is stored only once, so ResetTranspOfLayers can
                     ' restore it after repeated calls.
@@ -273,7 +273,7 @@ Public Class Optimizer
 
     Public Sub DeleteSmallLayers()
         ' delete the selected small layers
-        Dim clDelete As Collection
+        Dim layersToDelete As Collection
 
         If _smallLayers Is Nothing Then
             ' nothing to do
@@ -282,14 +282,14 @@ Public Class Optimizer
         Else
             ' The layers are collected first, because removing items from _smallLayers inside its
             ' own For Each would throw. Collection is 1-based, hence the loop from 1.
-            clDelete = New Collection
+            layersToDelete = New Collection
             For Each l As ILayer In _smallLayers
                 At3dPrototypes.At3d_DeleteLayer(l.LayerName(0))
-                clDelete.Add(l)
+                layersToDelete.Add(l)
             Next
-            For i As Integer = 1 To clDelete.Count
-                Me._smallLayers.Remove(clDelete(i))
-                Me._layers.Remove(clDelete(i))
+            For i As Integer = 1 To layersToDelete.Count
+                Me._smallLayers.Remove(layersToDelete(i))
+                Me._layers.Remove(layersToDelete(i))
             Next
         End If
 
@@ -386,7 +386,7 @@ Public Class Optimizer
     ''' value is a Short, so each division rounds to a whole number. With value 5: under 50 layers
     ''' 1.25 -&gt; 1, under 100 layers 2.5 -&gt; 2.
     ''' </summary>
-    Private Function getSmallLayers(value As Short, ByRef ls As List(Of ILayer)) As Long 'new smalllayer
+    Private Function getSmallLayers(value As Short, ByRef selectedLayers As List(Of ILayer)) As Long 'new smalllayer
         ' value is in percent
 
         If _layers.Count < 50 Then
@@ -400,7 +400,7 @@ Public Class Optimizer
         For Each l As ILayer In _layers
             'try to capture the almost flat and blade like objects like remains of boarding and cantilever
             If Me.TotalPolygons < 20000 AndAlso SizeOfLayer(l, _bounds) < 2 * value AndAlso l.FaceCount > Me.TotalPolygons / 500 Then
-                ls.Add(l)
+                selectedLayers.Add(l)
             End If
             'smallest
             If l.MeshSize.X < 0.0005 * value * _bounds.X Then
@@ -419,32 +419,32 @@ Public Class Optimizer
                     'very small, irrespective of polygon count
                     If TotalPolygons < 20000 Then
                         If l.FaceCount > Me.TotalPolygons / 500 Or value <= 3 Or SizeOfLayer(l, _bounds) <= value / 5.5 Then
-                            ls.Add(l)
+                            selectedLayers.Add(l)
                         End If
                     Else
                         ' With 100000 faces and value 5 the face limit is 100000 / 125 = 800.
                         If l.FaceCount > Me.TotalPolygons / (value ^ 3) Or value <= 3 Or SizeOfLayer(l, _bounds) <= value / 10 Then
-                            ls.Add(l)
+                            selectedLayers.Add(l)
                         End If
                     End If
                 Else
                     'small, irrespective of polygon count
                     If TotalPolygons < 20000 Then
                         If l.FaceCount > Me.TotalPolygons / 500 Or value <= 3 Or SizeOfLayer(l, _bounds) <= value / 2 Then
-                            ls.Add(l)
+                            selectedLayers.Add(l)
                         End If
                     Else
                         ' 5 ^ 1.4 is about 9.5, so with 100000 faces a layer needs more than about
                         ' 10500 faces.
                         If l.FaceCount > Me.TotalPolygons / (value ^ 1.4) Or value <= 3 Or SizeOfLayer(l, _bounds) <= value / 2 Then
-                            ls.Add(l)
+                            selectedLayers.Add(l)
                         End If
                     End If
                 End If
             End If
         Next
 
-        Return ls.Count
+        Return selectedLayers.Count
 
     End Function
 
@@ -485,23 +485,23 @@ Public Class Optimizer
 
         'for tower like things (grid)
         If result < 0.1 Then
-            Dim intEntry(4) As Integer
-            Dim dblCordEntry(5) As Double
-            Dim dblCord(5) As Double
-            At3dPrototypes.At3d_GetObjectMinMax(dblCord(0))
-            At3dPrototypes.At3d_Get_Layer_MinMax(l.LayerName(0), intEntry(0), dblCordEntry(0))
+            Dim layerCounts(4) As Integer
+            Dim layerMinMax(5) As Double
+            Dim sceneMinMax(5) As Double
+            At3dPrototypes.At3d_GetObjectMinMax(sceneMinMax(0))
+            At3dPrototypes.At3d_Get_Layer_MinMax(l.LayerName(0), layerCounts(0), layerMinMax(0))
 
-            If dblCordEntry(1) > dblCord(0) + 0.98 * (Math.Abs(dblCord(1) - dblCord(0))) Then
+            If layerMinMax(1) > sceneMinMax(0) + 0.98 * (Math.Abs(sceneMinMax(1) - sceneMinMax(0))) Then
                 result = 1
-            ElseIf dblCordEntry(0) < dblCord(0) + 0.02 * (Math.Abs(dblCord(1) - dblCord(0))) Then
+            ElseIf layerMinMax(0) < sceneMinMax(0) + 0.02 * (Math.Abs(sceneMinMax(1) - sceneMinMax(0))) Then
                 result = 1
-            ElseIf dblCordEntry(3) > dblCord(2) + 0.98 * (Math.Abs(dblCord(3) - dblCord(2))) Then
+            ElseIf layerMinMax(3) > sceneMinMax(2) + 0.98 * (Math.Abs(sceneMinMax(3) - sceneMinMax(2))) Then
                 result = 1
-            ElseIf dblCordEntry(2) < dblCord(2) + 0.02 * (Math.Abs(dblCord(3) - dblCord(2))) Then
+            ElseIf layerMinMax(2) < sceneMinMax(2) + 0.02 * (Math.Abs(sceneMinMax(3) - sceneMinMax(2))) Then
                 result = 1
-            ElseIf dblCordEntry(5) > dblCord(4) + 0.98 * (Math.Abs(dblCord(5) - dblCord(4))) Then
+            ElseIf layerMinMax(5) > sceneMinMax(4) + 0.98 * (Math.Abs(sceneMinMax(5) - sceneMinMax(4))) Then
                 result = 1
-            ElseIf dblCordEntry(4) < dblCord(4) + 0.02 * (Math.Abs(dblCord(5) - dblCord(4))) Then
+            ElseIf layerMinMax(4) < sceneMinMax(4) + 0.02 * (Math.Abs(sceneMinMax(5) - sceneMinMax(4))) Then
                 result = 1
             End If
         End If

@@ -202,21 +202,21 @@ Public Module Services
     ''' </summary>
     Public Sub Transfer_Material_FromDll(index As Integer, dataList() As CAt3dData.Data_3D)
 
-        Dim tmp(0 To 79) As Byte
-        Dim strMaterial As New System.Text.ASCIIEncoding
+        Dim nameBytes(0 To 79) As Byte
+        Dim ascii As New System.Text.ASCIIEncoding
 
         ' GetBytes replaces the 80-byte array with one exactly as long as the name, non-ASCII
-        ' characters becoming '?'; an empty name makes tmp(0) throw.
-        tmp = strMaterial.GetBytes(dataList(index).name)
+        ' characters becoming '?'; an empty name makes nameBytes(0) throw.
+        nameBytes = ascii.GetBytes(dataList(index).name)
 
         ' Each call reads one At3d_MaterialSet setting into the matching field of dataList(index).
-        Call At3dPrototypes.At3d_GetMaterial_F3(tmp(0), At3dPrototypes.At3d_MaterialSet.At3d_DiffuseColor_F3,
+        Call At3dPrototypes.At3d_GetMaterial_F3(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_DiffuseColor_F3,
                                                 dataList(index).colorRGB.red)
-        Call At3dPrototypes.At3d_GetMaterial_F1(tmp(0), At3dPrototypes.At3d_MaterialSet.At3d_Transparency1_F1,
+        Call At3dPrototypes.At3d_GetMaterial_F1(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_Transparency1_F1,
                                                 dataList(index).transparency1)
-        Call At3dPrototypes.At3d_GetMaterial_F3(tmp(0), At3dPrototypes.At3d_MaterialSet.At3d_Transparency_F3,
+        Call At3dPrototypes.At3d_GetMaterial_F3(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_Transparency_F3,
                                                 dataList(index).transparencyRGB.red)
-        Call At3dPrototypes.At3d_GetMaterial_I1(tmp(0), At3dPrototypes.At3d_MaterialSet.At3d_DoubleSided_I1,
+        Call At3dPrototypes.At3d_GetMaterial_I1(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_DoubleSided_I1,
                                                 dataList(index).doubleSided)
     End Sub
 
@@ -225,12 +225,12 @@ Public Module Services
     ''' </summary>
     Public Sub Transfer_Material_ToDll(index As Integer, dataList() As CAt3dData.Data_3D)
 
-        Dim strMaterial As New System.Text.ASCIIEncoding
-        Dim tmp(0 To 79) As Byte
+        Dim ascii As New System.Text.ASCIIEncoding
+        Dim nameBytes(0 To 79) As Byte
         Dim colOption As Integer = 0
 
         ' Same name encoding and non-empty name requirement as in Transfer_Material_FromDll.
-        tmp = strMaterial.GetBytes(dataList(index).name)
+        nameBytes = ascii.GetBytes(dataList(index).name)
 
         Dim RGBColorSet As Integer = 1
         Dim trans As Short = 1
@@ -255,16 +255,16 @@ Public Module Services
 
         If colOption = 1 Then
 
-            Call At3dPrototypes.At3d_SetMaterial_F3(tmp(0), At3dPrototypes.At3d_MaterialSet.At3d_DiffuseColor_F3, dataList(index).colorRGB.red)
+            Call At3dPrototypes.At3d_SetMaterial_F3(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_DiffuseColor_F3, dataList(index).colorRGB.red)
         End If
 
         If trans = 1 Then
-            Call At3dPrototypes.At3d_SetMaterial_F1(tmp(0), At3dPrototypes.At3d_MaterialSet.At3d_Transparency1_F1, dataList(index).transparency1)
+            Call At3dPrototypes.At3d_SetMaterial_F1(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_Transparency1_F1, dataList(index).transparency1)
         Else
-            Call At3dPrototypes.At3d_SetMaterial_F3(tmp(0), At3dPrototypes.At3d_MaterialSet.At3d_Transparency_F3, dataList(index).transparencyRGB.red)
+            Call At3dPrototypes.At3d_SetMaterial_F3(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_Transparency_F3, dataList(index).transparencyRGB.red)
         End If
 
-        Call At3dPrototypes.At3d_SetMaterial_I1(tmp(0), At3dPrototypes.At3d_MaterialSet.At3d_DoubleSided_I1, dataList(index).doubleSided)
+        Call At3dPrototypes.At3d_SetMaterial_I1(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_DoubleSided_I1, dataList(index).doubleSided)
 
     End Sub
 

@@ -870,16 +870,16 @@ Public Shared Function RetrieveCurrentPicture(data As CAt3dData, initialWidthAnd
     lockedBitmap.UnlockBits()
 
     'Now crop the original near of the object
-    'Save defaultRec and new rec 
+    'Save croppedImage and new rec 
     Dim newRec As New Rectangle(New Point(minX, minY), New Size(maxX - minX + 1, maxY - minY + 1))
-    Dim defaultRec = FailbackImage()
+    Dim croppedImage = FailbackImage()
     Try
-        defaultRec = New Bitmap(newRec.Width, newRec.Height)
+        croppedImage = New Bitmap(newRec.Width, newRec.Height)
     Catch
     End Try
 
-    Using defaultRecGraphics As Graphics = Graphics.FromImage(defaultRec)
-        defaultRecGraphics.DrawImage(bm,
+    Using croppedGraphics As Graphics = Graphics.FromImage(croppedImage)
+        croppedGraphics.DrawImage(bm,
                                      New Rectangle(0, 0, newRec.Width, newRec.Height),
                                      newRec, GraphicsUnit.Pixel)
         bm.Dispose()
@@ -887,11 +887,11 @@ Public Shared Function RetrieveCurrentPicture(data As CAt3dData, initialWidthAnd
 
     ' Black is the background set above, so everything outside the model becomes transparent in
     ' the returned image.
-    defaultRec.MakeTransparent(Color.Black)
+    croppedImage.MakeTransparent(Color.Black)
 
     watch.Stop()
     Console.WriteLine("RetrieveCurrentPicture overall ms=" & watch.ElapsedMilliseconds)
-    Return defaultRec
+    Return croppedImage
 End Function
 
 ''' <summary>
@@ -968,38 +968,38 @@ Public Shared Function ConvertByFileExtension(inNames As List(Of String), outNam
         at3dData.relocateTexturesFlag = 0
     End If
 
-    Dim ii As Integer
+    Dim fileIndex As Integer
     For Each inFile In inNames
         at3dData.fileLoaded = 0
         ' Clears the scene so each output holds only its own input.
         At3d_Clear()
 
         Try
-            ReadFile(inNames(ii), at3dData, True, 1, False)
+            ReadFile(inNames(fileIndex), at3dData, True, 1, False)
         Catch ex As Exception
-            allerror &= inNames(ii) & ": " & ex.ToString() & vbNewLine
-            ' ii advances on both paths, so inNames(ii) and outNames(ii) stay on the same pair as
-            ' inFile.
-            ii += 1
+            allerror &= inNames(fileIndex) & ": " & ex.ToString() & vbNewLine
+            ' fileIndex advances on both paths, so inNames(fileIndex) and outNames(fileIndex) stay on
+            ' the same pair as inFile.
+            fileIndex += 1
             Continue For
         End Try
         at3dData.fileLoaded = 1
 
         If isVRMLtoOBJ Then
-            allerror &= ApplyVrmlToObjTransformationAndSave(at3dData, outNames(ii), False)
+            allerror &= ApplyVrmlToObjTransformationAndSave(at3dData, outNames(fileIndex), False)
         ElseIf toOBJ Then
-            allerror &= ApplObjToVrmlTransformationAndSave(at3dData, outNames(ii))
+            allerror &= ApplObjToVrmlTransformationAndSave(at3dData, outNames(fileIndex))
         Else
             Try
-                SaveFile(outNames(ii), at3dData)
+                SaveFile(outNames(fileIndex), at3dData)
             Catch ex As Exception
                 Logger.Instance.Write(ex.ToString())
-                allerror &= outNames(ii) & ": " & ex.ToString() & vbNewLine
+                allerror &= outNames(fileIndex) & ": " & ex.ToString() & vbNewLine
             End Try
         End If
-        ' Reported before ii advances, so four files give 0, 25, 50 and 75.
-        RaiseEvent ConversionProgress(CInt(ii / inNames.Count * 100))
-        ii += 1
+        ' Reported before fileIndex advances, so four files give 0, 25, 50 and 75.
+        RaiseEvent ConversionProgress(CInt(fileIndex / inNames.Count * 100))
+        fileIndex += 1
     Next
 
     ' Flag 120 is cleared again before the session is closed.
@@ -1069,7 +1069,7 @@ Private Shared Sub GenerateObjAlphaMap(objFilePath As String)
 
     Dim mtlLines As String() = mtlFile.Split(vbCrLf)
 
-    Dim d As New Dictionary(Of String, Tuple(Of String, String))
+    Dim alphaMaps As New Dictionary(Of String, Tuple(Of String, String))
     For Each line As String In mtlLines
         'remove newlines
         line = line.Replace(vbLf, "")
@@ -1097,21 +1097,21 @@ Private Shared Sub GenerateObjAlphaMap(objFilePath As String)
         End If
         Dim texAlphaFile As String = DetectAlphaAndCreateMapD(texFile)
 
-        If Not String.IsNullOrWhiteSpace(texAlphaFile) AndAlso Not d.ContainsKey(texName) Then
+        If Not String.IsNullOrWhiteSpace(texAlphaFile) AndAlso Not alphaMaps.ContainsKey(texName) Then
             ' map_d keeps the directory part of the map_Kd entry, so "tex/wall.png" gets
             ' "tex/wall-alpha.png". The dictionary handles each texture name once.
-            d.Add(texName, Tuple.Create(texName, IO.Path.Combine(IO.Path.GetDirectoryName(texName), IO.Path.GetFileName(texAlphaFile))))
+            alphaMaps.Add(texName, Tuple.Create(texName, IO.Path.Combine(IO.Path.GetDirectoryName(texName), IO.Path.GetFileName(texAlphaFile))))
         End If
     Next
 
     ' Without an alpha map the .mtl is left untouched.
-    If d.Values.Count = 0 Then
+    If alphaMaps.Values.Count = 0 Then
         Return
     End If
 
-    For Each kvp In d.Values
+    For Each alphaMap In alphaMaps.Values
         'assuming there is only one map_Kd statement in the file
-        mtlFile = mtlFile.Replace(kvp.Item1, kvp.Item1 & vbCrLf & "map_d " & kvp.Item2)
+        mtlFile = mtlFile.Replace(alphaMap.Item1, alphaMap.Item1 & vbCrLf & "map_d " & alphaMap.Item2)
     Next
 
 
