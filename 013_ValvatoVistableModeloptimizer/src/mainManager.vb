@@ -561,14 +561,14 @@ Public Shared Sub SetMaterialShininess()
 End Sub
 
 Public Shared Sub ParallelView()
-    At3d_ViewType(1)
+    At3d_ViewType(TypeLibrary.ViewType.parallel)
 End Sub
 
 Public Shared Sub RestoreView()
     Dim distance As Double
     At3d_GetCameraInitialDistance(distance)
     At3d_SetCameraDistance(distance)
-    At3d_ViewType(0)
+    At3d_ViewType(TypeLibrary.ViewType.perspective)
 End Sub
 
 Private Shared Function getFileTypeFlag(fileName As String) As At3d_InType
