@@ -37,10 +37,10 @@ Public Class ModuleManipulator
         ' The bin file name depends on the type library minor version, so each Visio version
         ' gets its own file.
         Dim binPath As String = IO.Path.Combine(uniqueDirectoryPath, Models.Core.DataObjectSerializer.VisioAssetFileName(app.TypelibMinorVersion))
-        Dim pnlPath As String = IO.Path.Combine(uniqueDirectoryPath, "module.png")
+        Dim pngPath As String = IO.Path.Combine(uniqueDirectoryPath, "module.png")
         ' Old outputs are removed first so the zip entries below start from a fresh bundle;
         ' any file that cannot be deleted aborts the run.
-        If Not DeleteAssets(vtlPath, vsdPath, binPath, pnlPath) Then
+        If Not DeleteAssets(vtlPath, vsdPath, binPath, pngPath) Then
             Return False
         End If
 
@@ -163,7 +163,7 @@ Public Class ModuleManipulator
         End Try
 
         Try
-            destinationPage.Export(pnlPath)
+            destinationPage.Export(pngPath)
         Catch ex As Exception
             Log(ex.ToString)
             Return False

@@ -10,8 +10,8 @@ Public Class ReadPictureFromShapeService
         Dim data As String
         data = Valvato.Vistable.Touch.UserCell.UserCell.LeseNutzerZelle(shp, UserCellNamePictureFileData, True, "", False)
         Dim Daten() As Byte
-        Dim absender As String
-        Dim folder As String
+        Dim hashFolder As String
+        Dim filePath As String
         Dim dateiname As String
 
         Try
@@ -30,28 +30,28 @@ Public Class ReadPictureFromShapeService
 
         ' The folder is named after the hash of the encoded data, so the same picture data always
         ' maps to the same folder.
-        absender = GetInt64HashCode(data)
+        hashFolder = GetInt64HashCode(data)
 
 
         ' A blank file name writes nothing and returns "".
         If pictureFileName.Trim.Length > 0 Then
 
-            If Not System.IO.Directory.Exists(System.IO.Path.Combine(System.IO.Path.GetTempPath, "visTABLEtouch", "LayoutImages", absender)) Then
+            If Not System.IO.Directory.Exists(System.IO.Path.Combine(System.IO.Path.GetTempPath, "visTABLEtouch", "LayoutImages", hashFolder)) Then
                 Try
-                    System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetTempPath, "visTABLEtouch", "LayoutImages", absender))
+                    System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetTempPath, "visTABLEtouch", "LayoutImages", hashFolder))
                 Catch ex As Exception
                     Return ""
                 End Try
             End If
 
             dateiname = pictureFileName
-            Dim baseFolder As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, "visTABLEtouch", "LayoutImages", absender)
+            Dim baseFolder As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, "visTABLEtouch", "LayoutImages", hashFolder)
             Try
                 ' The trailing separator keeps a sibling such as "...\123x" from passing the
                 ' prefix test for "...\123". Names that lead out of the folder return "".
                 Dim baseFull As String = System.IO.Path.GetFullPath(baseFolder).TrimEnd(System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar) & System.IO.Path.DirectorySeparatorChar
-                folder = System.IO.Path.GetFullPath(System.IO.Path.Combine(baseFolder, dateiname))
-                If Not folder.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase) Then
+                filePath = System.IO.Path.GetFullPath(System.IO.Path.Combine(baseFolder, dateiname))
+                If Not filePath.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase) Then
                     Return ""
                 End If
             Catch ex As Exception
@@ -59,13 +59,13 @@ Public Class ReadPictureFromShapeService
             End Try
             ' An existing non-empty file is reused, because its folder is keyed by the data's
             ' hash.
-            If System.IO.File.Exists(folder) AndAlso New System.IO.FileInfo(folder).Length > 0 Then
-                Return folder
+            If System.IO.File.Exists(filePath) AndAlso New System.IO.FileInfo(filePath).Length > 0 Then
+                Return filePath
             End If
 
             Try
                 ' FileMode.Create truncates a leftover empty file.
-                Using stream As New System.IO.FileStream(folder, System.IO.FileMode.Create)
+                Using stream As New System.IO.FileStream(filePath, System.IO.FileMode.Create)
                     Using writer As New System.IO.BinaryWriter(stream)
                         writer.Write(Daten)
                     End Using
@@ -75,8 +75,8 @@ Public Class ReadPictureFromShapeService
             End Try
 
             ' Empty decoded data gives a zero-length file and returns "".
-            If System.IO.File.Exists(folder) AndAlso New System.IO.FileInfo(folder).Length > 0 Then
-                Return folder
+            If System.IO.File.Exists(filePath) AndAlso New System.IO.FileInfo(filePath).Length > 0 Then
+                Return filePath
             End If
 
         End If

@@ -108,8 +108,8 @@ Public Class SafetyObject
     ''' </summary>
     Public Sub PrepareSize(lo As ILayoutObject)
         If Not (Me._shp Is Nothing) Then
-            Dim vS As IVisioVisTABLEBasicObject = New visTABLEBasicObject(Me._shp)
-            DirectCast(lo, IResourceType).OriginalSafetySize = New Cartesian3Dimension(vS.Width, vS.Length)
+            Dim safetyArea As IVisioVisTABLEBasicObject = New visTABLEBasicObject(Me._shp)
+            DirectCast(lo, IResourceType).OriginalSafetySize = New Cartesian3Dimension(safetyArea.Width, safetyArea.Length)
             Minimize()
         End If
     End Sub
@@ -134,26 +134,26 @@ Public Class SafetyObject
                             VistableBasicObjectProperties.SetHeightVisio(Me._shp, 0.00001)
 
                             Try
-                                Dim zz As String = Me._shp.Cells("pinx").FormulaU
+                                Dim pinFormula As String = Me._shp.Cells("pinx").FormulaU
                                 ' Pin formulas ending in "Width*k" or "Height*k" with k > 1 are
                                 ' recentred. For example, "=Sheet.5!Width*1.2" becomes
-                                ' "=Sheet.5!Width*0.5". InStr is 1-based, hence w - 1. The search
+                                ' "=Sheet.5!Width*0.5". InStr is 1-based, hence factorStart - 1. The search
                                 ' is case-sensitive.
-                                Dim w As Integer = InStr(zz, "Width*")
-                                If w > 0 Then
-                                    If Double.Parse(zz.Substring(w - 1 + Len("width*")), System.Globalization.CultureInfo.InvariantCulture) > 1 Then
-                                        zz = Microsoft.VisualBasic.Left(zz, w - 1)
-                                        zz += "Width*0.5"
-                                        Me._shp.Cells("pinx").FormulaU = zz
+                                Dim factorStart As Integer = InStr(pinFormula, "Width*")
+                                If factorStart > 0 Then
+                                    If Double.Parse(pinFormula.Substring(factorStart - 1 + Len("width*")), System.Globalization.CultureInfo.InvariantCulture) > 1 Then
+                                        pinFormula = Microsoft.VisualBasic.Left(pinFormula, factorStart - 1)
+                                        pinFormula += "Width*0.5"
+                                        Me._shp.Cells("pinx").FormulaU = pinFormula
                                     End If
                                 End If
-                                zz = Me._shp.Cells("piny").FormulaU
-                                w = InStr(zz, "Height*")
-                                If w > 0 Then
-                                    If Double.Parse(zz.Substring(w - 1 + Len("height*")), System.Globalization.CultureInfo.InvariantCulture) > 1 Then
-                                        zz = Microsoft.VisualBasic.Left(zz, w - 1)
-                                        zz += "Height*0.5"
-                                        Me._shp.Cells("piny").FormulaU = zz
+                                pinFormula = Me._shp.Cells("piny").FormulaU
+                                factorStart = InStr(pinFormula, "Height*")
+                                If factorStart > 0 Then
+                                    If Double.Parse(pinFormula.Substring(factorStart - 1 + Len("height*")), System.Globalization.CultureInfo.InvariantCulture) > 1 Then
+                                        pinFormula = Microsoft.VisualBasic.Left(pinFormula, factorStart - 1)
+                                        pinFormula += "Height*0.5"
+                                        Me._shp.Cells("piny").FormulaU = pinFormula
                                     End If
                                 End If
                             Catch ex As Exception
@@ -223,11 +223,11 @@ Public Class SafetyObject
 
                     ' Undoes PrepareSize: the stored millimetres are written back, width from
                     ' Width and height from Length.
-                    Dim s As Cartesian3Dimension = DirectCast(lo, IResourceType).OriginalSafetySize
+                    Dim originalSize As Cartesian3Dimension = DirectCast(lo, IResourceType).OriginalSafetySize
                     Me._shp.CellsSRC(VisSectionIndices.visSectionObject, VisRowIndices.visRowXFormOut, VisCellIndices.visXFormWidth).ResultIU =
-                        Units.MmToInternal(s.Width)
+                        Units.MmToInternal(originalSize.Width)
                     Me._shp.CellsSRC(VisSectionIndices.visSectionObject, VisRowIndices.visRowXFormOut, VisCellIndices.visXFormHeight).ResultIU =
-                        Units.MmToInternal(s.Length)
+                        Units.MmToInternal(originalSize.Length)
                 End If
         End Select
     End Sub

@@ -156,7 +156,7 @@ Partial Public Class visTABLEBasicObject
             ' When there is no shape, this unfilled box is what gets returned or converted.
             Dim box As New BoundingBox2D()
             If shp IsNot Nothing Then
-                box = DirectCast(bBoxShp(args), BoundingBox2D)
+                box = DirectCast(ReadBoundingBox(args), BoundingBox2D)
             End If
             ' Each side is converted to millimetres on its own and then narrowed to Single.
             If convertToMm Then
@@ -176,7 +176,7 @@ Partial Public Class visTABLEBasicObject
     ''' If the first call throws, all four sides stay 0, so right - left is 0 and the retry
     ''' below does not run.
     ''' </summary>
-    Private Function bBoxShp(ByVal Flags As Integer) As IBoundingBoxResult
+    Private Function ReadBoundingBox(ByVal Flags As Integer) As IBoundingBoxResult
         Dim left As Double
         Dim right As Double
         Dim top As Double

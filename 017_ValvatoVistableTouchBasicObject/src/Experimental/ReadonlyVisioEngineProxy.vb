@@ -21,15 +21,15 @@ Namespace Experimental
         '''' <inheritdoc />
         Public ReadOnly Property NetworkName As String Implements ILegacyVisioProxy.NetworkName
             Get
-                Dim networkType As String = ""
+                Dim result As String = ""
                 Try
                     ' Any failure while reading the user cell is reported as an empty network
                     ' name.
-                    networkType = LeseNutzerZelle(_vto.GivenObject, UserCellNames.UserCellName(UserCellNames.UserCells.Network), True, "", False)
+                    result = LeseNutzerZelle(_vto.GivenObject, UserCellNames.UserCellName(UserCellNames.UserCells.Network), True, "", False)
                 Catch ex As Exception
-                    networkType = ""
+                    result = ""
                 End Try
-                Return networkType
+                Return result
             End Get
         End Property
 
@@ -62,15 +62,15 @@ Namespace Experimental
                 ' This throws InvalidCastException if the wrapped object does not implement
                 ' IFlowPointProvider. The point is converted as stored, with no unit conversion or
                 ' rounding.
-                Dim i As System.Windows.Point = CType(_vto, IFlowPointProvider).FlowPointIn
-                Return New Position(CType(i.X, Double?), CType(i.Y, Double?))
+                Dim flowPoint As System.Windows.Point = CType(_vto, IFlowPointProvider).FlowPointIn
+                Return New Position(CType(flowPoint.X, Double?), CType(flowPoint.Y, Double?))
             End Get
         End Property
 
         Public ReadOnly Property FlowPointOutRelative As Position Implements ILegacyVisioProxy.FlowPointOutRelative
             Get
-                Dim i As System.Windows.Point = CType(_vto, IFlowPointProvider).FlowPointOut
-                Return New Position(CType(i.X, Double?), CType(i.Y, Double?))
+                Dim flowPoint As System.Windows.Point = CType(_vto, IFlowPointProvider).FlowPointOut
+                Return New Position(CType(flowPoint.X, Double?), CType(flowPoint.Y, Double?))
             End Get
         End Property
 
@@ -187,9 +187,9 @@ Namespace Experimental
             If (shp Is Nothing) Then
                 shape = Nothing
             Else
-                For Each _shape As Shape In shp.Shapes
-                    If _shape.Name.ToLower = ("Polygon").ToString.ToLower Then
-                        shape = _shape
+                For Each subShape As Shape In shp.Shapes
+                    If subShape.Name.ToLower = ("Polygon").ToString.ToLower Then
+                        shape = subShape
                         Exit For
                     End If
                 Next
@@ -206,16 +206,16 @@ Namespace Experimental
         ''' <param name="index">Index of polygon Point.</param>
         ''' <returns></returns>
         Private Function GetPolygonPoint(shp As Shape, index As Integer) As PointF
-            Dim _polygonShape As Shape = GetPolygonShape(shp)
+            Dim polygonShape As Shape = GetPolygonShape(shp)
 
-            If (_polygonShape IsNot Nothing) Then
+            If (polygonShape IsNot Nothing) Then
                 Dim x As New Double
                 Dim y As New Double
 
                 ' Cells 0 and 1 of the row are its X and Y in the polygon's local coordinates.
                 ' XYToPage turns them into page coordinates so they can be compared with the
                 ' parent's pin.
-                _polygonShape.XYToPage(_polygonShape.Section(VisSectionIndices.visSectionFirstComponent).Row(index).Cell(0).ResultIU, _polygonShape.Section(VisSectionIndices.visSectionFirstComponent).Row(index).Cell(1).ResultIU, x, y)
+                polygonShape.XYToPage(polygonShape.Section(VisSectionIndices.visSectionFirstComponent).Row(index).Cell(0).ResultIU, polygonShape.Section(VisSectionIndices.visSectionFirstComponent).Row(index).Cell(1).ResultIU, x, y)
 
                 Return New PointF(x, y)
             End If
@@ -253,15 +253,15 @@ Namespace Experimental
                 Return New Dictionary(Of String, ILayoutObjectAttribute)
             End If
 
-            Dim _dic As New Dictionary(Of String, ILayoutObjectAttribute)
+            Dim result As New Dictionary(Of String, ILayoutObjectAttribute)
             For Each att In _vto.XMLAttributes
                 ' The footprint calculation attribute is left out. For repeated names only the
                 ' first attribute is kept.
-                If att.Name <> Valvato.Vistable.FloorSpaceFootprint.Calculation.Utilities.AttributeName AndAlso _dic.ContainsKey(att.Name) = False Then
+                If att.Name <> Valvato.Vistable.FloorSpaceFootprint.Calculation.Utilities.AttributeName AndAlso result.ContainsKey(att.Name) = False Then
                     Try
                         ' Add does not see duplicates here because of the ContainsKey check. Any
                         ' exception from it skips that attribute.
-                        _dic.Add(att.Name, att)
+                        result.Add(att.Name, att)
                     Catch ex As Exception
                         'noop
                     End Try
@@ -269,7 +269,7 @@ Namespace Experimental
                 End If
             Next
 
-            Return _dic
+            Return result
         End Function
 
 #Region "Constructors"
