@@ -55,8 +55,8 @@ Public Class RecentDocument
 			End If
 			'' wenn nicht da im Cache, ist guter Zeitpunkt, um das aus der vtl zu holen
 			bgw = New BackgroundWorker
-			Dim wp As New WorkerTask With {.VtlPath = Me.FilePath}
-			bgw.RunWorkerAsync(wp)
+			Dim task As New WorkerTask With {.VtlPath = Me.FilePath}
+			bgw.RunWorkerAsync(task)
 			If IO.File.Exists(_previewPicturePath) = False Then
 				Return MakeDummyPicture()
 			Else
@@ -90,18 +90,18 @@ Public Class RecentDocument
 
 	'' ist ausreichend weit raus als Sub, damit die Anwendung darauf warten kann
 	Private Sub bgw_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles bgw.DoWork
-		Dim myU As New VtlUnzipper
-		Dim wrk As WorkerTask = e.Argument
-		Dim uzr As VtlUnzipper.UnzipVtlPartResult = myU.UnzipVtlPart(wrk.VtlPath, VtlUnzipper.UnzipVtlPartAction.doPreviewPicture)
+		Dim unzipper As New VtlUnzipper
+		Dim task As WorkerTask = e.Argument
+		Dim unzipResult As VtlUnzipper.UnzipVtlPartResult = unzipper.UnzipVtlPart(task.VtlPath, VtlUnzipper.UnzipVtlPartAction.doPreviewPicture)
 
-		If uzr.UnzipError = False Then
-			Dim b As Bitmap = Nothing
+		If unzipResult.UnzipError = False Then
+			Dim thumbnail As Bitmap = Nothing
 			Try
 				' Shrinks the picture to 5x5, so 25 pixel reads decide whether it is blank.
-				b = New Bitmap(Image.FromFile(uzr.PreviewPicturePath), New Size(5, 5))
+				thumbnail = New Bitmap(Image.FromFile(unzipResult.PreviewPicturePath), New Size(5, 5))
 			Catch ex As Exception
-				wrk.PicturePath = MakeDummyPicture()
-				e.Result = wrk
+				task.PicturePath = MakeDummyPicture()
+				e.Result = task
 				Return
 			End Try
 
@@ -110,7 +110,7 @@ Public Class RecentDocument
 			Dim isEmptyPicture As Boolean = True
 			For x As Integer = 0 To 4
 				For y As Integer = 0 To 4
-					Dim c As Color = b.GetPixel(x, y)
+					Dim c As Color = thumbnail.GetPixel(x, y)
 					If c.R <> 0 OrElse c.G <> 0 OrElse c.B <> 0 Then
 						isEmptyPicture = False
 						Exit For
@@ -124,37 +124,37 @@ Public Class RecentDocument
 			If isEmptyPicture Then
 				' try to remove the empty cache file to be overwritten by dummy 
 				Try
-					IO.File.Delete(CachePath(wrk.VtlPath))
+					IO.File.Delete(CachePath(task.VtlPath))
 				Catch ex As Exception
 				End Try
-				wrk.PicturePath = MakeDummyPicture()
+				task.PicturePath = MakeDummyPicture()
 			Else
-				wrk.PicturePath = uzr.PreviewPicturePath
+				task.PicturePath = unzipResult.PreviewPicturePath
 			End If
 		Else
-			wrk.PicturePath = MakeDummyPicture()
+			task.PicturePath = MakeDummyPicture()
 		End If
-		e.Result = wrk
+		e.Result = task
 
 	End Sub
 
 	Private Sub bgw_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles bgw.RunWorkerCompleted
 		' If DoWork threw, reading e.Result rethrows that error here.
-		Dim wp As WorkerTask = e.Result
-		Me.PreviewPicturePath = wp.PicturePath
+		Dim task As WorkerTask = e.Result
+		Me.PreviewPicturePath = task.PicturePath
 
-		Dim cp = Me.CachePath(wp.VtlPath)
+		Dim cacheFile = Me.CachePath(task.VtlPath)
 		' An existing cache file is never overwritten. A cached placeholder keeps being served
 		' for that package until the file is removed.
-		If IO.File.Exists(wp.PicturePath) AndAlso IO.File.Exists(cp) = False Then
+		If IO.File.Exists(task.PicturePath) AndAlso IO.File.Exists(cacheFile) = False Then
 			Try
-				If IO.Directory.Exists(IO.Path.GetDirectoryName(cp)) = False Then
-					IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(cp))
+				If IO.Directory.Exists(IO.Path.GetDirectoryName(cacheFile)) = False Then
+					IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(cacheFile))
 				End If
 			Catch ex As Exception
 			End Try
 			Try
-				IO.File.Copy(wp.PicturePath, cp)
+				IO.File.Copy(task.PicturePath, cacheFile)
 			Catch ex As Exception
 			End Try
 		End If

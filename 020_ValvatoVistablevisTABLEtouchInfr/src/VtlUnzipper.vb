@@ -41,7 +41,7 @@ Friend Class VtlUnzipper
 	''' Every extension is four characters including the dot, matching the fixed four-character
 	''' suffix check in UnzipHelper. A longer extension would never match.
 	''' </summary>
-	Private Function ExtensionWidthDotFromUnzipAction(uAction As UnzipVtlPartAction) As String
+	Private Function ExtensionWithDotFromUnzipAction(uAction As UnzipVtlPartAction) As String
 		Select Case uAction
 			Case UnzipVtlPartAction.doDatabase
 				Return ".mdb"
@@ -54,7 +54,7 @@ Friend Class VtlUnzipper
 		End Select
 	End Function
 
-	Private Sub UnzipHelper(path As String, uA As UnzipVtlPartAction, ByRef uvr As UnzipVtlPartResult)
+	Private Sub UnzipHelper(path As String, action As UnzipVtlPartAction, ByRef result As UnzipVtlPartResult)
 		Dim ContentList As New List(Of String)
 		Try
 			' If listing fails, the list stays empty and the result becomes "file not found in
@@ -62,21 +62,21 @@ Friend Class VtlUnzipper
 			ContentList = Valvato.Core.IO.Zip.ContentList(path)
 		Catch ex As Exception
 		End Try
-		Dim fn = ""
+		Dim entryName = ""
 		Dim iLocated As Boolean = False
-		Dim ext As String = ExtensionWidthDotFromUnzipAction(uA)
+		Dim ext As String = ExtensionWithDotFromUnzipAction(action)
 		For Each item As String In ContentList
 			' The first entry whose last four characters match, ignoring case, is taken, even if
 			' it sits in a subfolder.
 			If item.Length > 3 AndAlso item.Substring(item.Length - 4).ToLower = ext.ToLower Then
 				iLocated = True
-				fn = item
+				entryName = item
 				Exit For
 			End If
 		Next
 		If iLocated = False Then
-			uvr.ErrorDescription = "file not found in archive"
-			uvr.UnzipError = True
+			result.ErrorDescription = "file not found in archive"
+			result.UnzipError = True
 			Return
 		End If
 		' unzip file
@@ -101,41 +101,41 @@ Friend Class VtlUnzipper
 			End Try
 		End If
 		If IO.Directory.Exists(TmpPath) = False Then
-			uvr.ErrorDescription = "temporary unpack path could not be created"
-			uvr.UnzipError = True
+			result.ErrorDescription = "temporary unpack path could not be created"
+			result.UnzipError = True
 			Return
 		End If
 
 		' extract file
 		Dim exception_thrown As Boolean = False
 		Try
-			exception_thrown = Not Valvato.Core.IO.Zip.DecompressOneEntry(path, TmpPath, fn, "")
+			exception_thrown = Not Valvato.Core.IO.Zip.DecompressOneEntry(path, TmpPath, entryName, "")
 		Catch
 			exception_thrown = True
 		End Try
 		If exception_thrown = True Then
-			uvr.ErrorDescription = "error decompressing one entry"
-			uvr.UnzipError = True
+			result.ErrorDescription = "error decompressing one entry"
+			result.UnzipError = True
 			Return
 		End If
 		' The extracted file is expected at the entry name with every backslash removed. For
 		' example, "pics\preview.jpg" becomes "picspreview.jpg" directly in TmpPath.
-		Dim tfp = IO.Path.Combine(TmpPath, fn.Replace("\", ""))
-		If IO.File.Exists(tfp) Then
-			Select Case uA
+		Dim extractedPath = IO.Path.Combine(TmpPath, entryName.Replace("\", ""))
+		If IO.File.Exists(extractedPath) Then
+			Select Case action
 				Case UnzipVtlPartAction.doDatabase
-					uvr.DatabasePath = tfp
+					result.DatabasePath = extractedPath
 				Case UnzipVtlPartAction.doLayout
-					uvr.LayoutPath = tfp
+					result.LayoutPath = extractedPath
 				Case UnzipVtlPartAction.doPreviewPicture
-					uvr.PreviewPicturePath = tfp
+					result.PreviewPicturePath = extractedPath
 				Case Else
-					uvr.UnzipError = True
-					uvr.ErrorDescription = "wrong unzip action"
+					result.UnzipError = True
+					result.ErrorDescription = "wrong unzip action"
 			End Select
 		Else
-			uvr.UnzipError = True
-			uvr.ErrorDescription = "uncompressed file does not exist anymore"
+			result.UnzipError = True
+			result.ErrorDescription = "uncompressed file does not exist anymore"
 		End If
 	End Sub
 

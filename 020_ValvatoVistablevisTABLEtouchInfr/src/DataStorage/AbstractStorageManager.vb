@@ -323,9 +323,9 @@ Namespace DataStorage
             Next
 
 
-            For Each rmnServ In toRemove
+            For Each serviceToRemove In toRemove
                 Try
-                    _storageServices.Remove(rmnServ)
+                    _storageServices.Remove(serviceToRemove)
                 Catch ex As Exception
                     '' nop
                 End Try
