@@ -474,13 +474,11 @@ Public Class ModuleManipulator
 
         Dim valueObj As New System.Windows.DataObject(group)
 
-        Dim _buffer As Byte() = New Byte() {}
+        Dim buffer As Byte() = SerializeVisioObject(valueObj, group.Application.TypelibMinorVersion)
 
-        _buffer = SerializeVisioObject(valueObj, CType(group.Application, Application).TypelibMinorVersion)
-
-        If _buffer IsNot Nothing Then
+        If buffer IsNot Nothing Then
             Try
-                IO.File.WriteAllBytes(binFilePath, _buffer)
+                IO.File.WriteAllBytes(binFilePath, buffer)
             Catch ex As Exception
                 Log(ex.ToString)
                 Return False

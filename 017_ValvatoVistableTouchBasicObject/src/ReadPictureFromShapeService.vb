@@ -17,7 +17,7 @@ Public Class ReadPictureFromShapeService
         Try
             ' The escape token is turned back into a quote before decoding. If the cell value is
             ' missing, Replace throws and "" is returned.
-            data = data.Replace("VISTABLEESCAPECHAR", """".ToString)
+            data = data.Replace("VISTABLEESCAPECHAR", """")
         Catch ex As Exception
             Return ""
         End Try

@@ -36,7 +36,7 @@ Public Class Textfield
         Get
             ' Only the last "*" factor is read, which is the number the setter appends. For
             ' example, "... * 0.6" reads back as 0.6 * 20 = 12.
-            Dim groessenStringParts() As String = CStr(shp.Cells("Char.Size[1]").FormulaU).Split("*")
+            Dim groessenStringParts() As String = shp.Cells("Char.Size[1]").FormulaU.Split("*")
             Dim groessenString As String = groessenStringParts(groessenStringParts.Length - 1)
             Dim groesse As Double
             Try

@@ -17,8 +17,7 @@ Public Class VistableColorServiceProvider
         RGB_LIGHTERRED
     End Enum
     Public Function CommonColor(value As BasicColorsConstants) As VistableColour
-        Dim s As String = BasicColor(value)
-        Return New VistableColour(s)
+        Return New VistableColour(BasicColor(value))
 
     End Function
 
@@ -76,8 +75,7 @@ Public Class VistableColorServiceProvider
         ElseIf value.Length <= 0 Then
             Return RGB(0, 0, 0)
         ElseIf value.Contains("RGB") Then
-            Dim info As New VistableColour(value)
-            Return info.LongValue
+            Return New VistableColour(value).LongValue
         Else
             Dim doc_colornr As Integer = -1
             Try
@@ -106,7 +104,6 @@ Public Class VistableColorServiceProvider
         End If
     End Function
     Public Function Long2Color(value As Integer) As VistableColour
-        Dim t As New VistableColour(value)
-        Return t
+        Return New VistableColour(value)
     End Function
 End Class

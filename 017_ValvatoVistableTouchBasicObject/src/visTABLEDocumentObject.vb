@@ -8,12 +8,12 @@ Public Class visTABLEDocumentObject
         Get
             ' The stored text is parsed as a 16-bit number, and any non-zero value reads as True.
             ' A missing cell gives the default "0", which reads as False. Non-numeric text throws.
-            Dim num = Convert.ToInt16(CType(Valvato.Vistable.Touch.UserCell.UserCell.LeseNutzerZelle(_doc.DocumentSheet, Valvato.Vistable.TypeLibrary.UserCellNames.UserCellName(Valvato.Vistable.TypeLibrary.UserCellNames.UserCells.vu_doc_HiddenCaption), False, CStr(0), False), String))
+            Dim num = Convert.ToInt16(Valvato.Vistable.Touch.UserCell.UserCell.LeseNutzerZelle(_doc.DocumentSheet, Valvato.Vistable.TypeLibrary.UserCellNames.UserCellName(Valvato.Vistable.TypeLibrary.UserCellNames.UserCells.vu_doc_HiddenCaption), False, "0", False))
             Return Convert.ToBoolean(num)
         End Get
         Set(value As Boolean)
             ' In VB, CInt(True) is -1, so Math.Abs makes True store as "1". False stores as "0".
-            Valvato.Vistable.Touch.UserCell.UserCell.SchreibeNutzerZelle(CType(_doc.DocumentSheet, Shape), Valvato.Vistable.TypeLibrary.UserCellNames.UserCellName(Valvato.Vistable.TypeLibrary.UserCellNames.UserCells.vu_doc_HiddenCaption), False, CType(CInt(Math.Abs(CInt(value))), String), False, False)
+            Valvato.Vistable.Touch.UserCell.UserCell.SchreibeNutzerZelle(_doc.DocumentSheet, Valvato.Vistable.TypeLibrary.UserCellNames.UserCellName(Valvato.Vistable.TypeLibrary.UserCellNames.UserCells.vu_doc_HiddenCaption), False, CStr(Math.Abs(CInt(value))), False, False)
         End Set
     End Property
     Public ReadOnly Property DocColors As Colors

@@ -188,7 +188,7 @@ Namespace Experimental
                 shape = Nothing
             Else
                 For Each subShape As Shape In shp.Shapes
-                    If subShape.Name.ToLower = ("Polygon").ToString.ToLower Then
+                    If subShape.Name.ToLower = "polygon" Then
                         shape = subShape
                         Exit For
                     End If

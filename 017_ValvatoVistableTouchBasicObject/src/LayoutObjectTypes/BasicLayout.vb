@@ -154,8 +154,7 @@ Namespace LayoutObjectTypes
         End Sub
 
         Public Sub Save() Implements ILayout.Save
-            Dim _xmlFullPath = Path.Combine(_path, XmlZipEntryName)
-            Serialize(_xmlFullPath)
+            Serialize(Path.Combine(_path, XmlZipEntryName))
         End Sub
 
         ''' <summary>
@@ -441,8 +440,7 @@ Namespace LayoutObjectTypes
                         'Bei Konsolidierung eines Layouts kann es passieren, dass ein 
                         'Objekt in der Sammlung bereits bereinigt ist, aber noch nicht überschrieben ist,
                         'dann wird das bereinigte Objekt zurückgegeben 
-                        lo = MyBase.Item(objectGuid)
-                        Return lo
+                        Return MyBase.Item(objectGuid)
                     Else
                         'Falls der Sammlung kein Objekt bekannt ist, wird hier auf Basis des 
                         'Visio-Typen ein Vistable-Objekt angelegt und zurück gegeben 
