@@ -12,7 +12,7 @@ Public Class KeyedRecentDocumentCollection
 
 	Protected Overrides Sub SetItem(index As Integer, item As RecentDocument)
 		MyBase.SetItem(index, item)
-		OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Replace, CObj(item), CInt(index)))
+		OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Replace, CObj(item), index))
 	End Sub
 
 	Protected Overrides Sub InsertItem(index As Integer, item As RecentDocument)
@@ -22,7 +22,7 @@ Public Class KeyedRecentDocumentCollection
 		While Count > 25
 			RemoveAt(25)
 		End While
-		OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Add, CObj(item), CInt(index)))
+		OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Add, CObj(item), index))
 	End Sub
 
 	Protected Overrides Sub RemoveItem(index As Integer)
