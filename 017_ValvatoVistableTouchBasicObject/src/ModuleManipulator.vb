@@ -336,7 +336,7 @@ Public Class ModuleManipulator
             End If
 
             ' Remove legacy grouping leftovers from datashapes
-            If sh.CellExists("User.Gruppe", 0) <> 0 Then
+            If sh.CellExists("User.Gruppe", VisExistsFlags.visExistsAnywhere) <> 0 Then
                 sh.Cells("User.Gruppe").Formula = ""
             End If
 
@@ -596,7 +596,7 @@ Public Class ModuleManipulator
                 Continue For
             End If
 
-            Dim d As Document = app.Documents.OpenEx(vsdPath, 138)
+            Dim d As Document = app.Documents.OpenEx(vsdPath, VisOpenSaveArgs.visOpenRO Or VisOpenSaveArgs.visOpenDontList Or VisOpenSaveArgs.visOpenMacrosDisabled)
 
             Dim p As Page = d.Pages(1)
             If p.Shapes.Count <= 1 Then

@@ -528,7 +528,7 @@ Partial Public Class visTABLEBasicObject
             ' This read only probes whether the shape can still be reached. If it throws, a
             ' SafetyObject without a shape is returned.
             Try
-                If shp.UniqueID(1) = "" Then
+                If shp.UniqueID(VisUniqueIDArgs.visGetOrMakeGUID) = "" Then
                 End If
             Catch ex As Exception
                 Return New SafetyObject(Nothing, Me, False)
@@ -765,7 +765,7 @@ Partial Public Class visTABLEBasicObject
             Try
                 ' The size is converted from internal units to millimetres on reading and back
                 ' to internal units on writing.
-                Return Units.InternalToMm(shp.CellsSRC(1, 1, 2).ResultIU)
+                Return Units.InternalToMm(shp.CellsSRC(VisSectionIndices.visSectionObject, VisRowIndices.visRowXFormOut, VisCellIndices.visXFormWidth).ResultIU)
 
             Catch
                 Return 0
@@ -776,7 +776,7 @@ Partial Public Class visTABLEBasicObject
             Try
 
                 ' The value is taken as millimetres.
-                shp.CellsSRC(1, 1, 2).ResultIU = Units.MmToInternal(value)
+                shp.CellsSRC(VisSectionIndices.visSectionObject, VisRowIndices.visRowXFormOut, VisCellIndices.visXFormWidth).ResultIU = Units.MmToInternal(value)
             Catch
             End Try
         End Set
@@ -788,7 +788,7 @@ Partial Public Class visTABLEBasicObject
             Try
                 ' Read and written in millimetres, like Width, and 0 is returned when the cell
                 ' cannot be read.
-                Return Units.InternalToMm(shp.CellsSRC(1, 1, 3).ResultIU)
+                Return Units.InternalToMm(shp.CellsSRC(VisSectionIndices.visSectionObject, VisRowIndices.visRowXFormOut, VisCellIndices.visXFormHeight).ResultIU)
             Catch
                 Return 0
             End Try
@@ -796,10 +796,10 @@ Partial Public Class visTABLEBasicObject
         Set(value As Integer)
             If shp Is Nothing Then Return
             Try
-                shp.CellsSRC(1, 1, 3).ResultIU = Units.MmToInternal(value)
+                shp.CellsSRC(VisSectionIndices.visSectionObject, VisRowIndices.visRowXFormOut, VisCellIndices.visXFormHeight).ResultIU = Units.MmToInternal(value)
             Catch ex As System.Runtime.InteropServices.COMException
                 Try
-                    Units.InternalToMm(shp.CellsSRC(1, 1, 2).ResultIU = CDbl(value.ToString().Replace(".", ",")))
+                    Units.InternalToMm(shp.CellsSRC(VisSectionIndices.visSectionObject, VisRowIndices.visRowXFormOut, VisCellIndices.visXFormWidth).ResultIU = CDbl(value.ToString().Replace(".", ",")))
                 Catch
                 End Try
             Catch

@@ -67,7 +67,7 @@ Namespace LayoutObjectTypes
                     ' object-graph item limit, extension data kept, and object references
                     ' preserved. These must stay equal to the settings in Serialize and
                     ' Deserialize so that all three paths read and write the same shape.
-                    dcs = New DataContractSerializer(GetType(BasicLayout), Nothing, 2147483647, False, True, Nothing)
+                    dcs = New DataContractSerializer(GetType(BasicLayout), Nothing, Integer.MaxValue, False, True, Nothing)
                     Dim xrd = System.Xml.XmlReader.Create(sr)
                     Try
                         ' The first pass reads strictly with the current element names and
@@ -165,7 +165,7 @@ Namespace LayoutObjectTypes
             Dim dcs As DataContractSerializer
             Using sr = New StreamReader(fullFilePath)
                 Dim fullContent As BasicLayout
-                dcs = New DataContractSerializer(GetType(BasicLayout), Nothing, 2147483647, False, True, Nothing)
+                dcs = New DataContractSerializer(GetType(BasicLayout), Nothing, Integer.MaxValue, False, True, Nothing)
                 Dim xrd = System.Xml.XmlReader.Create(sr)
                 Try
                     fullContent = dcs.ReadObject(xrd, True)
@@ -189,7 +189,7 @@ Namespace LayoutObjectTypes
         ''' </summary>
         ''' <param name="path">full file path</param>
         Protected Sub Serialize(path As String)
-            Dim dcs = New DataContractSerializer(GetType(BasicLayout), Nothing, 2147483647, False, True, Nothing)
+            Dim dcs = New DataContractSerializer(GetType(BasicLayout), Nothing, Integer.MaxValue, False, True, Nothing)
             ' XmlWriter.Create replaces an existing file at this path. Indentation only affects
             ' layout, not what is read back.
             Using xw = XmlWriter.Create(path, New XmlWriterSettings With {.Indent = True})
