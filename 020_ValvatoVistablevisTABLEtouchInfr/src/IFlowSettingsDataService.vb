@@ -9,7 +9,7 @@ Public Interface IFlowSettingsDataService
     ''' <summary>
     ''' ShowCallout is still a property of IFlowSettingsSet.
     ''' </summary>
-    <Obsolete("Funktionalität abgeschafft, siehe mantis #6115 und #5997 - Aufrufe führen keine Funktion mehr aus. Aufrufe sollten daher nicht mehr verwendet werden. ")>
+    <Obsolete("Funktionalität abgeschafft - Aufrufe führen keine Funktion mehr aus. Aufrufe sollten daher nicht mehr verwendet werden. ")>
     Sub SetShowCallout(value As Boolean)
     Sub SetNetworkIsVisible(value As Boolean)
     Sub SetUseTransportationNetworks(value As Boolean)
