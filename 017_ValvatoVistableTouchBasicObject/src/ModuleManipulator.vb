@@ -37,10 +37,10 @@ Public Class ModuleManipulator
         ' The bin file name depends on the type library minor version, so each Visio version
         ' gets its own file.
         Dim binPath As String = IO.Path.Combine(uniqueDirectoryPath, Models.Core.DataObjectSerializer.VisioAssetFileName(app.TypelibMinorVersion))
-        Dim pnlPath As String = IO.Path.Combine(uniqueDirectoryPath, "module.png")
+        Dim pngPath As String = IO.Path.Combine(uniqueDirectoryPath, "module.png")
         ' Old outputs are removed first so the zip entries below start from a fresh bundle;
         ' any file that cannot be deleted aborts the run.
-        If Not DeleteAssets(vtlPath, vsdPath, binPath, pnlPath) Then
+        If Not DeleteAssets(vtlPath, vsdPath, binPath, pngPath) Then
             Return False
         End If
 
@@ -163,7 +163,7 @@ Public Class ModuleManipulator
         End Try
 
         Try
-            destinationPage.Export(pnlPath)
+            destinationPage.Export(pngPath)
         Catch ex As Exception
             Log(ex.ToString)
             Return False
@@ -336,7 +336,7 @@ Public Class ModuleManipulator
             End If
 
             ' Remove legacy grouping leftovers from datashapes
-            If sh.CellExists("User.Gruppe", 0) <> 0 Then
+            If sh.CellExists("User.Gruppe", VisExistsFlags.visExistsAnywhere) <> 0 Then
                 sh.Cells("User.Gruppe").Formula = ""
             End If
 
@@ -474,13 +474,11 @@ Public Class ModuleManipulator
 
         Dim valueObj As New System.Windows.DataObject(group)
 
-        Dim _buffer As Byte() = New Byte() {}
+        Dim buffer As Byte() = SerializeVisioObject(valueObj, group.Application.TypelibMinorVersion)
 
-        _buffer = SerializeVisioObject(valueObj, CType(group.Application, Application).TypelibMinorVersion)
-
-        If _buffer IsNot Nothing Then
+        If buffer IsNot Nothing Then
             Try
-                IO.File.WriteAllBytes(binFilePath, _buffer)
+                IO.File.WriteAllBytes(binFilePath, buffer)
             Catch ex As Exception
                 Log(ex.ToString)
                 Return False
@@ -598,7 +596,7 @@ Public Class ModuleManipulator
                 Continue For
             End If
 
-            Dim d As Document = app.Documents.OpenEx(vsdPath, 138)
+            Dim d As Document = app.Documents.OpenEx(vsdPath, VisOpenSaveArgs.visOpenRO Or VisOpenSaveArgs.visOpenDontList Or VisOpenSaveArgs.visOpenMacrosDisabled)
 
             Dim p As Page = d.Pages(1)
             If p.Shapes.Count <= 1 Then
