@@ -8,20 +8,16 @@ Public NotInheritable Class DxxUtils
     ''' Line types are cleared on block entities, top-level entities and layers alike.
     ''' </summary>
     Public Shared Sub SetupReader(ra As ReadAutodesk)
-        Dim ble As Entity
-        Dim tle As Entity
 
         For Each b As Block In ra.Blocks
             For Each e As Entity In b.Entities
 
-                tle = e
-                tle.LineTypeName = Nothing
+                e.LineTypeName = Nothing
             Next
         Next
         For Each e As devDept.Eyeshot.Entities.Entity In ra.Entities
 
-            ble = e
-            ble.LineTypeName = Nothing
+            e.LineTypeName = Nothing
         Next
 
         For Each ln In ra.Layers
