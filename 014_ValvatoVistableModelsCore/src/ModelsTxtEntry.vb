@@ -109,8 +109,7 @@ Public Class ModelsTxtEntry
                     Case "ID"
                         instance.ExternalId = tokens(1)
                     Case "GUID_"
-                        Dim t As String = tokens(1)
-                        Guid.TryParse(t, instance.Id)
+                        Guid.TryParse(tokens(1), instance.Id)
                     Case "ObjectType"
                         instance.VistableType = tokens(1)
                     Case Else

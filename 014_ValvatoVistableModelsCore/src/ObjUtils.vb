@@ -44,8 +44,7 @@ Public NotInheritable Class ObjUtils
             While Not sr.EndOfStream
                 Dim line = sr.ReadLine
                 If Not String.IsNullOrEmpty(line) Then
-                    Dim index As Integer = -1
-                    index = line.IndexOf("mtllib ")
+                    Dim index As Integer = line.IndexOf("mtllib ")
                     If index > -1 Then
                         ' The rest of the line is taken as the name, so a name containing spaces
                         ' stays whole.

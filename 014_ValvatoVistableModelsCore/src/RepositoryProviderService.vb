@@ -76,7 +76,6 @@ Public Class RepositoryProviderService
         ' Must be captured before ResetAndLoad starts the listener task, which posts
         ' RepositoryChanged back through this context.
         syncContext = SynchronizationContext.Current
-        Dim o = syncContext
         ResetAndLoad()
     End Sub
 
@@ -438,12 +437,11 @@ Public Class RepositoryProviderService
     ''' <param name="name"></param>
     ''' <returns></returns>
     Public Function CreateCatalog(name As String) As ICatalog
-        Dim [lib] = DefaultRepository().Libraries.Where(Function(l) CBool(l.FileName = "user.models.library.xml")).FirstOrDefault()
+        Dim [lib] = DefaultRepository().Libraries.Where(Function(l) l.FileName = "user.models.library.xml").FirstOrDefault()
 
         If [lib] Is Nothing Then Return Nothing
 
-        Dim c = New Catalog([lib], name)
-        Return c
+        Return New Catalog([lib], name)
     End Function
 
     ''' <summary>

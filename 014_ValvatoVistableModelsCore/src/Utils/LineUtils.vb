@@ -49,16 +49,15 @@ Namespace Utils
                 ' The test is inclusive, so with the default threshold a line of exactly 5 mm is
                 ' kept.
                 If DirectCast(l, Line).Length() >= minimumLengthTresholdMillimeters OrElse touchingBbox Then
-                    Dim lineEntity = l
                     'add all lines and omit duplicates
-                    Dim hashKey = LineHash(DirectCast(lineEntity, Line))
-                    Dim reversedHashKey = LineHash(DirectCast(lineEntity, Line), True)
+                    Dim hashKey = LineHash(DirectCast(l, Line))
+                    Dim reversedHashKey = LineHash(DirectCast(l, Line), True)
                     ' Both orientations are stored, so a line B-A is dropped when A-B was already
                     ' kept, and the first occurrence in input order wins. Keys match only on
                     ' identical point strings, so nearly equal coordinates are not merged.
                     If (Not hashDict.ContainsKey(hashKey)) AndAlso
                        (Not hashDict.ContainsKey(reversedHashKey)) Then
-                        newList.Add(lineEntity)
+                        newList.Add(l)
                         Try
                             hashDict.Add(hashKey, True)
                         Catch ex As Exception
@@ -345,7 +344,6 @@ Namespace Utils
         ''' <param name="bb2">smaller bounding box to be checked if contained</param>
         ''' <returns>true - bbox changed, false - bbox remained equal</returns>
         Private Shared Function BBoxChanged(bb1 As Tuple(Of Point3D, Point3D), bb2 As Tuple(Of Point3D, Point3D)) As Boolean
-            Dim changed = False
             Dim minBB1 = bb1.Item1
             Dim maxBB1 = bb1.Item2
             Dim minBB2 = bb2.Item1
@@ -362,7 +360,7 @@ Namespace Utils
             If maxBB1.Y <> maxBB2.Y Then
                 Return True
             End If
-            Return changed
+            Return False
         End Function
 
         ''' <summary>
@@ -372,7 +370,6 @@ Namespace Utils
         ''' <param name="bb2">smaller bounding box to be checked if contained</param>
         ''' <returns>true - bbox expanded, false - bbox contained</returns>
         Private Shared Function BBoxExpanded(bb1 As Tuple(Of Point3D, Point3D), bb2 As Tuple(Of Point3D, Point3D)) As Boolean
-            Dim changed = False
             Dim minBB1 = bb1.Item1
             Dim maxBB1 = bb1.Item2
             Dim minBB2 = bb2.Item1
@@ -392,7 +389,7 @@ Namespace Utils
             If maxBB1.Y < maxBB2.Y Then
                 Return True
             End If
-            Return changed
+            Return False
         End Function
     End Class
 End Namespace
