@@ -101,12 +101,12 @@ Public Class DataObjectSerializer
         ret &= value.Length.ToString(Globalization.CultureInfo.InvariantCulture)
 
         'also, hash asset
-        Dim vResourceImage = FileAsset.GetAsset(value, FileAssetTypes.VisioBinary)
+        Dim visioBinaryAsset = FileAsset.GetAsset(value, FileAssetTypes.VisioBinary)
 
-        If vResourceImage IsNot Nothing Then
+        If visioBinaryAsset IsNot Nothing Then
             ' Reached only when an asset exists, and then value must be a Master for the cast to
             ' succeed.
-            Dim completeVisioAssetFileName = Path.Combine(DirectCast(value, Master).BasePath, vResourceImage.Path)
+            Dim completeVisioAssetFileName = Path.Combine(DirectCast(value, Master).BasePath, visioBinaryAsset.Path)
             ret &= Global.Valvato.Core.IO.File.FileHashFromAttributes(completeVisioAssetFileName)
         End If
 
@@ -126,17 +126,17 @@ Public Class DataObjectSerializer
     ''' ReadCacheOnce runs again. Existing entries are never added twice.
     ''' </summary>
     Public Shared Sub EnforceCacheEntry(value As IMaster)
-        Dim ci As List(Of String) = CurrentCacheItems()
-        Dim val As String = MasterHash(value)
+        Dim cacheItems As List(Of String) = CurrentCacheItems()
+        Dim hash As String = MasterHash(value)
 
-        If ci.Contains(val) Then
+        If cacheItems.Contains(hash) Then
             ' nop
         Else
-            ci.Add(val)
+            cacheItems.Add(hash)
 
-            Dim serializer = New XmlSerializer(ci.GetType)
+            Dim serializer = New XmlSerializer(cacheItems.GetType)
             Using sr = File.OpenWrite(CacheFile)
-                serializer.Serialize(sr, ci)
+                serializer.Serialize(sr, cacheItems)
             End Using
 
         End If

@@ -140,18 +140,18 @@ Public NotInheritable Class ObjUtils
             Return False
         End Try
 
-        Dim fileTupe = GetFiles(objFilePath)
+        Dim mtlAndTextureFiles = GetFiles(objFilePath)
         ' An OBJ without a usable MTL counts as fully copied.
-        If fileTupe.Item1 = "" Then Return True
+        If mtlAndTextureFiles.Item1 = "" Then Return True
 
-        Dim mtlFile = fileTupe.Item1
+        Dim mtlFile = mtlAndTextureFiles.Item1
         Dim baseDir = Path.GetDirectoryName(objFilePath)
 
         Dim success As Boolean = True
         ' And rather than AndAlso, so every file is still attempted after a failure.
         success = success And CopyWithStructure(baseDir, mtlFile, targetDir)
 
-        For Each texFile In fileTupe.Item2
+        For Each texFile In mtlAndTextureFiles.Item2
             success = success And CopyWithStructure(baseDir, texFile, targetDir)
         Next
 

@@ -285,27 +285,27 @@ Public Class RepositoryProviderService
     Public Function LoadAllMasters() As Tuple(Of Long, Long) Implements IRepositoryProviderService.LoadAllMasters
         ' Returns the elapsed milliseconds of the two phases: local masters.xml plus catalog
         ' linking, then the remaining repositories.
-        Dim sw1 As Long
-        Dim sw2 As Long
-        Dim stpwchSearchlib = New Stopwatch
+        Dim part1Milliseconds As Long
+        Dim part2Milliseconds As Long
+        Dim loadStopwatch = New Stopwatch
 
-        stpwchSearchlib.Start()
+        loadStopwatch.Start()
 
-        Dim masterguids As Object
+        Dim storedMasters As Object
         Try
             ' masters.xml is read as a MasterCollection first. If that fails to deserialize,
-            ' it is read as a LayoutDTO and its objects are used. masterguids is Object, so
+            ' it is read as a LayoutDTO and its objects are used. storedMasters is Object, so
             ' the calls below are late-bound.
-            masterguids = DataStorage(Of MasterCollection).Load(Path.Combine(LocalModelRepoPath, "masters.xml"))
+            storedMasters = DataStorage(Of MasterCollection).Load(Path.Combine(LocalModelRepoPath, "masters.xml"))
         Catch ex As SerializationException
-            masterguids = New LayoutDTO(Path.Combine(LocalModelRepoPath, "masters.xml"))
-            masterguids.Load()
-            masterguids = masterguids.objects
+            storedMasters = New LayoutDTO(Path.Combine(LocalModelRepoPath, "masters.xml"))
+            storedMasters.Load()
+            storedMasters = storedMasters.objects
         End Try
 
         '21.03.2016 - if there is no import to a library, all masters are already loaded
         '             prevents double adding of masters
-        For Each ma In masterguids
+        For Each ma In storedMasters
             If Masters.Any(Function(m) m.Guid = CType(ma.Guid, Guid)) Then
                 Continue For
             End If
@@ -326,12 +326,12 @@ Public Class RepositoryProviderService
             Next
         Next
 
-        stpwchSearchlib.Stop()
-        sw1 = stpwchSearchlib.ElapsedMilliseconds
+        loadStopwatch.Stop()
+        part1Milliseconds = loadStopwatch.ElapsedMilliseconds
 
-        Console.WriteLine("load all masters part1 : " & sw1)
+        Console.WriteLine("load all masters part1 : " & part1Milliseconds)
 
-        stpwchSearchlib.Restart()
+        loadStopwatch.Restart()
         ' OrderByDescending on a Boolean puts network repositories first. When a guid occurs
         ' in several repositories, the first master loaded is kept and later ones are skipped.
         For Each repo In Repositories.OrderByDescending(Function(r) r.IsNetwork())
@@ -364,11 +364,11 @@ Public Class RepositoryProviderService
             Next
         Next
 
-        stpwchSearchlib.Stop()
-        sw2 = stpwchSearchlib.ElapsedMilliseconds
-        Console.WriteLine("load all masters part2 : " & sw2)
+        loadStopwatch.Stop()
+        part2Milliseconds = loadStopwatch.ElapsedMilliseconds
+        Console.WriteLine("load all masters part2 : " & part2Milliseconds)
 
-        Return Tuple.Create(sw1, sw2)
+        Return Tuple.Create(part1Milliseconds, part2Milliseconds)
     End Function
 
     ''' <summary>
@@ -612,10 +612,10 @@ Public Class RepositoryProviderService
         Else
             ' Matches on file name without extension, ignoring case. The first master with any
             ' file of that name wins, whatever that file's extension is.
-            Dim fnwe = Path.GetFileNameWithoutExtension(formerVrmlFileAsset.Path).ToLower()
+            Dim wrlBaseName = Path.GetFileNameWithoutExtension(formerVrmlFileAsset.Path).ToLower()
             For i As Integer = 0 To Masters.Count - 1
                 For Each fa As IFileAsset In DirectCast(Masters(i), IFileAssetType).Files()
-                    If Path.GetFileNameWithoutExtension(fa.Path).ToLower() = fnwe Then
+                    If Path.GetFileNameWithoutExtension(fa.Path).ToLower() = wrlBaseName Then
                         Return Masters(i)
                     End If
                 Next
