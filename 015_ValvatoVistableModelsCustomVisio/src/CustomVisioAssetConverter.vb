@@ -285,33 +285,33 @@ Public Class CustomVisioAssetConverter
         ' out-of-range reads are caught. For example, 3 found modules and 10 found machines give
         ' 10 rows, with module cells empty from row 4.
         For i As Integer = 0 To System.Math.Max(System.Math.Max(System.Math.Max(_stat.ConvertedMachineAssets.Count, _stat.ConvertedModuleNames.Count), _stat.FoundMachineAssets.Count), _stat.FoundModuleNames.Count) - 1
-            Dim fm As String = ""
+            Dim foundModule As String = ""
             Try
-                fm = _stat.FoundModuleNames(i)
+                foundModule = _stat.FoundModuleNames(i)
             Catch ex As Exception
 
             End Try
-            Dim fs As String = ""
+            Dim foundMachine As String = ""
             Try
-                fs = _stat.FoundMachineAssets(i)
+                foundMachine = _stat.FoundMachineAssets(i)
             Catch ex As Exception
 
             End Try
-            Dim cm As String = ""
+            Dim convertedModule As String = ""
             Try
-                cm = _stat.ConvertedModuleNames(i)
+                convertedModule = _stat.ConvertedModuleNames(i)
             Catch ex As Exception
 
             End Try
-            Dim se As String = ""
+            Dim convertedMachine As String = ""
             Try
-                se = _stat.ConvertedMachineAssets(i)
+                convertedMachine = _stat.ConvertedMachineAssets(i)
             Catch ex As Exception
 
             End Try
-            ' The cell order fm, cm, fs, se matches the header order. The four columns are
-            ' independent lists, so one row does not describe one item.
-            sheet.DataRows.Add(ExcelCell.FromString(New String() {fm, cm, fs, se}))
+            ' The cell order foundModule, convertedModule, foundMachine, convertedMachine matches the
+            ' header order. The four columns are independent lists, so one row does not describe one item.
+            sheet.DataRows.Add(ExcelCell.FromString(New String() {foundModule, convertedModule, foundMachine, convertedMachine}))
         Next
         Dim exporter As New ExcelExporter
         exporter.WriteExcelFile(System.IO.Path.Combine(PublicSettingsProperty.Settings.LoggingPath, "cvac-stats.xlsx"), sheet)
@@ -335,7 +335,7 @@ Public Class CustomVisioAssetConverter
     ''' </summary>
     Private Function ProcessStencils(stencils As List(Of String), visioApp As Visio.Application, onlyModules As Boolean) As List(Of String)
 
-        Dim convertedStencils As New List(Of String)
+        Dim failedStencils As New List(Of String)
 
         Dim ic As Integer
 
@@ -349,8 +349,8 @@ Public Class CustomVisioAssetConverter
             Dim masters As New List(Of TypeLibrary.Models.IMaster)
             Dim modules As New List(Of TypeLibrary.Models.IMaster)
 
-            Dim layoutObjectTypeByMasterGuid As New Dictionary(Of Guid, String)
-            Dim d3ByMasterGuid As New Dictionary(Of Guid, Visio.Shape)
+            Dim previewFileByMasterGuid As New Dictionary(Of Guid, String)
+            Dim droppedShapeByMasterGuid As New Dictionary(Of Guid, Visio.Shape)
             Dim visioBinaryByItemGuid As New Dictionary(Of Guid, Byte())
 
             Dim vssDoc As Visio.Document
@@ -361,7 +361,7 @@ Public Class CustomVisioAssetConverter
                 vssDoc = visioApp.Documents.OpenEx(stencil, Visio.VisOpenSaveArgs.visOpenRO + Visio.VisOpenSaveArgs.visOpenDocked + Visio.VisOpenSaveArgs.visOpenDontList + Visio.VisOpenSaveArgs.visOpenMacrosDisabled)
             Catch ex As Exception
                 Log(ex.ToString())
-                convertedStencils.Add(stencil)
+                failedStencils.Add(stencil)
                 Continue For
             End Try
             visioApp.DoCmd(1671)
@@ -396,7 +396,7 @@ Public Class CustomVisioAssetConverter
                             ' Entries have the form name|guid|stencil path.
                             _stat.ConvertedModuleNames.Add(vssmaster.Name & "|" & item.Guid.ToString() & "|" & stencil)
                         Else
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             Log(vssmaster.Name & ": pocessModule failed.")
                         End If
                     End If
@@ -441,14 +441,14 @@ Public Class CustomVisioAssetConverter
                         Try
                             res = DataObjectSerializer.SerializeToArray(dao, visShape.Application.TypelibMinorVersion)
                         Catch ex As Exception
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             Log(ex.ToString())
                             res = Nothing
                         End Try
 
                         If res Is Nothing Then
                             Log("shape to byte array serialization failed.")
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             Continue For
                         End If
 
@@ -456,7 +456,7 @@ Public Class CustomVisioAssetConverter
                         ' skips the later master.
                         If visioBinaryByItemGuid.ContainsKey(Guid.Parse(vssmaster.UniqueID)) Then
                             Log("duplicate guid detected: " & vssmaster.Name)
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             Continue For
                         Else
                             visioBinaryByItemGuid.Add(Guid.Parse(vssmaster.UniqueID), res)
@@ -474,16 +474,16 @@ Public Class CustomVisioAssetConverter
 
                         If item Is Nothing Then
                             Log("BuildNewMasterFromLegacyMaster FAILED.")
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             Continue For
                         Else
                             masters.Add(item)
-                            If d3ByMasterGuid.ContainsKey(Guid.Parse(vssmaster.UniqueID)) Then
+                            If droppedShapeByMasterGuid.ContainsKey(Guid.Parse(vssmaster.UniqueID)) Then
                                 Log("duplicate guid detected: " & vssmaster.Name)
-                                convertedStencils.Add(stencil)
+                                failedStencils.Add(stencil)
                                 Continue For
                             Else
-                                d3ByMasterGuid.Add(Guid.Parse(vssmaster.UniqueID), visShape)
+                                droppedShapeByMasterGuid.Add(Guid.Parse(vssmaster.UniqueID), visShape)
 
                             End If
                         End If
@@ -516,7 +516,7 @@ Public Class CustomVisioAssetConverter
                             Log("2d file found " & blockFile)
                         Else
                             'no geo = no master
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             Log(item.Name & ": 2d geometry file not found: " & blockFile)
                             Continue For
                         End If
@@ -526,7 +526,7 @@ Public Class CustomVisioAssetConverter
                         System.IO.Directory.CreateDirectory(repoObjectDir)
 
                         CType(item, TypeLibrary.Models.Master).BasePath = repoObjectDir
-                        Dim visShape As Visio.Shape = d3ByMasterGuid(item.Guid)
+                        Dim visShape As Visio.Shape = droppedShapeByMasterGuid(item.Guid)
                         ' Alignment boxes of sub-shapes are refreshed before the group's own, so
                         ' the size read below reflects the current geometry.
                         For Each s As Visio.Shape In visShape.Shapes
@@ -553,26 +553,26 @@ Public Class CustomVisioAssetConverter
                         Try
                             visShape.Export(pngFile)
                         Catch ex As Exception
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             Log(ex.ToString())
                         End Try
 
                         ' The PNG is only recorded when the export wrote it. Otherwise
                         ' CreatePreviewAsset gets "" as its fallback.
                         If System.IO.File.Exists(pngFile) Then
-                            If layoutObjectTypeByMasterGuid.ContainsKey(item.Guid) Then
+                            If previewFileByMasterGuid.ContainsKey(item.Guid) Then
                                 Log("duplicate guid detected: " & item.Guid.ToString)
-                                convertedStencils.Add(stencil)
+                                failedStencils.Add(stencil)
                                 Continue For
                             Else
-                                layoutObjectTypeByMasterGuid.Add(item.Guid, pngFile)
+                                previewFileByMasterGuid.Add(item.Guid, pngFile)
                             End If
                         End If
 
                         'blockfile in items basepath kopieren
                         If ((CreateGeoAsset(item, blockFile)) = False) Then
                             Log("Processing geo asset failed.")
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             ' While OnlyBinFiles is False, any asset failure removes the master's
                             ' repository folder and skips it.
                             If Not OnlyBinFiles Then
@@ -583,10 +583,10 @@ Public Class CustomVisioAssetConverter
 
                         'preview convert+copy
                         Dim defaultPreview As String = ""
-                        layoutObjectTypeByMasterGuid.TryGetValue(item.Guid, defaultPreview)
+                        previewFileByMasterGuid.TryGetValue(item.Guid, defaultPreview)
                         If ((CreatePreviewAsset(item, defaultPreview)) = False) Then
                             Log("Processing preview asset failed.")
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             If Not Me.OnlyBinFiles Then
                                 DeleteMasterDirectory(item)
                                 Continue For
@@ -595,7 +595,7 @@ Public Class CustomVisioAssetConverter
 
                         Dim d3 As String = ""
                         Try
-                            d3 = d3ByMasterGuid(item.Guid).Data3
+                            d3 = droppedShapeByMasterGuid(item.Guid).Data3
                         Catch exD3 As Exception
                             Log(item.Name & ": data3 failed.")
                         End Try
@@ -603,7 +603,7 @@ Public Class CustomVisioAssetConverter
                         ' An empty Data3 counts as an OBJ failure.
                         If d3.Trim.Length = 0 OrElse ((CreateObjAsset(d3, item)) = False) Then
                             Log("Processing obj asset failed.")
-                            convertedStencils.Add(stencil)
+                            failedStencils.Add(stencil)
                             If Not Me.OnlyBinFiles Then
                                 DeleteMasterDirectory(item)
                                 Continue For
@@ -616,7 +616,7 @@ Public Class CustomVisioAssetConverter
                             ' says.
                             If CreateVisioAsset(visioBinaryByItemGuid(item.Guid), item, vissrcPage.Application.TypelibMinorVersion) = False Then
                                 Log("Processing visio asset failed.")
-                                convertedStencils.Add(stencil)
+                                failedStencils.Add(stencil)
                                 DeleteMasterDirectory(item)
                                 Continue For
                             End If
@@ -631,7 +631,7 @@ Public Class CustomVisioAssetConverter
                                 item.Serialize(System.IO.Path.Combine(repoPath, item.Guid.ToString, "master.xml"))
                             Catch ex As Exception
                                 Log(item.Name & ": serialization failed.")
-                                convertedStencils.Add(stencil)
+                                failedStencils.Add(stencil)
                                 DeleteMasterDirectory(item)
                                 ' Only masters whose master.xml failed are left out of the catalog
                                 ' at 601. Masters skipped earlier in this loop stay in masters.
@@ -695,13 +695,13 @@ Public Class CustomVisioAssetConverter
                 Log("masters build: " & consideredMasters.Count)
                 If InsertIntoLibrary(stencil, consideredMasters, onlyModules) = False Then
                     Log("inserting new masters into lib failed.")
-                    convertedStencils.Add(stencil)
+                    failedStencils.Add(stencil)
                 End If
             End If
 
 #End Region
         Next
-        Return convertedStencils.Distinct.ToList
+        Return failedStencils.Distinct.ToList
     End Function
 
 #End Region
@@ -1111,22 +1111,22 @@ Public Class CustomVisioAssetConverter
 
     Private Sub ClearCatalogs(stencils As List(Of String))
         'MASTER IM KATALOG LÖSCHEN
-        Dim llib As TypeLibrary.Models.ILibrary = GetUserLib()
+        Dim userLibrary As TypeLibrary.Models.ILibrary = GetUserLib()
         Dim updated As Boolean
-        If llib IsNot Nothing Then
+        If userLibrary IsNot Nothing Then
             For Each stencil As String In stencils
-                Dim stm As String = System.IO.Path.GetFileNameWithoutExtension(stencil)
+                Dim catalogName As String = System.IO.Path.GetFileNameWithoutExtension(stencil)
 
-                Dim tCat1 As TypeLibrary.Models.ICatalog = llib.Catalogs.Where(Function(c) c.Name = stm).FirstOrDefault
+                Dim catalog As TypeLibrary.Models.ICatalog = userLibrary.Catalogs.Where(Function(c) c.Name = catalogName).FirstOrDefault
 
-                If tCat1 IsNot Nothing Then
+                If catalog IsNot Nothing Then
                     updated = True
-                    tCat1.Masters.Clear()
+                    catalog.Masters.Clear()
                 End If
             Next
             If updated = True Then
                 Try
-                    llib.Serialize(System.IO.Path.Combine(repoPath, "user.models.library.xml"))
+                    userLibrary.Serialize(System.IO.Path.Combine(repoPath, "user.models.library.xml"))
                 Catch ex As Exception
                     Log(ex.ToString())
                 End Try
@@ -1140,46 +1140,46 @@ Public Class CustomVisioAssetConverter
     ''' missing file gives a new empty library, and an unreadable one gives Nothing.
     ''' </summary>
     Private Function GetUserLib() As TypeLibrary.Models.ILibrary
-        Dim llib As TypeLibrary.Models.Library
+        Dim userLibrary As TypeLibrary.Models.Library
 
-        llib = Nothing
+        userLibrary = Nothing
         If System.IO.File.Exists(System.IO.Path.Combine(repoPath, "user.models.library.xml")) Then
             Try
-                llib = TypeLibrary.Models.Library.Deserialize(System.IO.Path.Combine(repoPath, "user.models.library.xml"), Nothing)
+                userLibrary = TypeLibrary.Models.Library.Deserialize(System.IO.Path.Combine(repoPath, "user.models.library.xml"), Nothing)
             Catch ex As Exception
                 Log(ex.ToString())
                 Return Nothing
             End Try
         Else
-            llib = New TypeLibrary.Models.Library(New TypeLibrary.Models.Repository(""))
+            userLibrary = New TypeLibrary.Models.Library(New TypeLibrary.Models.Repository(""))
         End If
-        Return llib
+        Return userLibrary
 
     End Function
 
     Private Function InsertIntoLibrary(stencil As String, newMasters As List(Of TypeLibrary.Models.IMaster), modules As String) As Boolean
-        Dim llib As TypeLibrary.Models.Library
-        llib = GetUserLib()
+        Dim userLibrary As TypeLibrary.Models.Library
+        userLibrary = GetUserLib()
 
-        If llib Is Nothing Then
+        If userLibrary Is Nothing Then
             Return False
         End If
 
 
-        Dim stm As String = System.IO.Path.GetFileNameWithoutExtension(stencil)
+        Dim catalogName As String = System.IO.Path.GetFileNameWithoutExtension(stencil)
         If modules Then
-            stm = stm + " (modules)"
+            catalogName = catalogName + " (modules)"
         End If
         ' A new catalog is added on every call.
-        Dim tCat As New TypeLibrary.Models.Catalog(llib, stm)
-        llib.Catalogs.Add(tCat)
+        Dim catalog As New TypeLibrary.Models.Catalog(userLibrary, catalogName)
+        userLibrary.Catalogs.Add(catalog)
 
         For Each m As TypeLibrary.Models.IMaster In newMasters
-            tCat.Masters.Add(m.Guid)
+            catalog.Masters.Add(m.Guid)
 
         Next
         Try
-            llib.Serialize(System.IO.Path.Combine(repoPath, "user.models.library.xml"))
+            userLibrary.Serialize(System.IO.Path.Combine(repoPath, "user.models.library.xml"))
         Catch ex As Exception
             Log(ex.ToString())
             Return False
