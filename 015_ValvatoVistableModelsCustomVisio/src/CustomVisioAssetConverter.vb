@@ -757,7 +757,7 @@ Public Class CustomVisioAssetConverter
         If nm.Tags.Contains(stencilName) = False Then nm.Tags.Add(stencilName)
 
         Dim extIDProp As Integer
-        If shp.CellExists("User.externalID", 0) Then
+        If shp.CellExists("User.externalID", Visio.VisExistsFlags.visExistsAnywhere) Then
             ' ResultIU is a Double turned into text, so 12 parses but 12.5 does not. Only positive
             ' values are kept.
             If Integer.TryParse(shp.Cells("User.externalID").ResultIU, extIDProp) Then
@@ -811,7 +811,7 @@ Public Class CustomVisioAssetConverter
     Private Function IsModule(m As Visio.Master) As Boolean
         ' This compares the formula text, quotes included, ignoring case. A formula that only
         ' evaluates to "modul" does not count.
-        Return m.Shapes.Count > 0 AndAlso m.Shapes(1).CellExists("User.Typ", 0) AndAlso m.Shapes(1).Cells("User.Typ").FormulaU.ToLower = """modul"""
+        Return m.Shapes.Count > 0 AndAlso m.Shapes(1).CellExists("User.Typ", Visio.VisExistsFlags.visExistsAnywhere) AndAlso m.Shapes(1).Cells("User.Typ").FormulaU.ToLower = """modul"""
     End Function
 
 
@@ -905,7 +905,7 @@ Public Class CustomVisioAssetConverter
         Dim extIDProp As Integer = 1
 
         Dim parsedID As Integer
-        If m.Shapes(1).CellExists("User.externalID", 0) Then
+        If m.Shapes(1).CellExists("User.externalID", Visio.VisExistsFlags.visExistsAnywhere) Then
             If Integer.TryParse(m.Shapes(1).Cells("User.externalID").ResultIU, parsedID) Then
                 extIDProp = parsedID
             End If
