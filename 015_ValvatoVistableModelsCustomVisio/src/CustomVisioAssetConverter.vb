@@ -73,14 +73,12 @@ Public Class CustomVisioAssetConverter
     ''' and the recorded capture and focus are restored.
     ''' </summary>
     Private Sub OnTimer(state As Object)
-        Dim handle As IntPtr = System.IntPtr.Zero
         ' This matches the window title exactly, with any window class. A window with a different
         ' title is never hidden.
-        handle = FindWindow(Nothing, "Visio-CAD-Zeichnungen")
+        Dim handle As IntPtr = FindWindow(Nothing, "Visio-CAD-Zeichnungen")
         If handle <> System.IntPtr.Zero Then
             myTimer.Change(threading.Timeout.Infinite, Threading.Timeout.Infinite)
-            Dim res As System.Boolean = False
-            res = SetWindowPos(handle, 0, 0, 0, 0, 0, SetWindowPosFlags.HideWindow)
+            SetWindowPos(handle, 0, 0, 0, 0, 0, SetWindowPosFlags.HideWindow)
             SetCapture(currentCapture)
             SetFocus(currentFocus)
         Else
@@ -525,7 +523,7 @@ Public Class CustomVisioAssetConverter
                         Dim repoObjectDir As String = System.IO.Path.Combine(repoPath, item.Guid.ToString)
                         System.IO.Directory.CreateDirectory(repoObjectDir)
 
-                        CType(item, TypeLibrary.Models.Master).BasePath = repoObjectDir
+                        item.BasePath = repoObjectDir
                         Dim visShape As Visio.Shape = droppedShapeByMasterGuid(item.Guid)
                         ' Alignment boxes of sub-shapes are refreshed before the group's own, so
                         ' the size read below reflects the current geometry.
