@@ -26,7 +26,7 @@ Namespace ExceptionHandling
   ''' </remarks>
   Public Class ExceptionHandler
 
-    Private Shared _i As ExceptionHandler
+    Private Shared _instance As ExceptionHandler
 
     Private _AdditionalInfo As String
 
@@ -50,14 +50,14 @@ Namespace ExceptionHandling
     End Property
 
 
-    Private _proc As Boolean
-    Private Property proc As Boolean
+    Private _reportInProgress As Boolean
+    Private Property reportInProgress As Boolean
       Get
-        Return _proc
+        Return _reportInProgress
       End Get
       Set(value As Boolean)
         SyncLock _myLock
-          _proc = value
+          _reportInProgress = value
         End SyncLock
       End Set
     End Property
@@ -78,7 +78,7 @@ Namespace ExceptionHandling
       ' While one report is in progress, any further exception from any source is only written to
       ' the log. This keeps a second dialog from opening on top of the first and stops a failing
       ' dialog from recursing into itself.
-      If proc Then
+      If reportInProgress Then
         Try
           LogException(e.Exception)
         Catch ex As Exception
@@ -87,9 +87,9 @@ Namespace ExceptionHandling
       End If
 
       Try
-        proc = True
+        reportInProgress = True
         ProceedException(e.Exception, False, Nothing)
-        proc = False
+        reportInProgress = False
         Exit Sub
 
       Catch ex As Exception
@@ -104,7 +104,7 @@ Namespace ExceptionHandling
       Finally
         ' Resets the flag even when ProceedException throws. Without this a single failure would
         ' downgrade every later crash to logging only.
-        proc = False
+        reportInProgress = False
       End Try
 
     End Sub
@@ -119,7 +119,7 @@ Namespace ExceptionHandling
     ''' </remarks>
     Public Sub HandleUnhandledException(sender As Object, e As UnhandledExceptionEventArgs, Optional proceedArgs As ExceptionHandlerArgs = Nothing)
 
-      If proc Then
+      If reportInProgress Then
         Try
           LogException(CType(e.ExceptionObject, Exception))
         Catch ex As Exception
@@ -128,9 +128,9 @@ Namespace ExceptionHandling
       End If
 
       Try
-        proc = True
+        reportInProgress = True
         ProceedException(CType(e.ExceptionObject, Exception), False, proceedArgs)
-        proc = False
+        reportInProgress = False
         Exit Sub
 
       Catch ex As Exception
@@ -143,7 +143,7 @@ Namespace ExceptionHandling
         Exit Sub
 
       Finally
-        proc = False
+        reportInProgress = False
       End Try
     End Sub
 
@@ -161,7 +161,7 @@ Namespace ExceptionHandling
     Public Sub HandleDispatcherException(sender As Object, e As DispatcherUnhandledExceptionEventArgs, Optional proceedArgs As ExceptionHandlerArgs = Nothing)
 
 
-      If proc Then
+      If reportInProgress Then
         Try
           LogException(e.Exception)
         Catch ex As Exception
@@ -170,9 +170,9 @@ Namespace ExceptionHandling
       End If
 
       Try
-        proc = True
+        reportInProgress = True
         ProceedException(e.Exception, False, proceedArgs)
-        proc = False
+        reportInProgress = False
         Exit Sub
 
       Catch ex As Exception
@@ -185,7 +185,7 @@ Namespace ExceptionHandling
         Exit Sub
 
       Finally
-        proc = False
+        reportInProgress = False
       End Try
 
     End Sub
@@ -198,7 +198,7 @@ Namespace ExceptionHandling
     ''' <remarks></remarks>
     Public Sub HandleTaskException(sender As Object, e As UnobservedTaskExceptionEventArgs, Optional proceedArgs As ExceptionHandlerArgs = Nothing)
 
-      If proc Then
+      If reportInProgress Then
         Try
           LogException(e.Exception)
         Catch ex As Exception
@@ -207,9 +207,9 @@ Namespace ExceptionHandling
       End If
 
       Try
-        proc = True
+        reportInProgress = True
         ProceedException(e.Exception, False, proceedArgs)
-        proc = False
+        reportInProgress = False
         Exit Sub
 
       Catch ex As Exception
@@ -222,7 +222,7 @@ Namespace ExceptionHandling
         Exit Sub
 
       Finally
-        proc = False
+        reportInProgress = False
       End Try
 
     End Sub
@@ -390,7 +390,7 @@ Namespace ExceptionHandling
         Catch
         End Try
 
-        Dim exceptionIsOnlyImportant As Integer = bugDetails.Item2
+        Dim importance As Integer = bugDetails.Item2
         Try
           mailtitle = bugDetails.Item1 + vbCrLf + AdditionalInfo
         Catch
@@ -409,7 +409,7 @@ Namespace ExceptionHandling
         Try
 
           Dim bugreportViewModel As BugreportViewModel
-          Dim sw As MainWindow
+          Dim bugreportWindow As MainWindow
 
           bugreportViewModel = New BugreportViewModel()
 
@@ -486,18 +486,18 @@ Namespace ExceptionHandling
             End If
           End If
 
-          sw = Nothing
+          bugreportWindow = Nothing
           'Umschalten vom Thread-ApartmentState::Application.Current.Dispatcher kann nicht aufgerufen werden, da der Thread-ApartmentState auf MTA festgelegt ist. 
           'Depend on UI-Thread
           Try
             'Visual Studio will prompt you about this exception by default, but it's annoying, and can be disabled through Debug > Exceptions ( Ctrl + Alt + E ). Expand Managed Debugging Assistants node and uncheck ContextSwitchDeadlock.
-            sw = New MainWindow(bugreportViewModel)
+            bugreportWindow = New MainWindow(bugreportViewModel)
           Catch ex3 As Exception
             Try
               Application.Current.Dispatcher.Invoke(
                 Sub()
                   Try
-                    sw = New MainWindow(bugreportViewModel)
+                    bugreportWindow = New MainWindow(bugreportViewModel)
                   Catch ex32 As Exception
                   End Try
                 End Sub)
@@ -512,14 +512,14 @@ Namespace ExceptionHandling
             Application.Current.Dispatcher.Invoke(
               Sub()
                 Try
-                  sw.ShowDialog()
+                  bugreportWindow.ShowDialog()
                 Catch
                 End Try
               End Sub)
           Catch ex3 As Exception
             ' Fallback if Application.Current.Dispatcher.Invoke is not possible due to crosthread
             Try
-              sw.ShowDialog()
+              bugreportWindow.ShowDialog()
             Catch
             End Try
           End Try
@@ -541,13 +541,13 @@ Namespace ExceptionHandling
             Application.Current.Dispatcher.Invoke(
               Sub()
                 Try
-                  sw.Close()
+                  bugreportWindow.Close()
                 Catch
                 End Try
               End Sub)
           Catch
             Try
-              sw.Close()
+              bugreportWindow.Close()
             Catch
             End Try
           End Try
@@ -565,7 +565,7 @@ Namespace ExceptionHandling
         If mbResult = MessageBoxResult.OK Then
           Dim reportsuccesfull As Boolean = False
           Try
-            reportsuccesfull = BugReporter.ReportBugOnceJson(ex, AdditionalInfos, sendPersonalInfo, sendPersonalInfo, comment, exceptionIsOnlyImportant)
+            reportsuccesfull = BugReporter.ReportBugOnceJson(ex, AdditionalInfos, sendPersonalInfo, sendPersonalInfo, comment, importance)
           Catch argEx As ArgumentNullException
 
           Catch webEx As WebException
@@ -614,16 +614,16 @@ Namespace ExceptionHandling
         If (restart = True) Then
           Try
 
-            Dim MyProcess = New System.Diagnostics.ProcessStartInfo
-            MyProcess.FileName = Environment.GetCommandLineArgs(0) ' The item(0) is the name of your application.exe   
+            Dim restartInfo = New System.Diagnostics.ProcessStartInfo
+            restartInfo.FileName = Environment.GetCommandLineArgs(0) ' The item(0) is the name of your application.exe   
             Dim allMyArgs As String = String.Empty
             For i = 1 To UBound(Environment.GetCommandLineArgs) ' Loop through our CommandLineArgs   
               allMyArgs = allMyArgs + Environment.GetCommandLineArgs(i) + " "
             Next
-            MyProcess.Arguments = allMyArgs ' The first item will be your Application.exe a (dos) space (" ") and then the arguments.   
+            restartInfo.Arguments = allMyArgs ' The first item will be your Application.exe a (dos) space (" ") and then the arguments.   
 
             Dim p As New System.Diagnostics.Process()
-            p.StartInfo = MyProcess
+            p.StartInfo = restartInfo
             ' Both relaunches are gated by RestartDisabled. The current executable is restarted
             ' with its original arguments, joined by single spaces with a trailing space.
             If Not GlobalRestartBehaviour.RestartDisabled Then
@@ -811,11 +811,11 @@ Namespace ExceptionHandling
       Try
         ' GetFiles throws if either directory is missing, which yields "".
         Dim internalLogFiles As List(Of String) = Directory.GetFiles(PublicSettingsProperty.Settings.LoggingPath, "*.log", SearchOption.AllDirectories).ToList
-        Dim useratAppData = Directory.GetFiles(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), ApplicationExtensions.GetCompanyName(Assembly.GetExecutingAssembly())), "*.log", SearchOption.AllDirectories)
+        Dim userAppDataLogFiles = Directory.GetFiles(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), ApplicationExtensions.GetCompanyName(Assembly.GetExecutingAssembly())), "*.log", SearchOption.AllDirectories)
 
         Dim allLogFiles As New List(Of String)
         allLogFiles.AddRange(internalLogFiles)
-        allLogFiles.AddRange(useratAppData)
+        allLogFiles.AddRange(userAppDataLogFiles)
         ' The GUID file name keeps repeated crashes from overwriting each other's zip in the temp
         ' folder.
         Dim zipLogFileName As String = Strings.NewGuid() + "_logs.zip"
@@ -847,16 +847,16 @@ Namespace ExceptionHandling
       Get
         ' Created on first access. The private constructor makes this the only way to get an
         ' instance.
-        If _i Is Nothing Then
-          _i = New ExceptionHandler()
+        If _instance Is Nothing Then
+          _instance = New ExceptionHandler()
         End If
 
-        Return _i
+        Return _instance
       End Get
     End Property
 
     ''' <summary>
-    ''' Used only by the proc setter.
+    ''' Used only by the reportInProgress setter.
     ''' </summary>
     Private _myLock As Object = New Object
 
