@@ -650,9 +650,8 @@ Namespace ExceptionHandling
               ' that crashed.
               If Not Environment.GetCommandLineArgs(0).ToLower.Contains("vistableupdater.exe") Then
                 Try
-                  Dim vttProcInfo As ProcessStartInfo = ApplicationToRestart
                   If Not GlobalRestartBehaviour.RestartDisabled Then
-                    Process.Start(vttProcInfo)
+                    Process.Start(ApplicationToRestart)
                   End If
                 Catch startEx As Exception
                 End Try
