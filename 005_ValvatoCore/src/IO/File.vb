@@ -211,19 +211,19 @@ Namespace IO
         ''' <param name="path">path to text file</param>
         ''' <param name="content">content</param>
         Public Shared Sub WriteTextToFile(path As String, content As String)
-            Dim pfile As System.IO.FileInfo
+            Dim fileInfo As System.IO.FileInfo
 
             Try
-                pfile = New System.IO.FileInfo(path)
+                fileInfo = New System.IO.FileInfo(path)
             Catch
                 Exit Sub
             End Try
 
-            Dim vartextvar As System.IO.TextWriter
+            Dim writer As System.IO.TextWriter
             Try
                 ' AppendText creates a missing file and appends UTF-8 text. A missing directory
                 ' ends here with only a console message.
-                vartextvar = pfile.AppendText
+                writer = fileInfo.AppendText
             Catch ex As Exception
                 Console.WriteLine("error on WriteTextToFile: " & ex.Message.ToString())
                 Exit Sub
@@ -232,11 +232,11 @@ Namespace IO
             Try
                 ' Write and close failures are swallowed, so the caller never learns whether the
                 ' text arrived.
-                vartextvar.Write(content)
+                writer.Write(content)
             Catch
             End Try
             Try
-                vartextvar.Close()
+                writer.Close()
             Catch
             End Try
         End Sub

@@ -63,18 +63,18 @@ Public NotInheritable Class Zip
         If Not System.IO.File.Exists(entryFullPath) Then Return False
         ' Only one leading "\" is removed. For example, "\a\b.txt" becomes "a\b.txt".
         If entryName.Length > 0 AndAlso entryName.Substring(0, 1) = "\" Then entryName = entryName.Substring(1) 'real zip archive does not have "\" at the beginning of the entry name
-        Dim sentryname As String
+        Dim targetEntryName As String
         Try
             'If entryName Is provided, use it, otherwise use the filename of the entryFullPath
-            sentryname = entryName
+            targetEntryName = entryName
             ' A whitespace-only entryName also falls back to the source file name.
-            If sentryname.Trim.Length = 0 Then sentryname = Path.GetFileName(entryFullPath)
+            If targetEntryName.Trim.Length = 0 Then targetEntryName = Path.GetFileName(entryFullPath)
 
             'If fullPath does not exist, create the archive with this one entry.
             If Not System.IO.File.Exists(fullPath) Then
                 ' Create mode is used here because the archive does not exist yet.
                 Using zip As ZipArchive = ZipFile.Open(fullPath, ZipArchiveMode.Create)
-                    zip.CreateEntryFromFile(entryFullPath, sentryname)
+                    zip.CreateEntryFromFile(entryFullPath, targetEntryName)
                 End Using
                 Return True
             End If
@@ -84,11 +84,11 @@ Public NotInheritable Class Zip
                 'to replace this entry, remove it
                 For i As Int32 = zip.Entries.Count To 1 Step -1
                     Dim entry As ZipArchiveEntry = zip.Entries(i - 1)
-                    If entry.FullName = sentryname Then entry.Delete()
+                    If entry.FullName = targetEntryName Then entry.Delete()
                 Next
 
                 ' Add the entry
-                zip.CreateEntryFromFile(entryFullPath, sentryname)
+                zip.CreateEntryFromFile(entryFullPath, targetEntryName)
             End Using
         Catch ex As InvalidDataException
             _lastException = ex
