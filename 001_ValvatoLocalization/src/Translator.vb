@@ -29,34 +29,34 @@ Public NotInheritable Class Translator
 
             Dim key As String = part
             key = key.Replace("ß", "ss")
-            Dim tpart As String = key
+            Dim translatedPart As String = key
             Try
-                tpart = resourceManager.GetString(key, culture)
+                translatedPart = resourceManager.GetString(key, culture)
             Catch ex As Exception
-                tpart = Nothing
+                translatedPart = Nothing
             End Try
-            If tpart Is Nothing Then
+            If translatedPart Is Nothing Then
                 Try
-                    tpart = resourceManager.GetString(key.ToLower, culture)
+                    translatedPart = resourceManager.GetString(key.ToLower, culture)
                 Catch ex As Exception
-                    tpart = Nothing
+                    translatedPart = Nothing
                 End Try
             End If
-            If tpart Is Nothing Then
+            If translatedPart Is Nothing Then
                 Try
                     ' Skips empty parts, which appear when the input holds consecutive whitespace.
                     If key.Length > 0 Then
-                        tpart = resourceManager.GetString(key.Substring(0, 1).ToUpper & key.Substring(1, key.Length - 1), culture)
+                        translatedPart = resourceManager.GetString(key.Substring(0, 1).ToUpper & key.Substring(1, key.Length - 1), culture)
                     End If
                 Catch ex As Exception
-                    tpart = Nothing
+                    translatedPart = Nothing
                 End Try
             End If
             ' An untranslated word falls back to the unchanged part, so any "ß" is kept in the
             ' output.
-            If tpart Is Nothing Then tpart = part
+            If translatedPart Is Nothing Then translatedPart = part
 
-            translatedParts.Add(tpart)
+            translatedParts.Add(translatedPart)
         Next
 
         result = ""
