@@ -27,8 +27,7 @@ Public NotInheritable Class Translator
 
             End If
 
-            Dim key As String = part
-            key = key.Replace("ß", "ss")
+            Dim key As String = part.Replace("ß", "ss")
             Dim translatedPart As String = key
             Try
                 translatedPart = resourceManager.GetString(key, culture)
