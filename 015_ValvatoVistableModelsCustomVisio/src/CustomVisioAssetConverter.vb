@@ -335,13 +335,13 @@ Public Class CustomVisioAssetConverter
 
         Dim failedStencils As New List(Of String)
 
-        Dim ic As Integer
+        Dim stencilNumber As Integer
 
         For Each stencil As String In stencils
 
             ' Counted before opening, so a stencil that fails to open still advances later
             ' percentages.
-            ic += 1
+            stencilNumber += 1
             Log(stencil)
 
             Dim masters As New List(Of TypeLibrary.Models.IMaster)
@@ -365,8 +365,8 @@ Public Class CustomVisioAssetConverter
             visioApp.DoCmd(1671)
             ' Documents(2) is used as the work drawing. Every master of this stencil is dropped on
             ' its first page, and it is closed unsaved at 568.
-            Dim vissrcPage = visioApp.Documents(2).Pages(1)
-            With vissrcPage.PageSheet
+            Dim workPage = visioApp.Documents(2).Pages(1)
+            With workPage.PageSheet
                 ' The page scale is fixed so all dropped shapes and the DWG export share one
                 ' scale.
                 .Cells("DrawingScale").Formula = 25
@@ -427,7 +427,7 @@ Public Class CustomVisioAssetConverter
 
                         ' Every master is dropped at 0,0 on the same page, and the page is
                         ' exported once per stencil.
-                        Dim visShape As Visio.Shape = vissrcPage.Drop(vssmaster, 0, 0)
+                        Dim visShape As Visio.Shape = workPage.Drop(vssmaster, 0, 0)
                         ' The safety outline is hidden here, so the serialized Visio copy does not
                         ' include it. It is made visible again at 400 for the DWG export.
                         ToggleSALinePattern(visShape, False)
@@ -493,13 +493,13 @@ Public Class CustomVisioAssetConverter
 
             If masters.Count > 0 Then
                 Dim dwgName As String = System.IO.Path.Combine(TmpDir, System.IO.Path.GetFileNameWithoutExtension(stencil) & ".dwg")
-                If vissrcPage.Shapes.Count > 0 AndAlso ExportPageToDwgAndExtractBlocks(vissrcPage, dwgName) Then
+                If workPage.Shapes.Count > 0 AndAlso ExportPageToDwgAndExtractBlocks(workPage, dwgName) Then
 
                     Try
                         ' Delete(1) also removes the shapes on the safety layer. Previews and the
                         ' Width/Length read below therefore exclude the safety outlines, which are
                         ' already captured in the DWG.
-                        vissrcPage.Layers(SafetyLayerName).Delete(1)
+                        workPage.Layers(SafetyLayerName).Delete(1)
                     Catch ex As Exception
 
                     End Try
@@ -612,7 +612,7 @@ Public Class CustomVisioAssetConverter
                         If Not Environment.GetCommandLineArgs.Contains("-skipBins") Then
                             ' A failed Visio copy always removes the folder, whatever OnlyBinFiles
                             ' says.
-                            If CreateVisioAsset(visioBinaryByItemGuid(item.Guid), item, vissrcPage.Application.TypelibMinorVersion) = False Then
+                            If CreateVisioAsset(visioBinaryByItemGuid(item.Guid), item, workPage.Application.TypelibMinorVersion) = False Then
                                 Log("Processing visio asset failed.")
                                 failedStencils.Add(stencil)
                                 DeleteMasterDirectory(item)
@@ -674,13 +674,13 @@ Public Class CustomVisioAssetConverter
             If onlyModules Then
                 ' For example, stencil 3 of 6 gives 50 %, which is sent as 75 in the module pass
                 ' and as 25 at 593.
-                RaiseEvent ProgressEvent(CInt((System.Math.Round((ic / stencils.Count) * 100, 0) / 2) + 50))
+                RaiseEvent ProgressEvent(CInt((System.Math.Round((stencilNumber / stencils.Count) * 100, 0) / 2) + 50))
             Else
-                RaiseEvent ProgressEvent(CInt(System.Math.Round((ic / stencils.Count) * 100, 0) / 2))
+                RaiseEvent ProgressEvent(CInt(System.Math.Round((stencilNumber / stencils.Count) * 100, 0) / 2))
             End If
 
-            Log(System.Math.Round((ic / stencils.Count) * 100, 0) & " % " & ic.ToString & " of " & stencils.Count.ToString)
-            Console.WriteLine(System.Math.Round((ic / stencils.Count) * 100, 0) & " %")
+            Log(System.Math.Round((stencilNumber / stencils.Count) * 100, 0) & " % " & stencilNumber.ToString & " of " & stencils.Count.ToString)
+            Console.WriteLine(System.Math.Round((stencilNumber / stencils.Count) * 100, 0) & " %")
 
 #Region "UPDATE CATALOG"
 
