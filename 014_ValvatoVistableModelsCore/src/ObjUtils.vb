@@ -44,8 +44,7 @@ Public NotInheritable Class ObjUtils
             While Not sr.EndOfStream
                 Dim line = sr.ReadLine
                 If Not String.IsNullOrEmpty(line) Then
-                    Dim index As Integer = -1
-                    index = line.IndexOf("mtllib ")
+                    Dim index As Integer = line.IndexOf("mtllib ")
                     If index > -1 Then
                         ' The rest of the line is taken as the name, so a name containing spaces
                         ' stays whole.
@@ -141,18 +140,18 @@ Public NotInheritable Class ObjUtils
             Return False
         End Try
 
-        Dim fileTupe = GetFiles(objFilePath)
+        Dim mtlAndTextureFiles = GetFiles(objFilePath)
         ' An OBJ without a usable MTL counts as fully copied.
-        If fileTupe.Item1 = "" Then Return True
+        If mtlAndTextureFiles.Item1 = "" Then Return True
 
-        Dim mtlFile = fileTupe.Item1
+        Dim mtlFile = mtlAndTextureFiles.Item1
         Dim baseDir = Path.GetDirectoryName(objFilePath)
 
         Dim success As Boolean = True
         ' And rather than AndAlso, so every file is still attempted after a failure.
         success = success And CopyWithStructure(baseDir, mtlFile, targetDir)
 
-        For Each texFile In fileTupe.Item2
+        For Each texFile In mtlAndTextureFiles.Item2
             success = success And CopyWithStructure(baseDir, texFile, targetDir)
         Next
 
