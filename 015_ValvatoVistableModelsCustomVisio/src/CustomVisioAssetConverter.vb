@@ -169,7 +169,7 @@ Public Class CustomVisioAssetConverter
         _stat = New Statistics()
 
         ' Only the parent of VssPath is checked here. A missing VssPath itself surfaces as a
-        ' DirectoryNotFoundException, which is an IOException, at 202.
+        ' DirectoryNotFoundException, which is an IOException, when the stencils are listed.
         If Not System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(VssPath)) Then
             Log("directory missing " & VssPath)
             Environment.ExitCode = 1
@@ -364,7 +364,7 @@ Public Class CustomVisioAssetConverter
             End Try
             visioApp.DoCmd(1671)
             ' Documents(2) is used as the work drawing. Every master of this stencil is dropped on
-            ' its first page, and it is closed unsaved at 568.
+            ' its first page, and it is closed unsaved once this stencil is done.
             Dim workPage = visioApp.Documents(2).Pages(1)
             With workPage.PageSheet
                 ' The page scale is fixed so all dropped shapes and the DWG export share one
@@ -429,7 +429,7 @@ Public Class CustomVisioAssetConverter
                         ' exported once per stencil.
                         Dim visShape As Visio.Shape = workPage.Drop(vssmaster, 0, 0)
                         ' The safety outline is hidden here, so the serialized Visio copy does not
-                        ' include it. It is made visible again at 400 for the DWG export.
+                        ' include it. It is made visible again before the DWG export.
                         ToggleSALinePattern(visShape, False)
 
                         Dim dao As New System.Windows.DataObject(visShape)
@@ -632,7 +632,7 @@ Public Class CustomVisioAssetConverter
                                 failedStencils.Add(stencil)
                                 DeleteMasterDirectory(item)
                                 ' Only masters whose master.xml failed are left out of the catalog
-                                ' at 601. Masters skipped earlier in this loop stay in masters.
+                                ' below. Masters skipped earlier in this loop stay in masters.
                                 ignoredItems.Add(item)
                                 Continue For
                             End Try
@@ -673,7 +673,7 @@ Public Class CustomVisioAssetConverter
 
             If onlyModules Then
                 ' For example, stencil 3 of 6 gives 50 %, which is sent as 75 in the module pass
-                ' and as 25 at 593.
+                ' and as 25 in the other pass.
                 RaiseEvent ProgressEvent(CInt((System.Math.Round((stencilNumber / stencils.Count) * 100, 0) / 2) + 50))
             Else
                 RaiseEvent ProgressEvent(CInt(System.Math.Round((stencilNumber / stencils.Count) * 100, 0) / 2))
