@@ -386,21 +386,18 @@ Public Class Calculation
                                 End If
                             Next
                         ElseIf ContainsFreiflaeche AndAlso Not ContainsUnbestimmt Then
-                            ' 5.1.3.1
                             For Each intersectinoArea As myGeometry In intersectionList
                                 If Not IsFreiflaeche(intersectinoArea.AreaType.ID) AndAlso Not IsUnbestimmt(intersectinoArea.AreaType.ID) Then
                                     summary.AreaFootPrints(intersectinoArea.AreaType.ID).Size += intersectinoArea.Geometry.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) / (intersectionList.Count - 1)
                                 End If
                             Next
                         ElseIf ContainsUnbestimmt AndAlso Not ContainsFreiflaeche Then
-                            ' 5.1.4.1
                             For Each intersectinoArea As myGeometry In intersectionList
                                 If Not IsFreiflaeche(intersectinoArea.AreaType.ID) AndAlso Not IsUnbestimmt(intersectinoArea.AreaType.ID) Then
                                     summary.AreaFootPrints(intersectinoArea.AreaType.ID).Size += intersectinoArea.Geometry.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) / (intersectionList.Count - 1)
                                 End If
                             Next
                         ElseIf Not ContainsUnbestimmt AndAlso Not ContainsFreiflaeche Then
-                            ' 5.2.1
                             For Each intersectinoArea As myGeometry In intersectionList
                                 If Not IsFreiflaeche(intersectinoArea.AreaType.ID) AndAlso Not IsUnbestimmt(intersectinoArea.AreaType.ID) Then
                                     summary.AreaFootPrints(intersectinoArea.AreaType.ID).Size +=
