@@ -69,12 +69,11 @@ Public Class DocumentProviderService
     Public Sub NewDocument() Implements IDocumentProviderService.NewDocument
         Me.Document = New Document()
 
-        'BUG 913
+        ' The default transport types of the new document are kept for the new program.
         Dim transportTypeList1 As Object = Me.Document.ProductionProgram.TransportTypeList
 
         Me.Document.ProductionProgram = New ProductionProgram(Me.Document) With {.Name = Localization.Strings.newProductionProgram, .Duration = Valvato.Localization.Strings.year}
 
-        'BUG 913:
         Me.Document.ProductionProgram.TransportTypeList = CType(transportTypeList1, ObservableCollection(Of TransportType))
 
         ' The setup above marks the document dirty, so this must come last or a fresh document
@@ -199,7 +198,7 @@ Public Class DocumentProviderService
 
         Document.IsSavedFromVistableGui = isSavedFromVistableGui
 
-        'BUG 1370: do safe-before-save backup
+        ' Safety backup of the data before saving
         Dim visTABLEtouchBackupPath As String = ""
         Dim visTABLEtouchBackupFile As String = ""
         Try
