@@ -19,20 +19,20 @@ Public Class DocumentProviderService
 
     Dim knownTypeList As New List(Of Type)
     ''' <summary>
-    ''' Assigning through Document rather than _d runs the post-deserialization init.
+    ''' Assigning through Document rather than _document runs the post-deserialization init.
     ''' </summary>
-    Private _d As Document
+    Private _document As Document
     Public Property Document As Document Implements IDocumentProviderService.Document
         Get
-            Return _d
+            Return _document
         End Get
         Set(value As Document)
-            _d = value
+            _document = value
             ' An AutoCompleteJournal of Nothing marks a document that has not been initialized
             ' yet. A Nothing document is stored without init, as CloseDocument relies on.
-            If (_d IsNot Nothing AndAlso _d.AutoCompleteJournal Is Nothing) Then
+            If (_document IsNot Nothing AndAlso _document.AutoCompleteJournal Is Nothing) Then
                 'in case of deserialization the collection is not initialized:
-                _d.InitAfterDeserialized()
+                _document.InitAfterDeserialized()
             End If
         End Set
     End Property

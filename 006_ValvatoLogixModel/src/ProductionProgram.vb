@@ -143,14 +143,14 @@ Partial Public Class ProductionProgram
 
     Public Function DeleteTransportType(value As TransportType) As Boolean
         If value.IsSystemInternalTransportType Then Return False 'Baustein-interner TransportType -> nicht löschbar!
-        Dim internalTT As TransportType
+        Dim fallbackType As TransportType
         Try
             ' Transports of the deleted type fall back to the type whose Identifier is "Sonstige".
             ' If it is missing, First throws and the method returns False before any transport or
             ' list entry is touched.
-            internalTT = (From item In Me.TransportTypeList Where item.Identifier = "Sonstige" Select item).First
+            fallbackType = (From item In Me.TransportTypeList Where item.Identifier = "Sonstige" Select item).First
         Catch ex As Exception
-            internalTT = Nothing
+            fallbackType = Nothing
             Return False
         End Try
         ' Transports are redirected before the type is removed so no transport keeps a type that
@@ -158,7 +158,7 @@ Partial Public Class ProductionProgram
         For Each pl In ProductLines
             For Each t In pl.Transports
                 If t.TransportType Is value Then
-                    t.TransportType = internalTT
+                    t.TransportType = fallbackType
                 End If
             Next
         Next

@@ -107,7 +107,7 @@ Public Class Importer
         'clean up
         addedProductLines.Clear()
 
-        Dim xcelimp As New ExcelImporter
+        Dim excelReader As New ExcelImporter
         Dim importSheet As IExcelSheet = Nothing
         Dim intensityBaseUnit As Vistable.TypeLibrary.IntensityBaseUnitEnum.IntensityBaseUnit = 0
         ' The third header cell decides whether intensities are weights ("[kg]") or volumes
@@ -115,7 +115,7 @@ Public Class Importer
         ' product lines.
         Select Case System.IO.Path.GetExtension(file).ToUpper
             Case ".XLSX"
-                importSheet = xcelimp.ReadExcelFile(file).Worksheets.First
+                importSheet = excelReader.ReadExcelFile(file).Worksheets.First
                 If importSheet IsNot Nothing Then
                     If importSheet.Headers IsNot Nothing Then
                         If importSheet.Headers.Count > 2 Then
@@ -140,7 +140,7 @@ Public Class Importer
             Case ".CSV"
                 ' Read without a header row, so DataRows(0) is the title row and is checked
                 ' directly below.
-                importSheet = xcelimp.ReadCsvFile(file, False, ";"c)
+                importSheet = excelReader.ReadCsvFile(file, False, ";"c)
 
                 If importSheet Is Nothing Then
                     Return ""
@@ -321,13 +321,13 @@ Public Class Importer
         'clean up
         addedProductLines.Clear()
 
-        Dim xcelimp As New ExcelImporter
+        Dim excelReader As New ExcelImporter
         Dim dataTable As IExcelSheet
         Select Case System.IO.Path.GetExtension(file).ToUpper
             Case ".XLSX"
-                dataTable = xcelimp.ReadExcelFile(file).Worksheets.First
+                dataTable = excelReader.ReadExcelFile(file).Worksheets.First
             Case ".CSV"
-                dataTable = xcelimp.ReadCsvFile(file, False, ";")
+                dataTable = excelReader.ReadCsvFile(file, False, ";")
             Case Else
                 ' Only .xlsx and .csv are read. Any other extension returns this text instead of a
                 ' log.
@@ -362,9 +362,9 @@ Public Class Importer
                 If i = j Then
                     Continue For
                 End If
-                Dim interval As Double = Double.NaN
+                Dim transportQuantity As Double = Double.NaN
                 Try
-                    interval = Double.Parse(dataRow(j).Value.Trim.Replace(",", "."), CultureInfo.InvariantCulture)
+                    transportQuantity = Double.Parse(dataRow(j).Value.Trim.Replace(",", "."), CultureInfo.InvariantCulture)
                 Catch exp As Exception
                     errorLineList.Add(CStr(i))
                     If Not dataRow(j).Value.Trim = "" Then
@@ -374,7 +374,7 @@ Public Class Importer
 
                 ' NaN after a failed parse and 0 both mean no transport for the pair. An empty
                 ' cell writes no log line.
-                If Double.IsNaN(interval) OrElse interval.Equals(0) Then
+                If Double.IsNaN(transportQuantity) OrElse transportQuantity.Equals(0) Then
                     'non existent transport
                     Continue For
                 End If
@@ -385,7 +385,7 @@ Public Class Importer
                     dto.Source = sourceName
                     dto.Sink = headerRow(j).Value.Trim
                     dto.ProductLine = productLineName
-                    dto.ManualTransportQuantity = interval
+                    dto.ManualTransportQuantity = transportQuantity
                     dto.ContainersPerTransport = 1
                     dto.ConveyedItemName = ""
                     dto.ItemsPerContainer = 1
@@ -450,8 +450,8 @@ Public Class Importer
 
         Dim errorlog As New StringWriter
 
-        Dim xcelimp As New ExcelImporter
-        Dim dataTable As IExcelWorkbook = xcelimp.ReadExcelFile(file)
+        Dim excelReader As New ExcelImporter
+        Dim dataTable As IExcelWorkbook = excelReader.ReadExcelFile(file)
         For Each row As List(Of IExcelCell) In dataTable.Worksheets(0).DataRows
             ' rowcount starts at 1 and is raised before use, so the first data row is reported as
             ' row 2, the sheet row below a single header row.
@@ -1016,14 +1016,14 @@ Public Class Importer
         Dim maxRSCountHierarchy As Integer = 100
 
         'Limits from Settings or Standard Limits
-        Dim impSetArray As String() = {}
+        Dim importLimits As String() = {}
         Dim cfgName As String = Path.Combine(PublicSettingsProperty.Settings.VttAppDataPath, "valvato.vistable.materialflow.import.cfg")
         If System.IO.File.Exists(cfgName) Then
             Try
                 ' Lines of the settings file, in order: the row count that triggers the question,
                 ' the hard row limit, the resource count that triggers the question and the hard
                 ' resource limit.
-                impSetArray = Valvato.Core.IO.File.ReadTextFile(cfgName, Nothing).Split(vbNewLine)
+                importLimits = Valvato.Core.IO.File.ReadTextFile(cfgName, Nothing).Split(vbNewLine)
             Catch ex As Exception
             End Try
         End If
@@ -1034,19 +1034,19 @@ Public Class Importer
         maxRSCountHierarchy = 100
         ' Values are assigned in order. If one fails to convert, those before it are kept and the
         ' rest stay at the defaults.
-        If impSetArray.Count() >= 3 Then
+        If importLimits.Count() >= 3 Then
             Try
-                maxRowCountLight = impSetArray(0)
-                maxRowCount = impSetArray(1)
-                minRSCountHierarchy = impSetArray(2)
-                maxRSCountHierarchy = impSetArray(3)
+                maxRowCountLight = importLimits(0)
+                maxRowCount = importLimits(1)
+                minRSCountHierarchy = importLimits(2)
+                maxRSCountHierarchy = importLimits(3)
 
             Catch ex As Exception
             End Try
         End If
 
 
-        Dim xcelimp As New ExcelImporter
+        Dim excelReader As New ExcelImporter
 
         'getting Worksheet from ExcelImporter
         Dim dataTable As IExcelSheet = Nothing
@@ -1055,7 +1055,7 @@ Public Class Importer
         'find the XLSX/CSV Workbook and add the sheet with the right format
         Select Case Path.GetExtension(file).ToUpper
             Case ".XLSX"
-                Dim excelsheets As List(Of IExcelSheet) = xcelimp.ReadExcelFile(file).Worksheets
+                Dim excelsheets As List(Of IExcelSheet) = excelReader.ReadExcelFile(file).Worksheets
 
                 ' One sheet means the single-list layout. Several sheets mean the two-sheet
                 ' layout, whose transports sheet must be found after the first sheet under its
@@ -1099,7 +1099,7 @@ Public Class Importer
                 Try
                     ' MalformedLineException leaves dataTable Nothing, so the check below returns
                     ' False with the message set. Other errors are rethrown wrapped.
-                    dataTable = xcelimp.ReadCsvFile(file, False, ";")
+                    dataTable = excelReader.ReadCsvFile(file, False, ";")
                 Catch ex As FileIO.MalformedLineException
 
                     dataTable = Nothing
@@ -1156,22 +1156,22 @@ Public Class Importer
         For Each row As List(Of IExcelCell) In dataTable.DataRows
             rowcount += 1
 
-            Dim RSname1 As String = ""
+            Dim sourceName As String = ""
             Try
-                RSname1 = row(0).Value.Trim
+                sourceName = row(0).Value.Trim
             Catch ex As Exception
             End Try
-            Dim RSname2 As String = ""
+            Dim sinkName As String = ""
             Try
-                RSname2 = row(1).Value.Trim
+                sinkName = row(1).Value.Trim
             Catch ex As Exception
             End Try
-            If RSname1.Length <> 0 AndAlso RSname2.Length <> 0 Then
-                If Not foundResources.ContainsKey(RSname1) Then
-                    foundResources.Add(RSname1, True)
+            If sourceName.Length <> 0 AndAlso sinkName.Length <> 0 Then
+                If Not foundResources.ContainsKey(sourceName) Then
+                    foundResources.Add(sourceName, True)
                 End If
-                If Not foundResources.ContainsKey(RSname2) Then
-                    foundResources.Add(RSname2, True)
+                If Not foundResources.ContainsKey(sinkName) Then
+                    foundResources.Add(sinkName, True)
                 End If
             End If
 
