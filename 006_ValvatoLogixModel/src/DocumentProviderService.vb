@@ -70,11 +70,11 @@ Public Class DocumentProviderService
         Me.Document = New Document()
 
         ' The default transport types of the new document are kept for the new program.
-        Dim transportTypeList1 As Object = Me.Document.ProductionProgram.TransportTypeList
+        Dim defaultTransportTypes As ObservableCollection(Of TransportType) = Me.Document.ProductionProgram.TransportTypeList
 
         Me.Document.ProductionProgram = New ProductionProgram(Me.Document) With {.Name = Localization.Strings.newProductionProgram, .Duration = Valvato.Localization.Strings.year}
 
-        Me.Document.ProductionProgram.TransportTypeList = CType(transportTypeList1, ObservableCollection(Of TransportType))
+        Me.Document.ProductionProgram.TransportTypeList = defaultTransportTypes
 
         ' The setup above marks the document dirty, so this must come last or a fresh document
         ' would count as unsaved.

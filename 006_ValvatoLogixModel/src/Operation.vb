@@ -37,7 +37,6 @@ Public Class Operation
             Return _resource
         End Get
         Set(value As Resource)
-            Dim oldValue As Resource = _resource
             _resource = value
             RaisePropertyChanged("Resource")
         End Set

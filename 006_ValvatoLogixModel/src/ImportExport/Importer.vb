@@ -927,10 +927,9 @@ Public Class Importer
             End If
 
             transportType.Document = transport.Document
-            Dim ttc = New TransportationTypeCost() With {
+            transportType.Costs = New TransportationTypeCost() With {
                     .Document = transport.Document
                     }
-            transportType.Costs = ttc
 
             If transport.Document.ProductionProgram Is Nothing Then
                 ' Checked before the list is touched, so the failure names the missing program.
