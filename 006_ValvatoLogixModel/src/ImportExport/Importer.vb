@@ -109,7 +109,7 @@ Public Class Importer
 
         Dim excelReader As New ExcelImporter
         Dim importSheet As IExcelSheet = Nothing
-        Dim intensityBaseUnit As Vistable.TypeLibrary.IntensityBaseUnitEnum.IntensityBaseUnit = 0
+        Dim intensityBaseUnit As Vistable.TypeLibrary.IntensityBaseUnitEnum.IntensityBaseUnit = IntensityBaseUnitEnum.IntensityBaseUnit.NA
         ' The third header cell decides whether intensities are weights ("[kg]") or volumes
         ' ("[m3]" or "[m³]"). A file with such a unit is accepted only into a document without
         ' product lines.
