@@ -41,8 +41,8 @@ Public Class ExcelExporter
         If (IO.File.Exists(file)) Then
             Dim importer As New ExcelImporter
             Try
-                Dim workbook2 As IExcelWorkbook = importer.ReadExcelFile(file)
-                For Each lWorksheet As IExcelSheet In workbook2.Worksheets
+                Dim existingWorkbook As IExcelWorkbook = importer.ReadExcelFile(file)
+                For Each lWorksheet As IExcelSheet In existingWorkbook.Worksheets
                     lColumnConfigurations.Add(lWorksheet.ColumnConfigurations)
                 Next
 
@@ -122,46 +122,46 @@ Public Class ExcelExporter
                 If lWorksheet.ColumnConfigurations IsNot Nothing Then
                     ' The worksheet gets its own copy, so the stored configuration is not attached
                     ' to this document.
-                    Dim o As Columns = lWorksheet.ColumnConfigurations.Clone
+                    Dim columnsCopy As Columns = lWorksheet.ColumnConfigurations.Clone
                     ' SheetFormatProperties is never set here, so the reference is Nothing and
                     ' InsertAfter puts the columns first, ahead of sheetData, as the schema order
                     ' requires.
-                    wsPart.Worksheet.InsertAfter(o, wsPart.Worksheet.SheetFormatProperties)
+                    wsPart.Worksheet.InsertAfter(columnsCopy, wsPart.Worksheet.SheetFormatProperties)
                 End If
 
-                For Each row2 As List(Of IExcelCell) In lWorksheet.DataRows
+                For Each dataRow As List(Of IExcelCell) In lWorksheet.DataRows
                     columnIndex = 0
                     rowIndex += 1
                     row = New Row With {
                         .RowIndex = rowIndex
                     }
                     sheetData.AppendChild(row)
-                    For Each cell As IExcelCell In row2
+                    For Each cell As IExcelCell In dataRow
                         ' Cells under these headers are always written as text, even when the
                         ' value parses as a number.
-                        Dim l() As String = New String() {"Name", "Bezeichnung", "Quelle", "Op-Quelle", "Op-Senke", "Produktfamilie", "Teil-Nr./-Bezeichnung", "Behälter", "Transportmittel", "Flächentyp", "Layer", "Farbe", "Color", "Senke", "Source", "Sink", "Operation-Source", "Operation-Sink", "Product Part", "Container", "Conveyance", "Area type"}
+                        Dim textColumnHeaders() As String = New String() {"Name", "Bezeichnung", "Quelle", "Op-Quelle", "Op-Senke", "Produktfamilie", "Teil-Nr./-Bezeichnung", "Behälter", "Transportmittel", "Flächentyp", "Layer", "Farbe", "Color", "Senke", "Source", "Sink", "Operation-Source", "Operation-Sink", "Product Part", "Container", "Conveyance", "Area type"}
                         Dim bString As Boolean = False
                         Try
                             ' When a row has more cells than there are headers, the lookup fails
                             ' and the cell is not forced to text.
-                            bString = (l.Contains(lWorksheet.Headers(columnIndex)))
+                            bString = (textColumnHeaders.Contains(lWorksheet.Headers(columnIndex)))
                         Catch ex As ArgumentOutOfRangeException
 
                         End Try
                         ' A missing value becomes an empty string, because CreateCell needs
                         ' non-null text.
-                        Dim ce As Cell = CreateCell(ColumnLetter(columnIndex), rowIndex, If(cell.Value, String.Empty), bString)
+                        Dim newCell As Cell = CreateCell(ColumnLetter(columnIndex), rowIndex, If(cell.Value, String.Empty), bString)
                         Try
                             If cell.Background IsNot Nothing Then
                                 ' StyleIds was filled by CreateStyleSheet before any sheet was
                                 ' written. An empty or unregistered background throws here, is
                                 ' caught, and the cell keeps the default format 0.
-                                ce.StyleIndex = StyleIds(cell.Background)
+                                newCell.StyleIndex = StyleIds(cell.Background)
                             End If
                         Catch ex As Exception
 
                         End Try
-                        row.AppendChild(ce)
+                        row.AppendChild(newCell)
                         columnIndex += 1
                     Next
                 Next
@@ -216,10 +216,10 @@ Public Class ExcelExporter
             ' NumberStyles.Any treats a comma as a thousands separator, so "1,5" is accepted here
             ' as 15. The reparse with the comma turned into a dot gives 1.5. If the reparse fails,
             ' the TryParse value stays.
-            Dim bInnumericCell = Double.TryParse(Convert.ToString(text), System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.InvariantInfo, lValue)
+            Dim isNumericCell = Double.TryParse(Convert.ToString(text), System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.InvariantInfo, lValue)
 
             Try
-                If bInnumericCell Then
+                If isNumericCell Then
                     lValue = Double.Parse(Convert.ToString(text).Replace(",", "."), System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture)
                 End If
             Catch ex As Exception
@@ -227,33 +227,33 @@ Public Class ExcelExporter
             End Try
             Dim lCellDataType As CellValues
             ' Forcing text wins over a successful parse.
-            If bInnumericCell And Not forceDatatypeString Then
+            If isNumericCell And Not forceDatatypeString Then
                 lCellDataType = CellValues.Number
             Else
                 lCellDataType = CellValues.InlineString
             End If
 
-            Dim i As New Cell With {
+            Dim valueCell As New Cell With {
                 .DataType = lCellDataType
             }
-            i.CellReference = header & Convert.ToString(index)
+            valueCell.CellReference = header & Convert.ToString(index)
 
 
             If lCellDataType = CellValues.Number Then
                 ' ToString follows the current culture. Swapping the comma keeps the decimal point
                 ' a dot, e.g. 1.5 under a comma culture becomes "1,5" and then "1.5".
-                i.CellValue = New CellValue(lValue.ToString.Replace(",", "."))
+                valueCell.CellValue = New CellValue(lValue.ToString.Replace(",", "."))
             ElseIf lCellDataType = CellValues.InlineString Then
 
                 Dim inlineString As New InlineString()
                 Dim t As New Text
                 t.Text = text
                 inlineString.AppendChild(t)
-                i.AppendChild(inlineString)
+                valueCell.AppendChild(inlineString)
 
             End If
 
-            Return i
+            Return valueCell
         End If
     End Function
 
@@ -329,7 +329,7 @@ Public Class ExcelExporter
                             ' format, in the order first seen across all sheets.
                             If Not String.IsNullOrEmpty(cell.Background) AndAlso Not StyleIds.ContainsKey(cell.Background) Then
                                 ' "#" is stripped, so "#FF0000" is stored as FF0000.
-                                Dim a As Fill = New Fill(New DocumentFormat.OpenXml.OpenXmlElement() {
+                                Dim colorFill As Fill = New Fill(New DocumentFormat.OpenXml.OpenXmlElement() {
                                                 New PatternFill(New DocumentFormat.OpenXml.OpenXmlElement() {
                                                     New ForegroundColor With {
                                                            .Rgb = New HexBinaryValue(cell.Background.Replace("#", ""))
@@ -341,7 +341,7 @@ Public Class ExcelExporter
 
                                 ' Fills 0 (none) and 1 (gray125) come first, so the first colour
                                 ' gets fill 2.
-                                styleWorkbookPart.Stylesheet.Fills.AppendChild(Of Fill)(a)
+                                styleWorkbookPart.Stylesheet.Fills.AppendChild(Of Fill)(colorFill)
                                 .AppendChild(Of CellFormat)(New CellFormat With {
                                         .FormatId = 0,
                                         .FontId = 0,

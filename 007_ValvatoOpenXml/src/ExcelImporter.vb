@@ -37,7 +37,7 @@ Public Class ExcelImporter
                 Dim stylesheet As Stylesheet
                 Dim cellFormats As CellFormats = Nothing
 
-                Dim SST_List As New Dictionary(Of Integer, String)
+                Dim sharedStrings As New Dictionary(Of Integer, String)
 
                 ' Workbook guaranties that cells with type "string" only contain
                 ' an index to the SharedStringTable
@@ -49,8 +49,8 @@ Public Class ExcelImporter
                     ' a shared-string cell stores as its value. InnerText joins the text of
                     ' all runs of a rich-text entry.
                     Dim index As Integer = 0
-                    For Each SST_Element As OpenXmlElement In workbookPart.SharedStringTablePart.SharedStringTable.ChildElements
-                        SST_List.Add(index, SST_Element.InnerText)
+                    For Each sharedStringItem As OpenXmlElement In workbookPart.SharedStringTablePart.SharedStringTable.ChildElements
+                        sharedStrings.Add(index, sharedStringItem.InnerText)
                         index += 1
                     Next
                 End If
@@ -99,7 +99,7 @@ Public Class ExcelImporter
                         While headerEnumerator.MoveNext
                             Dim cell As Cell = headerEnumerator.Current
 
-                            Dim content As String = GetCellData(cell, SST_List).Trim
+                            Dim content As String = GetCellData(cell, sharedStrings).Trim
                             tmpExcelSheet.Headers.Add(content)
 
                         End While
@@ -112,54 +112,54 @@ Public Class ExcelImporter
                         ' Each data row is added before it is filled, so a row without cells
                         ' still appears as an empty list.
                         For i = 1 To rowList.Count - 1
-                            Dim listEx As New List(Of IExcelCell)
-                            tmpExcelSheet.DataRows.Add(listEx)
+                            Dim rowCells As New List(Of IExcelCell)
+                            tmpExcelSheet.DataRows.Add(rowCells)
                             Dim row As Row = rowList(i)
                             Dim cellEnumerator As IEnumerator(Of Cell) = GetCellEnumerator(row)
                             Dim index As Integer = 0
                             While cellEnumerator.MoveNext
                                 index += 1
                                 Dim cell As Cell = cellEnumerator.Current
-                                Dim content As String = GetCellData(cell, SST_List).Trim
+                                Dim content As String = GetCellData(cell, sharedStrings).Trim
 
                                 ' Any failure while resolving the colour, such as a missing
                                 ' fill, pattern fill or foreground colour, drops the colour
                                 ' and keeps the value.
                                 If Not cell.StyleIndex Is Nothing Then
                                     Try
-                                        Dim cellf As CellFormat = cellFormats.ElementAt(CInt(cell.StyleIndex.Value))
+                                        Dim cellFormat As CellFormat = cellFormats.ElementAt(CInt(cell.StyleIndex.Value))
 
 
                                         ' FillId is a position in the stylesheet's Fills list,
                                         ' just as StyleIndex is a position in CellFormats.
-                                        Dim backgroundColor As ForegroundColor = CType(workbookStylesPart.Stylesheet.Fills.ChildElements(CInt(cellf.FillId.Value)), Fill).PatternFill.ForegroundColor
+                                        Dim backgroundColor As ForegroundColor = CType(workbookStylesPart.Stylesheet.Fills.ChildElements(CInt(cellFormat.FillId.Value)), Fill).PatternFill.ForegroundColor
 
-                                        Dim ct As String
+                                        Dim argbColor As String
                                         ' A theme colour is looked up by its position in the
                                         ' theme's colour scheme. A scheme entry without an RGB
                                         ' hex value throws here and ends in the Catch.
                                         If backgroundColor.Rgb Is Nothing AndAlso
                            Not backgroundColor.Theme Is Nothing Then
-                                            Dim defaultcolor As DrawingA.Color2Type = workbookPart.ThemePart.Theme.ThemeElements.ColorScheme.ChildElements(CInt(backgroundColor.Theme.Value))
+                                            Dim themeColor As DrawingA.Color2Type = workbookPart.ThemePart.Theme.ThemeElements.ColorScheme.ChildElements(CInt(backgroundColor.Theme.Value))
                                             ' The "FF" alpha prefix gives the same eight-digit
                                             ' ARGB form as an Rgb value, so scheme value 00B050
                                             ' becomes FF00B050.
-                                            ct = "FF" & defaultcolor.RgbColorModelHex.Val.ToString
+                                            argbColor = "FF" & themeColor.RgbColorModelHex.Val.ToString
                                         Else
-                                            ct = backgroundColor.Rgb
+                                            argbColor = backgroundColor.Rgb
                                         End If
 
-                                        ' With neither Rgb nor Theme set, ct is Nothing and
+                                        ' With neither Rgb nor Theme set, argbColor is Nothing and
                                         ' ToString throws, so such cells end up without a
                                         ' colour.
-                                        listEx.Add(New ExcelCell(content, ct.ToString))
+                                        rowCells.Add(New ExcelCell(content, argbColor.ToString))
                                         Continue While
                                     Catch ex As Exception
-                                        listEx.Add(New ExcelCell(content))
+                                        rowCells.Add(New ExcelCell(content))
                                     End Try
                                 Else
 
-                                    listEx.Add(New ExcelCell(content))
+                                    rowCells.Add(New ExcelCell(content))
                                 End If
 
                             End While
