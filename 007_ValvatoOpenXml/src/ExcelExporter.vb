@@ -62,8 +62,7 @@ Public Class ExcelExporter
 
         Using (oSpreadsheetDocument)
             Dim wbPart As WorkbookPart = oSpreadsheetDocument.AddWorkbookPart()
-            Dim wb As New Workbook
-            wbPart.Workbook = wb
+            wbPart.Workbook = New Workbook
             'stylesheet
             CreateStyleSheet(wbPart, workbook)
 
@@ -216,11 +215,11 @@ Public Class ExcelExporter
             ' NumberStyles.Any treats a comma as a thousands separator, so "1,5" is accepted here
             ' as 15. The reparse with the comma turned into a dot gives 1.5. If the reparse fails,
             ' the TryParse value stays.
-            Dim isNumericCell = Double.TryParse(Convert.ToString(text), System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.InvariantInfo, lValue)
+            Dim isNumericCell = Double.TryParse(text, System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.InvariantInfo, lValue)
 
             Try
                 If isNumericCell Then
-                    lValue = Double.Parse(Convert.ToString(text).Replace(",", "."), System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture)
+                    lValue = Double.Parse(text.Replace(",", "."), System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture)
                 End If
             Catch ex As Exception
 

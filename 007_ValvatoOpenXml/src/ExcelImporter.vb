@@ -80,9 +80,7 @@ Public Class ExcelImporter
                         CType(workbookPart.GetPartById(sheet.Id), WorksheetPart) _
                             .Worksheet
 
-                    Dim sheetcolumns As Columns = worksheet.Descendants(Of Columns)().FirstOrDefault
-
-                    tmpExcelSheet.ColumnConfigurations = sheetcolumns
+                    tmpExcelSheet.ColumnConfigurations = worksheet.Descendants(Of Columns)().FirstOrDefault
 
                     ' Only rows present in the XML are listed, so skipped row numbers produce
                     ' no empty rows. The first listed row is the header even when it is not
@@ -276,8 +274,7 @@ Public Class ExcelImporter
         ' Match all the leading letters in the Reference
         Dim match As Match = regex.Match(cellReference)
         ' For "AB12" this is "AB". A reference without letters gives "".
-        Dim columnName As String = match.Value
-        Return columnName
+        Return match.Value
     End Function
 
     ''' <summary>
@@ -289,13 +286,12 @@ Public Class ExcelImporter
     Public Function GetColumnIndexFromName(columnName As String) As System.Nullable(Of Integer)
 
         ' base26(ish)
-        Dim name As String = columnName
         ' Example: "AB" is 2 * 1 + 1 * 26 = 28. Only capital letters map to 1 to 26, and an
         ' empty name gives 0.
         Dim number As Integer = 0
         Dim pow As Integer = 1
-        For i As Integer = name.Length - 1 To 0 Step -1
-            number += (Convert.ToInt32(name(i)) - Convert.ToInt32(Char.Parse("A")) + 1) * pow
+        For i As Integer = columnName.Length - 1 To 0 Step -1
+            number += (Convert.ToInt32(columnName(i)) - Convert.ToInt32(Char.Parse("A")) + 1) * pow
             pow *= 26
         Next
         Return number
