@@ -329,8 +329,8 @@ Public Class Calculation
                     intersection2 = System.Windows.Media.Geometry.Combine(classificationArea2.Geometry, classificationArea1.Geometry, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
                     summary.AreaFootPrints(classificationArea2.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * intersection.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
 
-                    Dim intersectionArea As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Union, Nothing)
-                    intersection2 = System.Windows.Media.Geometry.Combine(combinedShapeFreiflaeche.Geometry, intersectionArea, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
+                    Dim classificationAreasUnion As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Union, Nothing)
+                    intersection2 = System.Windows.Media.Geometry.Combine(combinedShapeFreiflaeche.Geometry, classificationAreasUnion, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
                     summary.AreaFootPrints(combinedShapeFreiflaeche.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
 
                 Case DistinctionOfCaseType._4FourGeometriesContainingFreiflaecheAndUnbestimmt
@@ -359,11 +359,11 @@ Public Class Calculation
                     intersection2 = System.Windows.Media.Geometry.Combine(combinedShapeUnbestimmt.Geometry, intersection, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
                     summary.AreaFootPrints(combinedShapeUnbestimmt.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
 
-                    Dim intersectioncA As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
+                    Dim classificationAreasOverlap As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
                     intersection2 = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
-                    summary.AreaFootPrints(classificationArea1.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * intersectioncA.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
+                    summary.AreaFootPrints(classificationArea1.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * classificationAreasOverlap.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
                     intersection2 = System.Windows.Media.Geometry.Combine(classificationArea2.Geometry, classificationArea1.Geometry, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
-                    summary.AreaFootPrints(classificationArea2.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * intersectioncA.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
+                    summary.AreaFootPrints(classificationArea2.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * classificationAreasOverlap.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
 
                 Case DistinctionOfCaseType._5NoSpecialGeometries
                     ' A sector is settled without further splitting only when every ordinary piece
@@ -411,17 +411,17 @@ Public Class Calculation
                         ' covered is split again until its width reaches ActualMinSectorSize.
                         If sector.Rect.Width > ActualMinSectorSize Then
 
-                            Dim pathGeometry As System.Windows.Rect = sectorGeometry.Bounds
+                            Dim sectorBounds As System.Windows.Rect = sectorGeometry.Bounds
                             If progressTo > progressFrom AndAlso progressFrom >= 0 AndAlso progressTo <= 100 Then
                                 ' Each sector gets a quarter of the parent's progress range,
                                 ' ending one below the value the parent reports after that sector.
                                 ' Example: 21 to 100 gives the first sector 21 to 40 and the
                                 ' second 41 to 60, because Math.Round rounds 39.5 to the even 40.
-                                SectorizeAndCalculate(pathGeometry, combinedShapes, iteration, summary, progressFrom + Math.Round((progressTo - progressFrom) * (counter - 1) / 4), progressFrom + Math.Round((progressTo - progressFrom) * counter / 4) - 1)
+                                SectorizeAndCalculate(sectorBounds, combinedShapes, iteration, summary, progressFrom + Math.Round((progressTo - progressFrom) * (counter - 1) / 4), progressFrom + Math.Round((progressTo - progressFrom) * counter / 4) - 1)
                             Else
                                 ' With an invalid range the child gets the same values and raises
                                 ' no progress either.
-                                SectorizeAndCalculate(pathGeometry, combinedShapes, iteration, summary, progressFrom, progressTo)
+                                SectorizeAndCalculate(sectorBounds, combinedShapes, iteration, summary, progressFrom, progressTo)
                             End If
 
                         ElseIf sector.Rect.Width <= ActualMinSectorSize Then
