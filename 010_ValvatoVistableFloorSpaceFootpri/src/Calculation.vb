@@ -53,8 +53,7 @@ Public Class Calculation
             combinedShapes = combinedShapesNew
         End If
 
-        Dim boundingRect As System.Windows.Rect = Nothing
-        boundingRect = BoundingBox(combinedShapes)
+        Dim boundingRect As System.Windows.Rect = BoundingBox(combinedShapes)
 
         ' This is built after the clipping, so the summary's types come from the same list that
         ' SectorizeAndCalculate looks up by ID.
@@ -77,17 +76,14 @@ Public Class Calculation
     End Function
 
     Public Shared Function IntersectGeomtries(geom1 As System.Windows.Media.Geometry, geom2 As System.Windows.Media.Geometry) As System.Windows.Media.Geometry
-        Dim intersection As New System.Windows.Media.PathGeometry
-        intersection = System.Windows.Media.Geometry.Combine(geom1, geom2, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
-        Return intersection
+        Return System.Windows.Media.Geometry.Combine(geom1, geom2, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
     End Function
 
     Public Shared Function CombineComplexGeometry(geometries As List(Of System.Windows.Media.Geometry)) As System.Windows.Media.Geometry
-        Dim pathGeometry As New System.Windows.Media.PathGeometry
         ' Combining the first geometry with itself turns even a one-item list into a PathGeometry.
         ' The list must not be empty, and CombineShapesByType only calls this with at least one
         ' geometry.
-        pathGeometry = System.Windows.Media.Geometry.Combine(geometries(0), geometries(0), System.Windows.Media.GeometryCombineMode.Union, Nothing)
+        Dim pathGeometry As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(geometries(0), geometries(0), System.Windows.Media.GeometryCombineMode.Union, Nothing)
         For index As Integer = 1 To geometries.Count - 1
             pathGeometry = System.Windows.Media.Geometry.Combine(pathGeometry, geometries(index), System.Windows.Media.GeometryCombineMode.Union, Nothing)
         Next
@@ -175,8 +171,7 @@ Public Class Calculation
             Dim sectorGeometry As New System.Windows.Media.RectangleGeometry(sector.Rect)
             Dim intersectionList As New List(Of myGeometry)
             For Each combinedShape As myGeometry In combinedShapes
-                Dim intersection As New System.Windows.Media.PathGeometry
-                intersection = System.Windows.Media.Geometry.Combine(combinedShape.Geometry, sectorGeometry, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
+                Dim intersection As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(combinedShape.Geometry, sectorGeometry, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
                 ' Pieces with empty bounds are dropped, so a type only takes part in sectors it
                 ' actually reaches. This also drops overlaps that the clipping in Calculate left
                 ' empty.
