@@ -64,10 +64,10 @@ namespace Valvato.Vistable.ObjectAttribute
         /// </summary>
         public int NumberOfElements()
         {
-            System.Xml.XmlElement newElements = m_objDocument.DocumentElement;
-            if (newElements != null)
+            System.Xml.XmlElement rootElement = m_objDocument.DocumentElement;
+            if (rootElement != null)
             {
-                return newElements.ChildNodes.Count;
+                return rootElement.ChildNodes.Count;
             }
             else
             {
@@ -81,16 +81,16 @@ namespace Valvato.Vistable.ObjectAttribute
         /// </summary>
         public ILayoutObjectAttribute AttributeFromIndex(int index)
         {
-            System.Xml.XmlElement newElements = m_objDocument.DocumentElement;
-            if (newElements != null)
+            System.Xml.XmlElement rootElement = m_objDocument.DocumentElement;
+            if (rootElement != null)
             {
                 ILayoutObjectAttribute objAttribute;
                 objAttribute = new Valvato.Vistable.TypeLibrary.Structures.Attribute();
                 // An index outside 1..NumberOfElements() makes Item return null and this line
                 // throws.
-                objAttribute.Name = newElements.ChildNodes.Item(checked(index - 1)).Attributes[0].InnerText;
-                objAttribute.Value = newElements.ChildNodes.Item(checked(index - 1)).InnerText;
-                objAttribute.Unit = newElements.ChildNodes.Item(checked(index - 1)).Attributes[1].InnerText;
+                objAttribute.Name = rootElement.ChildNodes.Item(checked(index - 1)).Attributes[0].InnerText;
+                objAttribute.Value = rootElement.ChildNodes.Item(checked(index - 1)).InnerText;
+                objAttribute.Unit = rootElement.ChildNodes.Item(checked(index - 1)).Attributes[1].InnerText;
 
                 return objAttribute;
             }

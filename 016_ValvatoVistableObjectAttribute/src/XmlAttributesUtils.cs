@@ -17,44 +17,44 @@ namespace Valvato.Vistable.ObjectAttribute
         /// </summary>
         public static List<ILayoutObjectAttribute> GetXmlAttributes(Microsoft.Office.Interop.Visio.Shape shape)
         {
-            List<ILayoutObjectAttribute> AttList = new List<ILayoutObjectAttribute>();
-            string aryContent = "";
+            List<ILayoutObjectAttribute> attributes = new List<ILayoutObjectAttribute>();
+            string attributeXml = "";
             if (shape != null)
             {
                 try
                 {
-                    aryContent = Valvato.Vistable.Visio.Shape.ReadUserCellContent(shape,
+                    attributeXml = Valvato.Vistable.Visio.Shape.ReadUserCellContent(shape,
                                                     Valvato.Vistable.TypeLibrary.UserCellNames.UserCellName(
                                                     Valvato.Vistable.TypeLibrary.UserCellNames.UserCells.ATTRIBUTEXML));
                 }
                 catch (Exception)
                 {
-                    aryContent = "";
+                    attributeXml = "";
                 }
 
-                if (aryContent.Length > 0)
+                if (attributeXml.Length > 0)
                 {
                     // remove first and last quote
-                    if (Strings.Left(aryContent, 1) == "\"")
+                    if (Strings.Left(attributeXml, 1) == "\"")
                     {
-                        aryContent = Strings.Right(aryContent, checked(Strings.Len(aryContent) - 1));
+                        attributeXml = Strings.Right(attributeXml, checked(Strings.Len(attributeXml) - 1));
                     }
 
                     // Re-checked because a lone quote becomes empty after the first strip.
-                    if (aryContent.Length > 0)
+                    if (attributeXml.Length > 0)
                     {
-                        if (Strings.Right(aryContent, 1) == "\"")
+                        if (Strings.Right(attributeXml, 1) == "\"")
                         {
-                            aryContent = Strings.Left(aryContent, checked(Strings.Len(aryContent) - 1));
+                            attributeXml = Strings.Left(attributeXml, checked(Strings.Len(attributeXml) - 1));
                         }
                     }
                 }
 
-                if (aryContent.Length > 0)
+                if (attributeXml.Length > 0)
                 {
                     AttributeXmlBuilder objAttributeXmlBuilder = new AttributeXmlBuilder();
                     objAttributeXmlBuilder.Init();
-                    objAttributeXmlBuilder.Content = aryContent;
+                    objAttributeXmlBuilder.Content = attributeXml;
 
                     int iCounter;
                     int iCountElements = objAttributeXmlBuilder.NumberOfElements();
@@ -65,11 +65,11 @@ namespace Valvato.Vistable.ObjectAttribute
                         // The cast assumes AttributeFromIndex always creates the
                         // Structures.Attribute type, which the builder does.
                         Valvato.Vistable.TypeLibrary.Structures.Attribute objAtt = (Valvato.Vistable.TypeLibrary.Structures.Attribute)objAttributeXmlBuilder.AttributeFromIndex(iCounter);
-                        AttList.Add(objAtt);
+                        attributes.Add(objAtt);
                     }
                 }
             }
-            return AttList;
+            return attributes;
         }
     }
 }
