@@ -62,10 +62,7 @@ namespace Valvato.Vistable.ObjectAttribute
                     // Runs from 1 to match the one-based index of AttributeFromIndex.
                     for (iCounter = 1; iCounter <= iCountElements; iCounter++)
                     {
-                        // The cast assumes AttributeFromIndex always creates the
-                        // Structures.Attribute type, which the builder does.
-                        Valvato.Vistable.TypeLibrary.Structures.Attribute objAtt = (Valvato.Vistable.TypeLibrary.Structures.Attribute)objAttributeXmlBuilder.AttributeFromIndex(iCounter);
-                        attributes.Add(objAtt);
+                        attributes.Add(objAttributeXmlBuilder.AttributeFromIndex(iCounter));
                     }
                 }
             }
