@@ -59,20 +59,20 @@ Namespace Model
                     Next
                 End If
 
-                Dim pseudoLst As New List(Of IHierarchyElement)
+                Dim leavesOfChildren As New List(Of IHierarchyElement)
                 If Me.Children IsNot Nothing Then
                     For Each child As IHierarchyElement In Me.Children
                         For Each childOfChild In child.ListOfLeafElements
-                            pseudoLst.Add(childOfChild)
+                            leavesOfChildren.Add(childOfChild)
                         Next
                     Next
                 End If
 
                 ' Only deeper leaves are checked by GUID; direct physical children are always
                 ' added.
-                For Each pseudoLstElement As IHierarchyElement In pseudoLst
-                    If ListContainsElement(lst, pseudoLstElement) = False Then
-                        lst.Add(pseudoLstElement)
+                For Each leafOfChild As IHierarchyElement In leavesOfChildren
+                    If ListContainsElement(lst, leafOfChild) = False Then
+                        lst.Add(leafOfChild)
                     End If
                 Next
 
