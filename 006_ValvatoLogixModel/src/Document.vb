@@ -286,18 +286,15 @@ Public Class Document
         ' Each import uses a new Importer for the given resources, and its returned text holds the
         ' errors, notices and warnings. overwrite True replaces the existing content instead of
         ' adding to it.
-        Dim imp As New Importer(resources)
-        Return imp.ImportFoG(file, Me, overwrite)
+        Return New Importer(resources).ImportFoG(file, Me, overwrite)
     End Function
 
     Public Function ImportTable(ByVal file As String, ByVal resources As List(Of Resource), Optional ByVal overwrite As Boolean = True) As String
-        Dim imp As New Importer(resources)
-        Return imp.ImportTable(file, Me, overwrite)
+        Return New Importer(resources).ImportTable(file, Me, overwrite)
     End Function
 
     Public Function ImportMatrix(ByVal file As String, ByVal resources As List(Of Resource), Optional ByVal overwrite As Boolean = True) As String
-        Dim imp As New Importer(resources)
-        Return imp.ImportMatrix(file, Me, overwrite)
+        Return New Importer(resources).ImportMatrix(file, Me, overwrite)
     End Function
 
     Public Sub DeleteFirstProductLine()
