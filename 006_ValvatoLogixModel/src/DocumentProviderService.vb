@@ -19,20 +19,20 @@ Public Class DocumentProviderService
 
     Dim knownTypeList As New List(Of Type)
     ''' <summary>
-    ''' Assigning through Document rather than _d runs the post-deserialization init.
+    ''' Assigning through Document rather than _document runs the post-deserialization init.
     ''' </summary>
-    Private _d As Document
+    Private _document As Document
     Public Property Document As Document Implements IDocumentProviderService.Document
         Get
-            Return _d
+            Return _document
         End Get
         Set(value As Document)
-            _d = value
+            _document = value
             ' An AutoCompleteJournal of Nothing marks a document that has not been initialized
             ' yet. A Nothing document is stored without init, as CloseDocument relies on.
-            If (_d IsNot Nothing AndAlso _d.AutoCompleteJournal Is Nothing) Then
+            If (_document IsNot Nothing AndAlso _document.AutoCompleteJournal Is Nothing) Then
                 'in case of deserialization the collection is not initialized:
-                _d.InitAfterDeserialized()
+                _document.InitAfterDeserialized()
             End If
         End Set
     End Property
@@ -69,13 +69,12 @@ Public Class DocumentProviderService
     Public Sub NewDocument() Implements IDocumentProviderService.NewDocument
         Me.Document = New Document()
 
-        'BUG 913
-        Dim transportTypeList1 As Object = Me.Document.ProductionProgram.TransportTypeList
+        ' The default transport types of the new document are kept for the new program.
+        Dim defaultTransportTypes As ObservableCollection(Of TransportType) = Me.Document.ProductionProgram.TransportTypeList
 
         Me.Document.ProductionProgram = New ProductionProgram(Me.Document) With {.Name = Localization.Strings.newProductionProgram, .Duration = Valvato.Localization.Strings.year}
 
-        'BUG 913:
-        Me.Document.ProductionProgram.TransportTypeList = CType(transportTypeList1, ObservableCollection(Of TransportType))
+        Me.Document.ProductionProgram.TransportTypeList = defaultTransportTypes
 
         ' The setup above marks the document dirty, so this must come last or a fresh document
         ' would count as unsaved.
@@ -199,7 +198,7 @@ Public Class DocumentProviderService
 
         Document.IsSavedFromVistableGui = isSavedFromVistableGui
 
-        'BUG 1370: do safe-before-save backup
+        ' Safety backup of the data before saving
         Dim visTABLEtouchBackupPath As String = ""
         Dim visTABLEtouchBackupFile As String = ""
         Try

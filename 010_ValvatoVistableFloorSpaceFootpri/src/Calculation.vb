@@ -53,8 +53,7 @@ Public Class Calculation
             combinedShapes = combinedShapesNew
         End If
 
-        Dim boundingRect As System.Windows.Rect = Nothing
-        boundingRect = BoundingBox(combinedShapes)
+        Dim boundingRect As System.Windows.Rect = BoundingBox(combinedShapes)
 
         ' This is built after the clipping, so the summary's types come from the same list that
         ' SectorizeAndCalculate looks up by ID.
@@ -77,17 +76,14 @@ Public Class Calculation
     End Function
 
     Public Shared Function IntersectGeomtries(geom1 As System.Windows.Media.Geometry, geom2 As System.Windows.Media.Geometry) As System.Windows.Media.Geometry
-        Dim intersection As New System.Windows.Media.PathGeometry
-        intersection = System.Windows.Media.Geometry.Combine(geom1, geom2, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
-        Return intersection
+        Return System.Windows.Media.Geometry.Combine(geom1, geom2, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
     End Function
 
     Public Shared Function CombineComplexGeometry(geometries As List(Of System.Windows.Media.Geometry)) As System.Windows.Media.Geometry
-        Dim pathGeometry As New System.Windows.Media.PathGeometry
         ' Combining the first geometry with itself turns even a one-item list into a PathGeometry.
         ' The list must not be empty, and CombineShapesByType only calls this with at least one
         ' geometry.
-        pathGeometry = System.Windows.Media.Geometry.Combine(geometries(0), geometries(0), System.Windows.Media.GeometryCombineMode.Union, Nothing)
+        Dim pathGeometry As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(geometries(0), geometries(0), System.Windows.Media.GeometryCombineMode.Union, Nothing)
         For index As Integer = 1 To geometries.Count - 1
             pathGeometry = System.Windows.Media.Geometry.Combine(pathGeometry, geometries(index), System.Windows.Media.GeometryCombineMode.Union, Nothing)
         Next
@@ -175,8 +171,7 @@ Public Class Calculation
             Dim sectorGeometry As New System.Windows.Media.RectangleGeometry(sector.Rect)
             Dim intersectionList As New List(Of myGeometry)
             For Each combinedShape As myGeometry In combinedShapes
-                Dim intersection As New System.Windows.Media.PathGeometry
-                intersection = System.Windows.Media.Geometry.Combine(combinedShape.Geometry, sectorGeometry, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
+                Dim intersection As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(combinedShape.Geometry, sectorGeometry, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
                 ' Pieces with empty bounds are dropped, so a type only takes part in sectors it
                 ' actually reaches. This also drops overlaps that the clipping in Calculate left
                 ' empty.
@@ -329,8 +324,8 @@ Public Class Calculation
                     intersection2 = System.Windows.Media.Geometry.Combine(classificationArea2.Geometry, classificationArea1.Geometry, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
                     summary.AreaFootPrints(classificationArea2.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * intersection.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
 
-                    Dim intersectionArea As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Union, Nothing)
-                    intersection2 = System.Windows.Media.Geometry.Combine(combinedShapeFreiflaeche.Geometry, intersectionArea, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
+                    Dim classificationAreasUnion As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Union, Nothing)
+                    intersection2 = System.Windows.Media.Geometry.Combine(combinedShapeFreiflaeche.Geometry, classificationAreasUnion, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
                     summary.AreaFootPrints(combinedShapeFreiflaeche.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
 
                 Case DistinctionOfCaseType._4FourGeometriesContainingFreiflaecheAndUnbestimmt
@@ -359,11 +354,11 @@ Public Class Calculation
                     intersection2 = System.Windows.Media.Geometry.Combine(combinedShapeUnbestimmt.Geometry, intersection, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
                     summary.AreaFootPrints(combinedShapeUnbestimmt.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
 
-                    Dim intersectioncA As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
+                    Dim classificationAreasOverlap As System.Windows.Media.PathGeometry = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Intersect, Nothing)
                     intersection2 = System.Windows.Media.Geometry.Combine(classificationArea1.Geometry, classificationArea2.Geometry, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
-                    summary.AreaFootPrints(classificationArea1.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * intersectioncA.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
+                    summary.AreaFootPrints(classificationArea1.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * classificationAreasOverlap.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
                     intersection2 = System.Windows.Media.Geometry.Combine(classificationArea2.Geometry, classificationArea1.Geometry, System.Windows.Media.GeometryCombineMode.Exclude, Nothing)
-                    summary.AreaFootPrints(classificationArea2.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * intersectioncA.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
+                    summary.AreaFootPrints(classificationArea2.AreaType.ID).Size += intersection2.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) + 0.5 * classificationAreasOverlap.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute)
 
                 Case DistinctionOfCaseType._5NoSpecialGeometries
                     ' A sector is settled without further splitting only when every ordinary piece
@@ -386,21 +381,18 @@ Public Class Calculation
                                 End If
                             Next
                         ElseIf ContainsFreiflaeche AndAlso Not ContainsUnbestimmt Then
-                            ' 5.1.3.1
                             For Each intersectinoArea As myGeometry In intersectionList
                                 If Not IsFreiflaeche(intersectinoArea.AreaType.ID) AndAlso Not IsUnbestimmt(intersectinoArea.AreaType.ID) Then
                                     summary.AreaFootPrints(intersectinoArea.AreaType.ID).Size += intersectinoArea.Geometry.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) / (intersectionList.Count - 1)
                                 End If
                             Next
                         ElseIf ContainsUnbestimmt AndAlso Not ContainsFreiflaeche Then
-                            ' 5.1.4.1
                             For Each intersectinoArea As myGeometry In intersectionList
                                 If Not IsFreiflaeche(intersectinoArea.AreaType.ID) AndAlso Not IsUnbestimmt(intersectinoArea.AreaType.ID) Then
                                     summary.AreaFootPrints(intersectinoArea.AreaType.ID).Size += intersectinoArea.Geometry.GetArea(0.001, System.Windows.Media.ToleranceType.Absolute) / (intersectionList.Count - 1)
                                 End If
                             Next
                         ElseIf Not ContainsUnbestimmt AndAlso Not ContainsFreiflaeche Then
-                            ' 5.2.1
                             For Each intersectinoArea As myGeometry In intersectionList
                                 If Not IsFreiflaeche(intersectinoArea.AreaType.ID) AndAlso Not IsUnbestimmt(intersectinoArea.AreaType.ID) Then
                                     summary.AreaFootPrints(intersectinoArea.AreaType.ID).Size +=
@@ -414,17 +406,17 @@ Public Class Calculation
                         ' covered is split again until its width reaches ActualMinSectorSize.
                         If sector.Rect.Width > ActualMinSectorSize Then
 
-                            Dim pathGeometry As System.Windows.Rect = sectorGeometry.Bounds
+                            Dim sectorBounds As System.Windows.Rect = sectorGeometry.Bounds
                             If progressTo > progressFrom AndAlso progressFrom >= 0 AndAlso progressTo <= 100 Then
                                 ' Each sector gets a quarter of the parent's progress range,
                                 ' ending one below the value the parent reports after that sector.
                                 ' Example: 21 to 100 gives the first sector 21 to 40 and the
                                 ' second 41 to 60, because Math.Round rounds 39.5 to the even 40.
-                                SectorizeAndCalculate(pathGeometry, combinedShapes, iteration, summary, progressFrom + Math.Round((progressTo - progressFrom) * (counter - 1) / 4), progressFrom + Math.Round((progressTo - progressFrom) * counter / 4) - 1)
+                                SectorizeAndCalculate(sectorBounds, combinedShapes, iteration, summary, progressFrom + Math.Round((progressTo - progressFrom) * (counter - 1) / 4), progressFrom + Math.Round((progressTo - progressFrom) * counter / 4) - 1)
                             Else
                                 ' With an invalid range the child gets the same values and raises
                                 ' no progress either.
-                                SectorizeAndCalculate(pathGeometry, combinedShapes, iteration, summary, progressFrom, progressTo)
+                                SectorizeAndCalculate(sectorBounds, combinedShapes, iteration, summary, progressFrom, progressTo)
                             End If
 
                         ElseIf sector.Rect.Width <= ActualMinSectorSize Then
