@@ -29,7 +29,7 @@ Partial Public Class Converter
         ValidLayoutObjects.Clear()
         _IsBatchMode = batchMode
 
-        Dim bbs As New BlockBuilderService()
+        Dim blockBuilder As New BlockBuilderService()
 
         ' Delete output DWG file, if it exists
         Try
@@ -44,10 +44,10 @@ Partial Public Class Converter
         _VtlFileSizeMB = New FileInfo(vtl).Length / 1024 / 1024
 
         ' Load layout data
-        Dim xml2_4 As String = Valvato.Core.IO.Zip.ReadContent(vtl, "LayoutData.v1.xml")
+        Dim layoutXml As String = Valvato.Core.IO.Zip.ReadContent(vtl, "LayoutData.v1.xml")
         ' An empty or missing LayoutData.v1.xml means the structure is older than 2.4. That case
         ' cannot be converted and ends with code 1.
-        If xml2_4.Trim.Length = 0 Then
+        If layoutXml.Trim.Length = 0 Then
             Log("Failed. Unable to read layout object collection. Structural version detection result: < 2.4")
             FailWithCode(1, outputdir, False)
 
@@ -57,17 +57,17 @@ Partial Public Class Converter
         ' Try reading the current layoutdto structure
         Dim layout As New LayoutDTO("")
         Dim errorMsg As String = ""
-        ConvertLegacyObjectTypes(xml2_4)
+        ConvertLegacyObjectTypes(layoutXml)
         Dim readWithLegacyXmlReader As Boolean = False
 
         ' This will throw an exception for anything below vtlversion 2.6
         Try
-            layout.LoadFromString(xml2_4, errorMsg)
+            layout.LoadFromString(layoutXml, errorMsg)
         Catch ex As Exception
             readWithLegacyXmlReader = True
             Log(ex.Message)
             ' If the version is smaller than 2.6, we expect the version specific dtos to still work
-            Using sr As New StringReader(xml2_4)
+            Using sr As New StringReader(layoutXml)
                 Log("Structural version detection result: < 2.6, using legacy xml reader")
                 ' Here we try it the old way, for readers up to VtlVersion 2.4
                 Dim serializer As New DataContractSerializer(GetType(LayoutDTO), Nothing, Integer.MaxValue, False, True, Nothing)
@@ -92,7 +92,7 @@ Partial Public Class Converter
 
         ReportProgress(5)
         Dim modelIdToPathMap As New Dictionary(Of Guid, String)
-        Dim layerGuidToNameMap As New Dictionary(Of Guid, String)
+        Dim filePathsExisting As New Dictionary(Of Guid, String)
         Dim foldersContainingLegacyPrimitives As New Dictionary(Of String, List(Of Guid))
 
         ' Report progress
@@ -172,12 +172,12 @@ Partial Public Class Converter
                     modelIdToPathMap.Add(po.Guid, path)
                 End If
             Else
-                Dim rootFolder = repoProvider.GetMaster(po)
+                Dim master = repoProvider.GetMaster(po)
 
                 ' restore loading from master file when master is found
-                If rootFolder IsNot Nothing AndAlso rootFolder.ModelsId > 0 Then
-                    If Not layerGuidToNameMap.ContainsKey(po.Guid) Then
-                        po.Files = rootFolder.Files
+                If master IsNot Nothing AndAlso master.ModelsId > 0 Then
+                    If Not filePathsExisting.ContainsKey(po.Guid) Then
+                        po.Files = master.Files
 
                         ' A copy under the app data "assets" folder is preferred when one exists.
                         ' For example, with repo "C:\repo\", the path "C:\repo\a\b.dwg" becomes
@@ -194,7 +194,7 @@ Partial Public Class Converter
                             End If
                         End If
 
-                        layerGuidToNameMap.Add(po.Guid, path)
+                        filePathsExisting.Add(po.Guid, path)
                     End If
                 Else
                     If Not modelIdToPathMap.ContainsKey(po.Guid) Then
@@ -224,7 +224,7 @@ Partial Public Class Converter
         End If
         vsdFile = vsdFiles.First()
 
-        Dim layoutObjectPositionBlockbuilder As New List(Of List(Of Position))
+        Dim inkList As New List(Of List(Of Position))
         Dim nodes As New List(Of INode)
         Dim edges As New List(Of IEdge)
         Dim dimensions As New Dictionary(Of Guid, LinearDim)
@@ -232,7 +232,7 @@ Partial Public Class Converter
         Dim fontSizes As New Dictionary(Of Guid, Double)
         ReportProgress(15)
         Dim dxfObjects As New Dictionary(Of Guid, IDxfObject)
-        Dim fontsToInstall As New List(Of String)
+        Dim extractedDwgFiles As New List(Of String)
 
         Dim dtoFormatVersion As New Version(0, 0, 0)
 
@@ -243,8 +243,8 @@ Partial Public Class Converter
         End If
 
         Try
-            fontsToInstall =
-                VisioWriteBlocksAndConvertLegacyObjects(dtoFormatVersion, outputdir, vsdFile, idxModelsToConvert, dwg, layoutObjectPositionBlockbuilder, nodes, edges, dimensions, layers, layout.Objects, ignoreVersion, dxfObjects, physObjGuidToPhysObj, fontSizes)
+            extractedDwgFiles =
+                VisioWriteBlocksAndConvertLegacyObjects(dtoFormatVersion, outputdir, vsdFile, idxModelsToConvert, dwg, inkList, nodes, edges, dimensions, layers, layout.Objects, ignoreVersion, dxfObjects, physObjGuidToPhysObj, fontSizes)
 
         Catch ex As Exception
             Log(ex.ToString())
@@ -269,12 +269,12 @@ Partial Public Class Converter
         ReportProgress(20)
 
         Dim processedLayersList As New List(Of String)
-        MergeBlocks(bbs, layoutDocumentGroup, fontsToInstall, processedLayersList, outputdir)
+        MergeBlocks(blockBuilder, layoutDocumentGroup, extractedDwgFiles, processedLayersList, outputdir)
         ReportProgress(25)
 
-        RestoreDxfObjects(dxfObjects, outputdir, bbs, layoutDocumentGroup)
+        RestoreDxfObjects(dxfObjects, outputdir, blockBuilder, layoutDocumentGroup)
         ReportProgress(35)
-        WriteBlocksForExistingFiles(layerGuidToNameMap, layoutDocumentGroup, bbs)
+        WriteBlocksForExistingFiles(filePathsExisting, layoutDocumentGroup, blockBuilder)
         ReportProgress(40)
         AddAndReturnESLayer(layoutDocumentGroup, "valvato_vistable_safety")
 
@@ -285,7 +285,7 @@ Partial Public Class Converter
             modelIdToPathMap.Add(otherObj.Key, otherObj.Key.ToString())
         Next
 
-        CreateBlockRefsForPhysicalObjects(refToModel2dAssets, modelIdToPathMap, layerGuidToNameMap, foldersContainingLegacyPrimitives, layoutDocumentGroup, bbs)
+        CreateBlockRefsForPhysicalObjects(refToModel2dAssets, modelIdToPathMap, filePathsExisting, foldersContainingLegacyPrimitives, layoutDocumentGroup, blockBuilder)
 
         ReportProgress(45)
         CreateBlockRefsForPrimitives(layout.Objects.OfType(Of PhysicalLayoutObject).Where(Function(lo) lo.VistableType = "Flaeche" OrElse lo.VistableType = "Kreis"), layoutDocumentGroup)
@@ -294,7 +294,7 @@ Partial Public Class Converter
         CreateBlockRefsForNgons(layout.Objects.OfType(Of PhysicalLayoutObject).Where(Function(lo) lo.VistableType = "Polygon"), layoutDocumentGroup)
 
         ReportProgress(55)
-        CreateBlockRefsForTexts(layout.Objects.OfType(Of TextField), layoutDocumentGroup, bbs, fontSizes)
+        CreateBlockRefsForTexts(layout.Objects.OfType(Of TextField), layoutDocumentGroup, blockBuilder, fontSizes)
 
         ReportProgress(60)
 

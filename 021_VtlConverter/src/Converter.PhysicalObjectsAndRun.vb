@@ -8,7 +8,7 @@ Partial Public Class Converter
     Private Sub CreateBlockRefsForPhysicalObjects(layoutObjects As Dictionary(Of Guid, Valvato.Vistable.Model.PhysicalLayoutObject),
                                                   filePathsToExtract As Dictionary(Of Guid, String),
                                                   filePathsExisting As Dictionary(Of Guid, String),
-                                                  filePathsData3 As Dictionary(Of String, List(Of Guid)),
+                                                  foldersContainingLegacyPrimitives As Dictionary(Of String, List(Of Guid)),
                                                   vpl As devDept.Eyeshot.Model,
                                                   blockbuilder As BlockBuilderService)
 
@@ -23,7 +23,7 @@ Partial Public Class Converter
             ' the Visio masters of ExportShapesToNamedBlocks); the others (legacy primitives) go through GetBlockName.
             Dim paths = If(filePathsExisting.ContainsKey(lo.Key), filePathsExisting, filePathsToExtract)
             Dim blockName As String = If(paths.ContainsKey(lo.Key), NormalizeBlockName(paths.First(Function(p) p.Value = paths(lo.Key)).Key.ToString),
-                                         GetBlockName(lo, filePathsToExtract, filePathsExisting, filePathsData3))
+                                         GetBlockName(lo, filePathsToExtract, filePathsExisting, foldersContainingLegacyPrimitives))
             If Not vpl.Blocks.Contains(blockName) Then
                 Log("no block for layout object: " & lo.Key.ToString & " " & blockName)
                 Continue For

@@ -161,7 +161,7 @@ Partial Public Class Converter
     Private Function GetBlockName(lo As KeyValuePair(Of Guid, PhysicalLayoutObject),
                                   filePathsToExtract As Dictionary(Of Guid, String),
                                   filePathsExisting As Dictionary(Of Guid, String),
-                                  filePathsData3 As Dictionary(Of String, List(Of Guid))) As String
+                                  foldersContainingLegacyPrimitives As Dictionary(Of String, List(Of Guid))) As String
         Dim name As String = ""
         Dim skey As KeyValuePair(Of Guid, PhysicalLayoutObject) = lo
 
@@ -181,7 +181,7 @@ Partial Public Class Converter
                 name = GetBlockNameHelper(lo, filePathsToExtract)
             Else
                 ' PDF / RLDB
-                For Each e As List(Of Guid) In filePathsData3.Values
+                For Each e As List(Of Guid) In foldersContainingLegacyPrimitives.Values
                     For Each g As Guid In e
                         If g = lo.Key Then
                             ' The first Guid of the list containing the key becomes the name, so
