@@ -50,15 +50,15 @@ Public Class BlockBuilderService
             End If
         End If
         ' A trailing newline makes the last line count: "a" + LF + "b" gives 2.
-        Dim rc As Integer = text.Split(System.Environment.NewLine).Length - 1
-        If rc < 1 Then rc = 1
+        Dim lineCount As Integer = text.Split(System.Environment.NewLine).Length - 1
+        If lineCount < 1 Then lineCount = 1
         If text.Trim.Length >= System.Environment.NewLine.Length Then
             Dim le As String = Microsoft.VisualBasic.Right(text, System.Environment.NewLine.Length)
             If le = System.Environment.NewLine Then
                 text = Microsoft.VisualBasic.Left(text, text.Length - System.Environment.NewLine.Length)
             End If
         End If
-        Return rc
+        Return lineCount
     End Function
     Public Function GetTextBlock(blockName As String, text As String, widthMillimeters As Integer, color As System.Drawing.Color, fontSize As Double, vpl As Model) As Block
         PrepareText(text)

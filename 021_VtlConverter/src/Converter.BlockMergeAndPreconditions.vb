@@ -53,15 +53,15 @@ Partial Public Class Converter
         ' Block references added below go into this copy, not into vpl. The copy is shared by all
         ' iterations, so each written file also holds references added for earlier objects.
         vpl.CopyTo(vpl2, True)
-        For Each fa In restoreFromShape
+        For Each dxfEntry In restoreFromShape
 
-            Dim alreadyExists = vpl2.Blocks.Any(Function(b) b.Name = NormalizeBlockName(fa.Value.Guid.ToString))
+            Dim alreadyExists = vpl2.Blocks.Any(Function(b) b.Name = NormalizeBlockName(dxfEntry.Value.Guid.ToString))
             ' Only objects whose block is already in the model are written.
             If Not alreadyExists Then Continue For
 
-            Dim fa_ As IFileAsset = fa.Value.Files.Where(Function(f) f.Path.Trim().Length > 0 AndAlso f.FileExtension.ToLower() = ".dxf").FirstOrDefault
-            Dim fn = GetAssetFileName(outputdir, fa.Value.MasterId, fa_.Path)
-            Dim layoutObject As ILayoutObject = CType(fa.Value, ILayoutObject)
+            Dim dxfAsset As IFileAsset = dxfEntry.Value.Files.Where(Function(f) f.Path.Trim().Length > 0 AndAlso f.FileExtension.ToLower() = ".dxf").FirstOrDefault
+            Dim dxfFile = GetAssetFileName(outputdir, dxfEntry.Value.MasterId, dxfAsset.Path)
+            Dim layoutObject As ILayoutObject = CType(dxfEntry.Value, ILayoutObject)
 
             Dim pt As IPositionType = layoutObject.AsPositionType
             Dim dt As IDimensionType = layoutObject.AsDimensionType
@@ -84,15 +84,15 @@ Partial Public Class Converter
 
 
             ' The angle is stored in degrees. The reference sits at z 0 with z scale 1.
-            Dim br As New BlockReference(pt.PosX, pt.PosY, 0, NormalizeBlockName(layoutObject.Guid.ToString), sx, sy, 1, Utility.DegToRad((CType(fa.Value, ILayoutObject)).AsDimensionType.Angle))
+            Dim br As New BlockReference(pt.PosX, pt.PosY, 0, NormalizeBlockName(layoutObject.Guid.ToString), sx, sy, 1, Utility.DegToRad((CType(dxfEntry.Value, ILayoutObject)).AsDimensionType.Angle))
             vpl2.Entities.Add(br)
 
             Dim param = New WriteAutodeskParams(vpl2)
             param.Purge = True
-            Dim writer = New WriteAutodesk(param, fn)
+            Dim writer = New WriteAutodesk(param, dxfFile)
 
             Try
-                Directory.CreateDirectory(Path.GetDirectoryName(fn))
+                Directory.CreateDirectory(Path.GetDirectoryName(dxfFile))
 
             Catch ex As Exception
                 Log(ex.ToString)
@@ -106,12 +106,12 @@ Partial Public Class Converter
             End Try
 
             ' Write errors are not passed on, so success is judged only by the file existing.
-            If (File.Exists(fn)) Then
+            If (File.Exists(dxfFile)) Then
                 ' The file list is replaced by a single entry for the dxf path.
-                fa.Value.Files.Clear()
-                fa.Value.Files.Add(New FileAsset(fa_.Path))
-                Log("dxf object restored: " + fa_.Path.ToString())
-                AddToValidLayoutObjects(fa.Value)
+                dxfEntry.Value.Files.Clear()
+                dxfEntry.Value.Files.Add(New FileAsset(dxfAsset.Path))
+                Log("dxf object restored: " + dxfAsset.Path.ToString())
+                AddToValidLayoutObjects(dxfEntry.Value)
             End If
 
         Next
@@ -139,14 +139,14 @@ Partial Public Class Converter
                 reader.FillLineTypes(vpl)
                 reader.FillTextStyles(vpl)
 
-                For Each bls In reader.Blocks
-                    If bls.Entities.Count = 0 Then
-                        Log("Skipping block without entities: " + bls.Name)
+                For Each readBlock In reader.Blocks
+                    If readBlock.Entities.Count = 0 Then
+                        Log("Skipping block without entities: " + readBlock.Name)
                         Continue For
                     End If
-                    Dim bl = New Block(bls.Name)
-                    bl.Entities.AddRange(bls.Entities)
-                    vpl.Blocks.Add(bl)
+                    Dim mergedBlock = New Block(readBlock.Name)
+                    mergedBlock.Entities.AddRange(readBlock.Entities)
+                    vpl.Blocks.Add(mergedBlock)
 
                 Next
 

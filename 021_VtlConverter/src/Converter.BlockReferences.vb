@@ -68,13 +68,13 @@ Partial Public Class Converter
                     Dim sizeSafety As Size3D = CalculateBBox(entsSafety)
                     Dim sizeResident As Size3D = CalculateBBox(entsResident)
 
-                    Dim dif As Double = Math.Abs(sizeSafety.X - sizeResident.X)
+                    Dim difX As Double = Math.Abs(sizeSafety.X - sizeResident.X)
                     Dim difY As Double = Math.Abs(sizeSafety.Y - sizeResident.Y)
 
                     ' When both outlines match within 1 unit per axis, more entities on the
                     ' safety layer marks the mix-up; otherwise a safety outline smaller than
                     ' the body on either axis does.
-                    If dif < 1 AndAlso difY < 1 Then
+                    If difX < 1 AndAlso difY < 1 Then
                         If entsSafety.Count > entsResident.Count Then doFix = True
                     Else
                         If sizeSafety.X < sizeResident.X OrElse sizeSafety.Y < sizeResident.Y Then doFix = True
@@ -167,16 +167,16 @@ Partial Public Class Converter
         ' Returning early keeps the shared template blocks out of models with no primitives.
         If layoutObjects.Count = 0 Then Exit Sub
 
-        Dim bElliBlock As New Block("area-2E75030A-6C30-4E15-B6D1-AC68890E8A1B")
-        bElliBlock.BasePoint = New Point3D(0.5, 0.5)
-        If Not vpl.Blocks.Contains(bElliBlock) Then vpl.Blocks.Add(bElliBlock)
+        Dim areaBlock As New Block("area-2E75030A-6C30-4E15-B6D1-AC68890E8A1B")
+        areaBlock.BasePoint = New Point3D(0.5, 0.5)
+        If Not vpl.Blocks.Contains(areaBlock) Then vpl.Blocks.Add(areaBlock)
 
-        Dim bCircleBlock As New Block("ellipse-2E75030A-6C30-4E15-B6D1-AC68890E8A1B")
+        Dim ellipseBlock As New Block("ellipse-2E75030A-6C30-4E15-B6D1-AC68890E8A1B")
         ' A circle of diameter 1 scaled by width and length becomes an ellipse of exactly
         ' those dimensions.
         Dim Circle As New Circle(New Point3D(0, 0), 0.5)
-        bCircleBlock.Entities.Add(Circle)
-        If Not vpl.Blocks.Contains(bCircleBlock) Then vpl.Blocks.Add(bCircleBlock)
+        ellipseBlock.Entities.Add(Circle)
+        If Not vpl.Blocks.Contains(ellipseBlock) Then vpl.Blocks.Add(ellipseBlock)
 
         Dim blockrefs As New List(Of BlockReference)
 

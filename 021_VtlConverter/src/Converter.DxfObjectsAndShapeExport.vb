@@ -120,20 +120,20 @@ Partial Public Class Converter
             height = shp.CellsU("height").ResultIU
         End If
 
-        Dim ipt As IDimensionType = lo.AsDimensionType
-        Dim layoutPos As Valvato.Vistable.TypeLibrary.Position = GetPositionMillimeters(width.Value, height.Value)
+        Dim dimensionType As IDimensionType = lo.AsDimensionType
+        Dim layoutSize As Valvato.Vistable.TypeLibrary.Position = GetPositionMillimeters(width.Value, height.Value)
 
         ' Each side is clamped to at least 1 mm. Width takes X and length takes Y.
-        If layoutPos.X < 1 Then
-            layoutPos.X = 1
+        If layoutSize.X < 1 Then
+            layoutSize.X = 1
         End If
 
-        If layoutPos.Y < 1 Then
-            layoutPos.Y = 1
+        If layoutSize.Y < 1 Then
+            layoutSize.Y = 1
         End If
 
-        ipt.Length = layoutPos.Y.Value
-        ipt.Width = layoutPos.X.Value
+        dimensionType.Length = layoutSize.Y.Value
+        dimensionType.Width = layoutSize.X.Value
     End Sub
 
     Private Sub SyncRotation(lo As ILayoutObject, shp As Microsoft.Office.Interop.Visio.Shape)
@@ -146,10 +146,10 @@ Partial Public Class Converter
             angle = shp.CellsU("angle").ResultIU
         End If
 
-        Dim ipt As IDimensionType = lo.AsDimensionType
+        Dim dimensionType As IDimensionType = lo.AsDimensionType
         ' Visio reports the angle in radians, while the layout stores degrees.
         Dim degree = Utility.RadToDeg(angle.Value)
-        ipt.Angle = degree
+        dimensionType.Angle = degree
     End Sub
 
     Private Sub SyncColor(lo As ILayoutObject, shp As Microsoft.Office.Interop.Visio.Shape)
@@ -402,20 +402,20 @@ Partial Public Class Converter
                         Dim b(c.Length) As Byte
                         c.Read(b, 0, c.Length)
                         Using sx As New MemoryStream(b)
-                            Dim dr As New ReadAutodesk(sx, Nothing, , True)
+                            Dim reader As New ReadAutodesk(sx, Nothing, , True)
 
                             ' Runs the import
-                            dr.DoWork()
-                            Dim entities As List(Of Entity) = dr.Entities.ToList
-                            Dim uc = dr.Blocks.ToList
+                            reader.DoWork()
+                            Dim entities As List(Of Entity) = reader.Entities.ToList
+                            Dim blocks = reader.Blocks.ToList
                             ' The 36-character GUID text is cut to its first 31 characters, so two
                             ' items sharing that prefix get the same block name.
                             Dim blockName As String = itemId.ToString.ToUpper.Substring(0, 31)
                             Dim blk As Block = New Block(blockName)
                             blk.Entities.AddRange(entities)
-                            uc.Add(blk)
+                            blocks.Add(blk)
 
-                            Dim wdParams = New WriteAutodeskParams(Nothing, dr.Layers, New BlockKeyedCollection(uc))
+                            Dim wdParams = New WriteAutodeskParams(Nothing, reader.Layers, New BlockKeyedCollection(blocks))
                             Dim dwgWriter = New WriteAutodesk(wdParams, Path.Combine(Path.GetTempPath, "vtlconverterextract", $"{Guid.NewGuid.ToString}.dwg"))
                             dwgWriter.DoWork()
 

@@ -191,12 +191,12 @@ Partial Public Class Converter
             End If
 
             ' prepare file to make rasterexport = jpg for pixmaps in emf/foreigndata
-            Dim rasterformat As String = ""
+            Dim rasterFileName As String = ""
             Select Case shp.ForeignType
                 ' Only these foreign types are exported. Any other type is logged and stays in
                 ' physicalWithoutAsset.
                 Case -32256, 16, 32
-                    rasterformat = $"{item.Key.ToString}.jpg"
+                    rasterFileName = $"{item.Key.ToString}.jpg"
                 Case Else
                     Log("extract as image: not supported type: " & item.Value.AsNamedType.Name &
                         " type=" & CStr(shp.ForeignType))
@@ -205,7 +205,7 @@ Partial Public Class Converter
 
             ' dummy to prepare path for target file
             item.Value.MasterId = Guid.NewGuid
-            Dim imagepath As String = GetAssetFileName(outputdir, item.Value.AsPhysicalLayoutObject.MasterId, rasterformat)
+            Dim imagepath As String = GetAssetFileName(outputdir, item.Value.AsPhysicalLayoutObject.MasterId, rasterFileName)
             Try
                 IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(imagepath))
                 ' clear rotation
@@ -313,24 +313,24 @@ Partial Public Class Converter
         Next
 
         ' prepare dictionary for cleaner code
-        Dim blocks_d As New Dictionary(Of String, devDept.Eyeshot.Block)
+        Dim blocksByName As New Dictionary(Of String, devDept.Eyeshot.Block)
         ' This is built after duplicates are removed, so removed blocks are not in it. A repeated
         ' block name would throw here.
         For Each b In vpl.Blocks
-            blocks_d.Add(b.Name, b)
+            blocksByName.Add(b.Name, b)
         Next
         ' blocks cleanup: remove blocks without reference
-        Dim blocks_todelete As New List(Of Eyeshot.Block)
-        Dim blocksStillInUse As HashSet(Of String) = devDept.Geometry.UtilityEx.GetReferencedBlocksNames(vpl.Entities, blocks_d)
+        Dim blocksToDelete As New List(Of Eyeshot.Block)
+        Dim blocksStillInUse As HashSet(Of String) = devDept.Geometry.UtilityEx.GetReferencedBlocksNames(vpl.Entities, blocksByName)
         For Each blk In vpl.Blocks
             ' The root block is excluded because it is never referenced by name.
             If Not blk Is vpl.RootBlock Then
                 If Not blocksStillInUse.Contains(blk.Name) Then
-                    blocks_todelete.Add(blk)
+                    blocksToDelete.Add(blk)
                 End If
             End If
         Next
-        For Each blk In blocks_todelete
+        For Each blk In blocksToDelete
             Log("Removing unreferenced block: " & blk.Name)
             vpl.Blocks.Remove(blk)
         Next
@@ -358,8 +358,8 @@ Partial Public Class Converter
 
         Dim autodeskPars = New devDept.Eyeshot.Translators.WriteAutodeskParams(vpl)
         autodeskPars.Version = devDept.Eyeshot.Translators.WriteAutodesk.versionType.AutoCAD2004
-        Dim triangleB As devDept.Eyeshot.WorkUnit = New devDept.Eyeshot.Translators.WriteAutodesk(autodeskPars, dwg)
-        triangleB.DoWork()
+        Dim dwgWriter As devDept.Eyeshot.WorkUnit = New devDept.Eyeshot.Translators.WriteAutodesk(autodeskPars, dwg)
+        dwgWriter.DoWork()
         ' File existence is the only success check after DoWork; if the file is missing, it fails
         ' with code 1.
         If System.IO.File.Exists(dwg) Then

@@ -194,7 +194,7 @@ Partial Public Class Converter
     ''' </summary>
     Private Sub EnforceLayoutCompat(metaDataVersion As System.Version, page As Visio.Page, ByRef layoutObjects As ILayoutObjectCollection, tmpDir As String)
 
-        Dim tempVersion As New System.Version(0, 0, 0)
+        Dim pageSheetVersion As New System.Version(0, 0, 0)
         If page.PageSheet.CellExists("User.Version", 0) Then
             Dim user_Version As String = page.PageSheet.Cells("User.Version").ResultStrU(0)
 
@@ -202,7 +202,7 @@ Partial Public Class Converter
             Log($"Vtl version page sheet: {user_Version}")
             ' The page-sheet value must have at least three numeric dot-separated parts, or
             ' parsing throws.
-            tempVersion = New System.Version(CInt(parts(0)), CInt(parts(1)), CInt(parts(2)))
+            pageSheetVersion = New System.Version(CInt(parts(0)), CInt(parts(1)), CInt(parts(2)))
         Else
             Log($"Vtl version page sheet is not available.")
         End If
@@ -213,12 +213,12 @@ Partial Public Class Converter
         If metaDataVersion.Major > 0 Then
             effectiveVersion = metaDataVersion
         Else
-            effectiveVersion = tempVersion
+            effectiveVersion = pageSheetVersion
         End If
 
         Log($"effective version: {effectiveVersion.ToString}")
 
-        Dim effective_Version = VersionNormalized(effectiveVersion)
+        Dim normalizedVersion = VersionNormalized(effectiveVersion)
 
         'obsolete lo that were removed while enforcing compat
         Dim obsoleteLos = New List(Of ILayoutObject)
@@ -234,7 +234,7 @@ Partial Public Class Converter
                     obsoleteLos.Add(lo)
 
                 Case TypeOf lo Is IImage
-                    If effective_Version <= 26000 Then
+                    If normalizedVersion <= 26000 Then
                         Dim shp = ShapeFromLo(lo, page)
                         If shp IsNot Nothing Then
                             lo.Proxy = New Experimental.VisioEngineProxy(shp)
@@ -248,7 +248,7 @@ Partial Public Class Converter
                     End If
 
                 Case TypeOf lo Is IDxfObject
-                    If effective_Version <= 26000 Then
+                    If normalizedVersion <= 26000 Then
 
                         Dim shp = ShapeFromLo(lo, page)
                         If shp IsNot Nothing Then
@@ -264,7 +264,7 @@ Partial Public Class Converter
                     End If
 
                 Case TypeOf lo Is ITextField
-                    If effective_Version <= 27003 Then
+                    If normalizedVersion <= 27003 Then
                         Dim shp = ShapeFromLo(lo, page)
                         If shp IsNot Nothing Then
                             lo.Proxy = New Experimental.VisioEngineProxy(shp)
@@ -302,7 +302,7 @@ Partial Public Class Converter
                             End If
                         End If
                     Else
-                        If effective_Version <= 26000 Then
+                        If normalizedVersion <= 26000 Then
 
                             If lo.VistableType = "Unbekannt" Then
 
@@ -339,14 +339,14 @@ Partial Public Class Converter
             Log($"Adding new layoutObject: {value.Guid.ToString}{vbTab}{value.VistableType}")
         Next
 
-        If effective_Version < 23000 Then
+        If normalizedVersion < 23000 Then
 
             'remove legacy pagesheet templates for compatibility with recent vistable editor versions
-            Dim shpsOD As New List(Of Visio.Shape)
-            Dim index2 = 0
-            Dim total2 = page.Shapes.Count
+            Dim shapesToDelete As New List(Of Visio.Shape)
+            Dim shapeIndex = 0
+            Dim shapeCount = page.Shapes.Count
             For Each shp As Visio.Shape In page.Shapes
-                index2 += 1
+                shapeIndex += 1
                 Select Case shp.Data2
                     Case "Flaeche"
                         ' Cached batch results are preferred, and the live cells are read only
@@ -373,51 +373,51 @@ Partial Public Class Converter
                         ' An area shape is deleted as soon as any of its position or size values
                         ' is NaN or infinite.
                         If Double.IsInfinity(pinX) OrElse Double.IsNaN(pinX) Then
-                            shpsOD.Add(shp)
+                            shapesToDelete.Add(shp)
                             Continue For
                         End If
 
                         If Double.IsInfinity(pinY) OrElse Double.IsNaN(pinY) Then
-                            shpsOD.Add(shp)
+                            shapesToDelete.Add(shp)
                             Continue For
                         End If
 
                         If Double.IsInfinity(width) OrElse Double.IsNaN(width) Then
-                            shpsOD.Add(shp)
+                            shapesToDelete.Add(shp)
                             Continue For
                         End If
 
                         If Double.IsInfinity(height) OrElse Double.IsNaN(height) Then
-                            shpsOD.Add(shp)
+                            shapesToDelete.Add(shp)
                             Continue For
                         End If
                     Case "EdgeIndicator"
-                        shpsOD.Add(shp)
+                        shapesToDelete.Add(shp)
                     Case "Polygon"
-                        If effective_Version < 23006 Then
+                        If normalizedVersion < 23006 Then
                             If shp.CellExists("User.Att", 0) Then
                                 Dim attributeCell = shp.Cells("User.Att")
 
                                 ' Quotes inside a Visio formula string are doubled, so the search
                                 ' text uses doubled quotes to match the stored formula.
                                 If attributeCell.Formula.Contains("<Attribute Name=""""Valvato.Vistable.FloorSpaceFootprint.AreaType""""" & " Unit=""""""""><Value>Free</Value>") Then
-                                    shpsOD.Add(shp)
+                                    shapesToDelete.Add(shp)
                                 End If
                             End If
                         End If
 
                 End Select
-                ReportProgress(CInt((index2 / total2) * 100))
+                ReportProgress(CInt((shapeIndex / shapeCount) * 100))
             Next
 
-            For Each shape In shpsOD
+            For Each shape In shapesToDelete
                 Log($"Deleting obsolete shape: {shape.Name}")
                 shape.Delete()
             Next
         End If
 
         'modifiers based on type (template type etc.)
-        If effective_Version <= 26000 Then
+        If normalizedVersion <= 26000 Then
             For Each item In layoutObjects.OfType(Of IResourceType)()
 
                 ' Matching is on the trimmed, lower-cased value, so case and whitespace variants

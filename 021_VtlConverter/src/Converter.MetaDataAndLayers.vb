@@ -128,17 +128,17 @@ Partial Public Class Converter
         Next
 
 
-        Dim do_ = New FloorspaceFootprintData With {.ReferenceAreas = refAreas}
+        Dim ffpData = New FloorspaceFootprintData With {.ReferenceAreas = refAreas}
 
-        Dim fo As String = Path.Combine(outputdir, FfpFile)
+        Dim outputFile As String = Path.Combine(outputdir, FfpFile)
 
         Dim xs As New Xml.XmlWriterSettings
         xs.Indent = True
         ' The file is created before serialization, so a logged failure can leave an empty or
         ' partial file behind.
-        Using w As Xml.XmlWriter = Xml.XmlWriter.Create(fo, xs)
+        Using w As Xml.XmlWriter = Xml.XmlWriter.Create(outputFile, xs)
             Try
-                ser.WriteObject(w, do_)
+                ser.WriteObject(w, ffpData)
             Catch ex As Exception
                 Log(ex.ToString)
             End Try
@@ -152,22 +152,22 @@ Partial Public Class Converter
     End Property
 
     Public Function GetLegacyLEData(outputdir As String) As TreeViewModel
-        Dim fi As String = Path.Combine(outputdir, DataFile)
-        If Not File.Exists(fi) Then
+        Dim dataFilePath As String = Path.Combine(outputdir, DataFile)
+        If Not File.Exists(dataFilePath) Then
             Return Nothing
         End If
-        Dim do_ As TreeViewModel = Nothing
+        Dim treeModel As TreeViewModel = Nothing
 
         ' Unlike the metadata reader, deserialization errors here are not caught and reach the
         ' caller.
-        Using fs As FileStream = File.OpenRead(fi)
+        Using fs As FileStream = File.OpenRead(dataFilePath)
             Using sr As New StreamReader(fs)
                 Dim prov = New LEDataProvider
-                do_ = prov.Deserialize(sr.ReadToEnd)
+                treeModel = prov.Deserialize(sr.ReadToEnd)
             End Using
         End Using
 
-        Return do_
+        Return treeModel
 
     End Function
 
@@ -200,11 +200,11 @@ Partial Public Class Converter
 
         Dim ser As New Runtime.Serialization.DataContractSerializer(GetType(LEHierarchyElement))
 
-        Dim fo As String = Path.Combine(outputdir, DataFile)
+        Dim outputFile As String = Path.Combine(outputdir, DataFile)
 
         Dim xs As New Xml.XmlWriterSettings
         xs.Indent = True
-        Using w As Xml.XmlWriter = Xml.XmlWriter.Create(fo, xs)
+        Using w As Xml.XmlWriter = Xml.XmlWriter.Create(outputFile, xs)
             Try
                 ser.WriteObject(w, root)
             Catch ex As Exception
@@ -274,12 +274,12 @@ Partial Public Class Converter
 
     Public Function GetLegacyMetaData(outputdir As String) As IMetaData
 
-        Dim fi As String = Path.Combine(outputdir, MetaFile)
-        If Not File.Exists(fi) Then
+        Dim metaDataFile As String = Path.Combine(outputdir, MetaFile)
+        If Not File.Exists(metaDataFile) Then
             Return Nothing
         End If
 
-        Using fs As FileStream = File.OpenRead(fi)
+        Using fs As FileStream = File.OpenRead(metaDataFile)
             Using sr As New StreamReader(fs)
 
                 ' preserveObjectReferences is True, so shared references in the legacy graph are
@@ -308,61 +308,61 @@ Partial Public Class Converter
     ''' </summary>
     Public Sub ConvertToNewMetaData(outputdir As String, page As Visio.Page, inkList As List(Of List(Of Position)), ignoreVersion As Boolean)
 
-        Dim mDo_ As IMetaData
+        Dim legacyMetaData As IMetaData
         ' With ignoreVersion a fresh legacy MetaData is used and its own defaults win. The 1000
         ' and empty fallbacks below apply only when the legacy file is missing or unreadable.
         If Not ignoreVersion Then
-            mDo_ = GetLegacyMetaData(outputdir)
+            legacyMetaData = GetLegacyMetaData(outputdir)
         Else
-            mDo_ = New Valvato.Vistable.TypeLibrary.LayoutDocument.MetaData
+            legacyMetaData = New Valvato.Vistable.TypeLibrary.LayoutDocument.MetaData
         End If
 
 
-        Dim do_ = New MetaData
-        do_.Additional = New Dictionary(Of String, String)
-        If mDo_ IsNot Nothing AndAlso mDo_.Additional IsNot Nothing Then
-            For Each a In mDo_.Additional
+        Dim newMetaData = New MetaData
+        newMetaData.Additional = New Dictionary(Of String, String)
+        If legacyMetaData IsNot Nothing AndAlso legacyMetaData.Additional IsNot Nothing Then
+            For Each a In legacyMetaData.Additional
                 ' Dictionary.Add throws on a repeated name, so legacy entries must have unique
                 ' names.
-                do_.Additional.Add(a.Name, a.Value)
+                newMetaData.Additional.Add(a.Name, a.Value)
             Next
         End If
 
 
         ' The division by 1000 scales the InternalToMm result down, e.g. 2500 becomes 2.5.
-        do_.GridSpacing = CType(Units.InternalToMm((page.PageSheet.Cells("xgridspacing").ResultIU)) / 1000, Single)
+        newMetaData.GridSpacing = CType(Units.InternalToMm((page.PageSheet.Cells("xgridspacing").ResultIU)) / 1000, Single)
 
         ' copyright = true -> is edu layout
-        do_.IsEduLayout = page.PageSheet.Cells("copyright").FormulaU.Contains("1")
+        newMetaData.IsEduLayout = page.PageSheet.Cells("copyright").FormulaU.Contains("1")
 
         Dim pageWidth As Double = Units.InternalToMm(page.PageSheet.Cells("pagewidth").ResultIU) / 1000
         Dim pageHeight As Double = Units.InternalToMm(page.PageSheet.Cells("pageheight").ResultIU) / 1000
-        do_.LayoutSize = New Cartesian3Dimension(pageWidth, pageHeight)
+        newMetaData.LayoutSize = New Cartesian3Dimension(pageWidth, pageHeight)
 
-        If Not mDo_ Is Nothing Then
-            do_.MaxArrowWidth = mDo_.MaxArrowWidth
-            do_.Notes = mDo_.Notes
-            do_.Title = mDo_.Title
+        If Not legacyMetaData Is Nothing Then
+            newMetaData.MaxArrowWidth = legacyMetaData.MaxArrowWidth
+            newMetaData.Notes = legacyMetaData.Notes
+            newMetaData.Title = legacyMetaData.Title
         Else
-            do_.MaxArrowWidth = 1000
-            do_.Notes = ""
-            do_.Title = ""
+            newMetaData.MaxArrowWidth = 1000
+            newMetaData.Notes = ""
+            newMetaData.Title = ""
         End If
 
         ' Written regardless of the version found in the legacy file.
-        do_.Version = New Version(2, 9, 999)
-        do_.InkShapes = inkList
+        newMetaData.Version = New Version(2, 9, 999)
+        newMetaData.InkShapes = inkList
 
 
         Dim ser As New Runtime.Serialization.DataContractSerializer(GetType(MetaData))
 
-        Dim fo As String = Path.Combine(outputdir, MetaFile)
+        Dim outputFile As String = Path.Combine(outputdir, MetaFile)
 
         Dim xs As New Xml.XmlWriterSettings
         xs.Indent = True
-        Using w As Xml.XmlWriter = Xml.XmlWriter.Create(fo, xs)
+        Using w As Xml.XmlWriter = Xml.XmlWriter.Create(outputFile, xs)
             Try
-                ser.WriteObject(w, do_)
+                ser.WriteObject(w, newMetaData)
             Catch ex As Exception
                 Log(ex.ToString)
             End Try

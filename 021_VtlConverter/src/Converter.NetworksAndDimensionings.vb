@@ -34,19 +34,19 @@ Partial Public Class Converter
 
         ' Without the production file there is nothing to repair.
         If File.Exists(platinFilePath) Then
-            Dim pe As Valvato.Logix.Model.Document
+            Dim platinDocument As Valvato.Logix.Model.Document
 
             Using sr As New StreamReader(platinFilePath)
                 Dim serializer As New DataContractSerializer(GetType(Valvato.Logix.Model.Document))
                 Dim reader = System.Xml.XmlReader.Create(sr)
-                pe = serializer.ReadObject(reader)
+                platinDocument = serializer.ReadObject(reader)
                 sr.Close()
             End Using
 
             ' Keyed by GUID, so each resource that matches no layout object is looked up and
             ' logged once.
-            Dim res As New Dictionary(Of Guid, Resource)
-            For Each pl As ProductLine In pe.ProductionProgram.ProductLines
+            Dim unmatchedResources As New Dictionary(Of Guid, Resource)
+            For Each pl As ProductLine In platinDocument.ProductionProgram.ProductLines
                 For Each op As Operation In pl.Operations
                     If op.Resource IsNot Nothing Then
 
@@ -55,8 +55,8 @@ Partial Public Class Converter
                         Dim op1 = op
                         If Not layout.Objects.Any(Function(lo) lo.Guid.Equals(op1.Resource.GUID)) Then
 
-                            If Not res.ContainsKey(op.Resource.GUID) Then
-                                res.Add(op.Resource.GUID, op.Resource)
+                            If Not unmatchedResources.ContainsKey(op.Resource.GUID) Then
+                                unmatchedResources.Add(op.Resource.GUID, op.Resource)
                             End If
                         End If
                     End If
@@ -64,7 +64,7 @@ Partial Public Class Converter
             Next
 
             Dim changesDone As Boolean = False
-            For Each res1 In res.Values
+            For Each res1 In unmatchedResources.Values
                 Dim res2 = res1
                 ' The first named object whose name is exactly equal, case-sensitive, supplies the
                 ' new GUID.
@@ -90,7 +90,7 @@ Partial Public Class Converter
 
                 Dim serializer As New DataContractSerializer(GetType(Valvato.Logix.Model.Document))
                 Using writer = XmlWriter.Create(platinFilePath, New XmlWriterSettings() With {.Indent = True})
-                    serializer.WriteObject(writer, pe)
+                    serializer.WriteObject(writer, platinDocument)
                 End Using
 
             End If

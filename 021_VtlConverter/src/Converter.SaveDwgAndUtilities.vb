@@ -148,7 +148,7 @@ Partial Public Class Converter
 
         names.ForEach(Sub(name) Log("layername: " & name))
 
-        Dim unusedLayerNames As New List(Of Layer)
+        Dim unusedLayers As New List(Of Layer)
         For Each existingLayer As Layer In vpl.Layers
             Select Case existingLayer.Name
                 ' These layers are always kept, even when empty.
@@ -158,13 +158,13 @@ Partial Public Class Converter
                     ' are not removed.
                     If usedNames.Contains(existingLayer.Name) Then Continue For
                     If namesToKeep.Contains(existingLayer.Name) Then Continue For
-                    unusedLayerNames.Add(existingLayer)
+                    unusedLayers.Add(existingLayer)
             End Select
         Next
 
         ' Layers are only collected in the loop above and removed here, since removing them
         ' while enumerating vpl.Layers would break that loop.
-        For Each unusedLayer In unusedLayerNames
+        For Each unusedLayer In unusedLayers
             Log("Deleting layer: " & unusedLayer.Name)
             vpl.Layers.Remove(unusedLayer)
         Next

@@ -319,8 +319,8 @@ Partial Public Class Converter
 
         Log($"invalid layout objects without shape: {LoWithoutShape.Count}")
         ' Removal happens after the loop because the collection is being enumerated inside it.
-        For Each naughty In LoWithoutShape
-            layoutObjects.Remove(naughty)
+        For Each objectWithoutShape In LoWithoutShape
+            layoutObjects.Remove(objectWithoutShape)
         Next
         ConvertInk(pg, inkList)
         ConvertToNewMetaData(outputdir, pg, inkList, ignoreVersion)
