@@ -84,7 +84,7 @@ Partial Public Class Converter
 
 
             ' The angle is stored in degrees. The reference sits at z 0 with z scale 1.
-            Dim br As New BlockReference(pt.PosX, pt.PosY, 0, NormalizeBlockName(layoutObject.Guid.ToString), sx, sy, 1, Utility.DegToRad((CType(dxfEntry.Value, ILayoutObject)).AsDimensionType.Angle))
+            Dim br As New BlockReference(pt.PosX, pt.PosY, 0, NormalizeBlockName(layoutObject.Guid.ToString), sx, sy, 1, Utility.DegToRad(layoutObject.AsDimensionType.Angle))
             vpl2.Entities.Add(br)
 
             Dim param = New WriteAutodeskParams(vpl2)

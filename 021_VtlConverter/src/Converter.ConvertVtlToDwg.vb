@@ -435,7 +435,7 @@ Partial Public Class Converter
             Return
         End If
 
-        Log(CStr(vtlFilePath & " written"))
+        Log(vtlFilePath & " written")
 
 
         ReportProgress(100)

@@ -148,8 +148,7 @@ Partial Public Class Converter
 
         Dim dimensionType As IDimensionType = lo.AsDimensionType
         ' Visio reports the angle in radians, while the layout stores degrees.
-        Dim degree = Utility.RadToDeg(angle.Value)
-        dimensionType.Angle = degree
+        dimensionType.Angle = Utility.RadToDeg(angle.Value)
     End Sub
 
     Private Sub SyncColor(lo As ILayoutObject, shp As Microsoft.Office.Interop.Visio.Shape)

@@ -245,20 +245,18 @@ Partial Public Class Converter
 
 
     Private Function GetHierarchyElement(tovm As TreeObjectViewModel, los As List(Of ILayoutObject)) As LEHierarchyElement
-        Dim el As TreeObjectViewModel = tovm
-
-        If el.IsAGroup Then
-            Return New LEHierarchyElement(el.Caption, New List(Of IHierarchyElement), Guid.Empty)
+        If tovm.IsAGroup Then
+            Return New LEHierarchyElement(tovm.Caption, New List(Of IHierarchyElement), Guid.Empty)
         End If
 
-        ' Matching is by string, so el.GUID must be in the lowercase hyphenated form Guid.ToString
+        ' Matching is by string, so tovm.GUID must be in the lowercase hyphenated form Guid.ToString
         ' produces. Entries that match no collected object are dropped, while groups are kept even
         ' when empty.
-        If los.Where(Function(lo) lo.Guid.ToString = el.GUID).FirstOrDefault Is Nothing Then
+        If los.Where(Function(lo) lo.Guid.ToString = tovm.GUID).FirstOrDefault Is Nothing Then
             Return Nothing
         End If
 
-        Return New LEHierarchyElement(el.Caption, New List(Of IHierarchyElement), Guid.Parse(el.GUID))
+        Return New LEHierarchyElement(tovm.Caption, New List(Of IHierarchyElement), Guid.Parse(tovm.GUID))
 
     End Function
 
@@ -401,8 +399,7 @@ Partial Public Class Converter
             Throw New ArgumentException(lo.Guid.ToString & " already collected!")
         End If
 
-        Dim t = TypeOf lo Is IPhysicalLayoutObject
-        If t Then
+        If TypeOf lo Is IPhysicalLayoutObject Then
             If CType(lo, IPhysicalLayoutObject).MasterId.Equals(Guid.Empty) Then
                 Log("Warning: empty master id: " + lo.AsNamedType.Name)
             End If
@@ -599,8 +596,7 @@ Partial Public Class Converter
             If en.HeadOfGroup = en.Guid Then
                 Dim g = los.Where(Function(e) e.HeadOfGroup = en.HeadOfGroup)
                 If g IsNot Nothing Then
-                    Dim c = g.Count
-                    If c < 2 Then
+                    If g.Count < 2 Then
                         en.HeadOfGroup = Guid.Empty
                     End If
                 End If

@@ -64,18 +64,17 @@ Partial Public Class Converter
             Next
 
             Dim changesDone As Boolean = False
-            For Each res1 In unmatchedResources.Values
-                Dim res2 = res1
+            For Each unmatchedResource In unmatchedResources.Values
                 ' The first named object whose name is exactly equal, case-sensitive, supplies the
                 ' new GUID.
-                Dim lo = layout.Objects.OfType(Of Valvato.Vistable.TypeLibrary.Primitives.INamedType).Where(Function(l) l.Name.Equals(res2.Name)).FirstOrDefault
+                Dim lo = layout.Objects.OfType(Of Valvato.Vistable.TypeLibrary.Primitives.INamedType).Where(Function(l) l.Name.Equals(unmatchedResource.Name)).FirstOrDefault
                 If lo IsNot Nothing Then
-                    Dim oldResGuid = res2.GUID
-                    res2.GUID = CType(lo, PhysicalLayoutObject).Guid
-                    Log("changed invalid resource guid " + oldResGuid.ToString + " to a valid value: " + res2.GUID.ToString)
+                    Dim oldResGuid = unmatchedResource.GUID
+                    unmatchedResource.GUID = CType(lo, PhysicalLayoutObject).Guid
+                    Log("changed invalid resource guid " + oldResGuid.ToString + " to a valid value: " + unmatchedResource.GUID.ToString)
                     changesDone = True
                 Else
-                    Log("WARNING: unable to change resource guid to a valid value: " + res2.GUID.ToString)
+                    Log("WARNING: unable to change resource guid to a valid value: " + unmatchedResource.GUID.ToString)
                 End If
             Next
 
@@ -216,8 +215,7 @@ Partial Public Class Converter
         Dim rgbValues As Tuple(Of Byte, Byte, Byte) = GetColorRGB(visioValue)
         ' The Win32 value is R + G*256 + B*65536, so RGB(255, 0, 0) is 255.
         Dim win32 = RGB(rgbValues.Item1, rgbValues.Item2, rgbValues.Item3)
-        Dim hex As String = Win32ToHex(win32)
-        Return hex
+        Return Win32ToHex(win32)
 
     End Function
 

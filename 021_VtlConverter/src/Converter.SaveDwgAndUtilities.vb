@@ -363,9 +363,8 @@ Partial Public Class Converter
 
 
     Public Sub Log(value As String)
-        Dim m = DateTime.Now.ToString & ": " & value & vbCrLf
         ' The whole log is kept in memory until one of the write methods saves it.
-        _content &= m
+        _content &= DateTime.Now.ToString & ": " & value & vbCrLf
     End Sub
 
     Private ReadOnly Property LoggingPath As String
