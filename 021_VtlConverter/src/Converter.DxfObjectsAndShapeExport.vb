@@ -191,7 +191,7 @@ Partial Public Class Converter
             End Try
             ' A usable group sits directly on the page, is a group shape (Type 2) and has exactly
             ' two subshapes; anything else drops this object.
-            If shape Is Nothing OrElse shape.Parent IsNot shape.ContainingPage OrElse shape.Type <> 2 OrElse shape.Shapes.Count <> 2 Then
+            If shape Is Nothing OrElse shape.Parent IsNot shape.ContainingPage OrElse shape.Type <> Visio.VisShapeTypes.visTypeGroup OrElse shape.Shapes.Count <> 2 Then
                 'no dxf group ...
                 deleteObjs.Add(dxfObject)
                 Continue For

@@ -174,7 +174,7 @@ Partial Public Class Converter
             End If
 
             If resultShape IsNot Nothing Then
-                _dictShapes.Add(lo.Guid, Tuple.Create(Guid.Parse(resultShape.UniqueID(1)), resultShape))
+                _dictShapes.Add(lo.Guid, Tuple.Create(Guid.Parse(resultShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)), resultShape))
             End If
         End If
         Return resultShape
@@ -195,7 +195,7 @@ Partial Public Class Converter
     Private Sub EnforceLayoutCompat(metaDataVersion As System.Version, page As Visio.Page, ByRef layoutObjects As ILayoutObjectCollection, tmpDir As String)
 
         Dim pageSheetVersion As New System.Version(0, 0, 0)
-        If page.PageSheet.CellExists("User.Version", 0) Then
+        If page.PageSheet.CellExists("User.Version", Visio.VisExistsFlags.visExistsAnywhere) Then
             Dim user_Version As String = page.PageSheet.Cells("User.Version").ResultStrU(0)
 
             Dim parts As String() = user_Version.Split(New Char() {"."c})
@@ -395,7 +395,7 @@ Partial Public Class Converter
                         shapesToDelete.Add(shp)
                     Case "Polygon"
                         If normalizedVersion < 23006 Then
-                            If shp.CellExists("User.Att", 0) Then
+                            If shp.CellExists("User.Att", Visio.VisExistsFlags.visExistsAnywhere) Then
                                 Dim attributeCell = shp.Cells("User.Att")
 
                                 ' Quotes inside a Visio formula string are doubled, so the search

@@ -299,18 +299,18 @@ Partial Public Class Converter
         ' Nodes are built before edges because each edge finds its endpoints in nodes.
         For Each nodeShape In nodeShapeList
 
-            Dim node As New NetworkNode(Guid.Parse(nodeShape.UniqueID(1)), "KNOTEN", Nothing)
-            node.LoiReference = nodeShape.UniqueID(1)
+            Dim node As New NetworkNode(Guid.Parse(nodeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)), "KNOTEN", Nothing)
+            node.LoiReference = nodeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)
 
-            If nodeShape.CellExists("user.netzname", 0) <> 0 Then
+            If nodeShape.CellExists("user.netzname", Visio.VisExistsFlags.visExistsAnywhere) <> 0 Then
                 node.NetworkName = nodeShape.Cells("user.netzname").ResultStr(0)
             Else
                 ' Without a netzname cell, the name comes from an existing layout object that
                 ' refers to this shape. That object is removed from layoutObjects so the shape is
                 ' not kept twice. A shape with neither is logged and skipped.
-                Dim lo As Valvato.Vistable.TypeLibrary.LayoutObjectTypes.ILayoutObject = layoutObjects.Where(Function(lo1) lo1.LoiReference = nodeShape.UniqueID(1)).FirstOrDefault
+                Dim lo As Valvato.Vistable.TypeLibrary.LayoutObjectTypes.ILayoutObject = layoutObjects.Where(Function(lo1) lo1.LoiReference = nodeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)).FirstOrDefault
                 If lo Is Nothing Then
-                    Log("invalid node found (no netzname and no existing lo): " & nodeShape.UniqueID(1))
+                    Log("invalid node found (no netzname and no existing lo): " & nodeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
                     Continue For
                 Else
                     node.NetworkName = RenameNetwork(DirectCast(lo, Valvato.Vistable.TypeLibrary.LayoutObjectTypes.INetworkObject).NetworkName)
@@ -334,28 +334,28 @@ Partial Public Class Converter
 
             ' Edges with either end unglued are logged and skipped.
             If String.IsNullOrWhiteSpace(nodeIdSource) OrElse String.IsNullOrWhiteSpace(nodeIdSink) Then
-                Log("invalid edge found: " & edgeShape.UniqueID(1))
+                Log("invalid edge found: " & edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
                 Continue For
             End If
 
 
-            Dim edgeId As Guid = Guid.Parse(edgeShape.UniqueID(1))
+            Dim edgeId As Guid = Guid.Parse(edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
 
             Dim netName As String = ""
-            If edgeShape.CellExists("user.netzname", 0) <> 0 Then
+            If edgeShape.CellExists("user.netzname", Visio.VisExistsFlags.visExistsAnywhere) <> 0 Then
                 netName = RenameNetwork(edgeShape.Cells("user.netzname").ResultStr(0))
             Else
-                Dim lo As Valvato.Vistable.TypeLibrary.LayoutObjectTypes.ILayoutObject = layoutObjects.Where(Function(lo1) lo1.LoiReference = edgeShape.UniqueID(1)).FirstOrDefault
+                Dim lo As Valvato.Vistable.TypeLibrary.LayoutObjectTypes.ILayoutObject = layoutObjects.Where(Function(lo1) lo1.LoiReference = edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)).FirstOrDefault
                 If lo Is Nothing Then
-                    Log("invalid edge found (no netzname and no existing lo): " & edgeShape.UniqueID(1))
+                    Log("invalid edge found (no netzname and no existing lo): " & edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
                     Continue For
                 Else
                     netName = RenameNetwork(DirectCast(lo, Valvato.Vistable.TypeLibrary.LayoutObjectTypes.INetworkObject).NetworkName)
                     layoutObjects.Remove(lo)
                 End If
             End If
-            Dim uidNodeSource As String = page.Shapes(nodeIdSource).UniqueID(1)
-            Dim uidNodeSink As String = page.Shapes(nodeIdSink).UniqueID(1)
+            Dim uidNodeSource As String = page.Shapes(nodeIdSource).UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)
+            Dim uidNodeSink As String = page.Shapes(nodeIdSink).UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)
 
             ' Endpoints match when a node's LoiReference equals the glued shape's unique ID
             ' string. Edges whose endpoints are not both among the converted nodes are skipped.
@@ -363,7 +363,7 @@ Partial Public Class Converter
             Dim nodeSink As INode = nodes.Where(Function(n) n.LoiReference = uidNodeSink).FirstOrDefault
 
             If nodeSource Is Nothing OrElse nodeSink Is Nothing Then
-                Log("invalid edge found (no source node or no sink node): " & edgeShape.UniqueID(1))
+                Log("invalid edge found (no source node or no sink node): " & edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
                 Continue For
             End If
 
@@ -447,11 +447,11 @@ Partial Public Class Converter
             linDim.TextLocation = elementPositionType.Top
             linDim.LayerName = MeasurementLayerName3x
             linDim.ArrowheadSize = 300
-            dimensionings.Add(Guid.Parse(shape.UniqueID(1)), linDim)
+            dimensionings.Add(Guid.Parse(shape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)), linDim)
 
             Dim glueInfo = GetGluedObjectInfo(shape)
 
-            Dim m As New Measurement(Guid.Parse(shape.UniqueID(1)), Nothing)
+            Dim m As New Measurement(Guid.Parse(shape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)), Nothing)
             m.Type = type
             m.Proxy = New DummyProxy("PermanentMeasure")
             m.Layer = New Valvato.Vistable.TypeLibrary.LayerImplementation(MeasurementLayerName3x)

@@ -50,7 +50,7 @@ Partial Public Class Converter
         Try
             shp.PathsLocal(1).Points(1, v)
         Catch ex As Exception
-            Log($"{shp.Name} {shp.UniqueID(1)} {ex.ToString}")
+            Log($"{shp.Name} {shp.UniqueID(VisUniqueIDArgs.visGetOrMakeGUID)} {ex.ToString}")
             ' On this layer a shape without a readable path is logged and skipped. v stays empty,
             ' so the polygon ends up with no vertices.
             If layerName = "x_FloorSpaceFootPrint" Then
