@@ -167,11 +167,11 @@ Partial Public Class Converter
         ' Returning early keeps the shared template blocks out of models with no primitives.
         If layoutObjects.Count = 0 Then Exit Sub
 
-        Dim areaBlock As New Block("area-2E75030A-6C30-4E15-B6D1-AC68890E8A1B")
+        Dim areaBlock As New Block(BlockNames.Area)
         areaBlock.BasePoint = New Point3D(0.5, 0.5)
         If Not vpl.Blocks.Contains(areaBlock) Then vpl.Blocks.Add(areaBlock)
 
-        Dim ellipseBlock As New Block("ellipse-2E75030A-6C30-4E15-B6D1-AC68890E8A1B")
+        Dim ellipseBlock As New Block(BlockNames.Ellipse)
         ' A circle of diameter 1 scaled by width and length becomes an ellipse of exactly
         ' those dimensions.
         Dim Circle As New Circle(New Point3D(0, 0), 0.5)
@@ -194,9 +194,9 @@ Partial Public Class Converter
             Dim blockName = ""
             Select Case lo.VistableType
                 Case "Kreis"
-                    blockName = "ellipse-2E75030A-6C30-4E15-B6D1-AC68890E8A1B"
+                    blockName = BlockNames.Ellipse
                 Case "Flaeche"
-                    blockName = "area-2E75030A-6C30-4E15-B6D1-AC68890E8A1B"
+                    blockName = BlockNames.Area
                 Case Else
                     Throw New ArgumentException("wrong object type")
             End Select
