@@ -481,8 +481,8 @@ Partial Public Class Converter
 
     ''' <summary>
     ''' migitage artifacts from introduction of masters (prior to first official release)
-    ''' artifacts on import side are dealt with in vtl importer (e.g. importer;line 910 f.)
-    ''' artifacts are addressed in alpha to legacy converter as well. see 29511
+    ''' artifacts on import side are dealt with in vtl importer
+    ''' artifacts are addressed in alpha to legacy converter as well.
     ''' </summary>
     ''' <exception cref="ArgumentException"></exception>
     Public Sub CreateMaster(lo As LayoutObjectTypes.ILayoutObject, assets As List(Of String), tempDir As String)
@@ -536,7 +536,6 @@ Partial Public Class Converter
                 Catch ex As Exception
                     'vistable 24 and earlier possibly created multiple lo with the same levelManager resource asset
                     'master might be missing, exception maybe captured in layoutviewmodelbase.applymaster
-                    'see fw exchange 29511
                 End Try
             End If
 
