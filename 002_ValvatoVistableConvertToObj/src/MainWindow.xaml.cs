@@ -129,10 +129,9 @@ namespace Valvato.Vistable.ConvertToObj
                     }
                     catch (AggregateException ex)
                     {
-                        AggregateException e = ex;
                         // Keeps the failed count from the start value and replaces the message
                         // with the first inner exception. The exit code below is then 1.
-                        lastState = Tuple.Create(lastState.Item1, e.InnerException.ToString());
+                        lastState = Tuple.Create(lastState.Item1, ex.InnerException.ToString());
                     }
                     catch (Exception)
                     {
