@@ -513,17 +513,17 @@ Partial Public Class Converter
     ''' <param name="vpl">The VpLayout to draw to</param>
     ''' <param name="dimensionings">A collection of dimensionings to draw</param>
     Private Sub DrawDimensionings(vpl As Eyeshot.Model, dimensionings As Dictionary(Of Guid, LinearDim))
-        For Each dim0 As KeyValuePair(Of Guid, LinearDim) In dimensionings
+        For Each dimensioning As KeyValuePair(Of Guid, LinearDim) In dimensionings
 
             Dim xData As New List(Of KeyValuePair(Of Short, Object))
 
             ' Group code 1001 names the registered application and must precede its 1000 string
             ' entry, here the dimensioning's Guid key.
             xData.Add(New KeyValuePair(Of Short, Object)(1001, VTT_GUID))
-            xData.Add(New KeyValuePair(Of Short, Object)(1000, dim0.Key.ToString))
+            xData.Add(New KeyValuePair(Of Short, Object)(1000, dimensioning.Key.ToString))
             ' A new properties object replaces any XData the dimension already carried.
-            dim0.Value.AutodeskProperties = New Eyeshot.Entities.AutodeskMiscProperties
-            dim0.Value.AutodeskProperties.XData = xData
+            dimensioning.Value.AutodeskProperties = New Eyeshot.Entities.AutodeskMiscProperties
+            dimensioning.Value.AutodeskProperties.XData = xData
 
             ' The layer is looked up case-insensitively and added at most once; an empty
             ' dictionary adds no layer.
@@ -532,7 +532,7 @@ Partial Public Class Converter
                 vpl.Layers.Add(MeasurementLayerName3x)
             End If
 
-            vpl.Entities.Add(dim0.Value)
+            vpl.Entities.Add(dimensioning.Value)
 
         Next
     End Sub
