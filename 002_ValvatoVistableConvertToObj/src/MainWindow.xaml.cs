@@ -11,7 +11,7 @@ namespace Valvato.Vistable.ConvertToObj
 {
     public partial class MainWindow : System.Windows.Window
     {
-        private Valvato.Core.Logging.LoggingService _ls = new Valvato.Core.Logging.LoggingService();
+        private Valvato.Core.Logging.LoggingService _loggingService = new Valvato.Core.Logging.LoggingService();
         private Stopwatch sw = new Stopwatch();
 
         /// <summary>
@@ -30,9 +30,9 @@ namespace Valvato.Vistable.ConvertToObj
 
             try
             {
-                _ls.WriteToLogFile("ConvertToObj Started", "Valvato.Vistable.ConvertToObj");
-                _ls.WriteToLogFile("WrlPath: " + PublicSettingsProperty.Settings.WrlPath, "Valvato.Vistable.ConvertToObj");
-                _ls.WriteToLogFile("WaveFrontPath: " + PublicSettingsProperty.Settings.WavefrontPath, "Valvato.Vistable.ConvertToObj");
+                _loggingService.WriteToLogFile("ConvertToObj Started", "Valvato.Vistable.ConvertToObj");
+                _loggingService.WriteToLogFile("WrlPath: " + PublicSettingsProperty.Settings.WrlPath, "Valvato.Vistable.ConvertToObj");
+                _loggingService.WriteToLogFile("WaveFrontPath: " + PublicSettingsProperty.Settings.WavefrontPath, "Valvato.Vistable.ConvertToObj");
             }
             catch (Exception)
             {
@@ -84,7 +84,7 @@ namespace Valvato.Vistable.ConvertToObj
                     }
                     else if (args.get_Contains("-source"))
                     {
-                        _ls.WriteToLogFile("Cmd-line arg -source: " + args["-source"], "Valvato.Vistable.ConvertToObj.Proceed");
+                        _loggingService.WriteToLogFile("Cmd-line arg -source: " + args["-source"], "Valvato.Vistable.ConvertToObj.Proceed");
 
                         // Only the top folder is scanned. An output counts as done only when it
                         // exists with a non-zero length, so an empty file from an earlier failed
@@ -142,7 +142,7 @@ namespace Valvato.Vistable.ConvertToObj
                     try
                     {
                         // Item1 is logged as the failed-file count, followed by the whole tuple.
-                        _ls.WriteToLogFile("failed files: " + lastState.Item1.ToString() + "; " + lastState.ToString(), "Valvato.Vistable.ConvertToObj");
+                        _loggingService.WriteToLogFile("failed files: " + lastState.Item1.ToString() + "; " + lastState.ToString(), "Valvato.Vistable.ConvertToObj");
                     }
                     catch (Exception)
                     {
@@ -169,7 +169,7 @@ namespace Valvato.Vistable.ConvertToObj
                 sw.Stop();
                 // Run time is logged in seconds with two decimals, for example 12.3456 s is
                 // written as 12.35.
-                _ls.WriteToLogFile(string.Format("-------------- FINSIHED, Took: {0} s ---------------", sw.Elapsed.TotalSeconds.ToString("F2")), "Valvato.Vistable.ConvertToObj");
+                _loggingService.WriteToLogFile(string.Format("-------------- FINSIHED, Took: {0} s ---------------", sw.Elapsed.TotalSeconds.ToString("F2")), "Valvato.Vistable.ConvertToObj");
             }
             catch (Exception)
             {
