@@ -1,7 +1,7 @@
 Imports Valvato.Core
 Imports System.IO
 
-''' <summary> Converter from VRML to alternative 3D array format objects </summary>
+''' <summary> Converter from VRML to Wavefront OBJ files </summary>
 Public Class Converter
     ''' <summary>
     ''' Single shared instance, created on first access to GetInstance.
