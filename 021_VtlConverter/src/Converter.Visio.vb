@@ -50,7 +50,7 @@ Partial Public Class Converter
         Try
             shp.PathsLocal(1).Points(1, v)
         Catch ex As Exception
-            Log($"{shp.Name} {shp.UniqueID(1)} {ex.ToString}")
+            Log($"{shp.Name} {shp.UniqueID(VisUniqueIDArgs.visGetOrMakeGUID)} {ex.ToString}")
             ' On this layer a shape without a readable path is logged and skipped. v stays empty,
             ' so the polygon ends up with no vertices.
             If layerName = "x_FloorSpaceFootPrint" Then
@@ -319,8 +319,8 @@ Partial Public Class Converter
 
         Log($"invalid layout objects without shape: {LoWithoutShape.Count}")
         ' Removal happens after the loop because the collection is being enumerated inside it.
-        For Each naughty In LoWithoutShape
-            layoutObjects.Remove(naughty)
+        For Each objectWithoutShape In LoWithoutShape
+            layoutObjects.Remove(objectWithoutShape)
         Next
         ConvertInk(pg, inkList)
         ConvertToNewMetaData(outputdir, pg, inkList, ignoreVersion)

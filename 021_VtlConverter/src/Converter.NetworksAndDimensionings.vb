@@ -34,19 +34,19 @@ Partial Public Class Converter
 
         ' Without the production file there is nothing to repair.
         If File.Exists(platinFilePath) Then
-            Dim pe As Valvato.Logix.Model.Document
+            Dim platinDocument As Valvato.Logix.Model.Document
 
             Using sr As New StreamReader(platinFilePath)
                 Dim serializer As New DataContractSerializer(GetType(Valvato.Logix.Model.Document))
                 Dim reader = System.Xml.XmlReader.Create(sr)
-                pe = serializer.ReadObject(reader)
+                platinDocument = serializer.ReadObject(reader)
                 sr.Close()
             End Using
 
             ' Keyed by GUID, so each resource that matches no layout object is looked up and
             ' logged once.
-            Dim res As New Dictionary(Of Guid, Resource)
-            For Each pl As ProductLine In pe.ProductionProgram.ProductLines
+            Dim unmatchedResources As New Dictionary(Of Guid, Resource)
+            For Each pl As ProductLine In platinDocument.ProductionProgram.ProductLines
                 For Each op As Operation In pl.Operations
                     If op.Resource IsNot Nothing Then
 
@@ -55,8 +55,8 @@ Partial Public Class Converter
                         Dim op1 = op
                         If Not layout.Objects.Any(Function(lo) lo.Guid.Equals(op1.Resource.GUID)) Then
 
-                            If Not res.ContainsKey(op.Resource.GUID) Then
-                                res.Add(op.Resource.GUID, op.Resource)
+                            If Not unmatchedResources.ContainsKey(op.Resource.GUID) Then
+                                unmatchedResources.Add(op.Resource.GUID, op.Resource)
                             End If
                         End If
                     End If
@@ -64,18 +64,17 @@ Partial Public Class Converter
             Next
 
             Dim changesDone As Boolean = False
-            For Each res1 In res.Values
-                Dim res2 = res1
+            For Each unmatchedResource In unmatchedResources.Values
                 ' The first named object whose name is exactly equal, case-sensitive, supplies the
                 ' new GUID.
-                Dim lo = layout.Objects.OfType(Of Valvato.Vistable.TypeLibrary.Primitives.INamedType).Where(Function(l) l.Name.Equals(res2.Name)).FirstOrDefault
+                Dim lo = layout.Objects.OfType(Of Valvato.Vistable.TypeLibrary.Primitives.INamedType).Where(Function(l) l.Name.Equals(unmatchedResource.Name)).FirstOrDefault
                 If lo IsNot Nothing Then
-                    Dim oldResGuid = res2.GUID
-                    res2.GUID = CType(lo, PhysicalLayoutObject).Guid
-                    Log("changed invalid resource guid " + oldResGuid.ToString + " to a valid value: " + res2.GUID.ToString)
+                    Dim oldResGuid = unmatchedResource.GUID
+                    unmatchedResource.GUID = CType(lo, PhysicalLayoutObject).Guid
+                    Log("changed invalid resource guid " + oldResGuid.ToString + " to a valid value: " + unmatchedResource.GUID.ToString)
                     changesDone = True
                 Else
-                    Log("WARNING: unable to change resource guid to a valid value: " + res2.GUID.ToString)
+                    Log("WARNING: unable to change resource guid to a valid value: " + unmatchedResource.GUID.ToString)
                 End If
             Next
 
@@ -90,7 +89,7 @@ Partial Public Class Converter
 
                 Dim serializer As New DataContractSerializer(GetType(Valvato.Logix.Model.Document))
                 Using writer = XmlWriter.Create(platinFilePath, New XmlWriterSettings() With {.Indent = True})
-                    serializer.WriteObject(writer, pe)
+                    serializer.WriteObject(writer, platinDocument)
                 End Using
 
             End If
@@ -216,8 +215,7 @@ Partial Public Class Converter
         Dim rgbValues As Tuple(Of Byte, Byte, Byte) = GetColorRGB(visioValue)
         ' The Win32 value is R + G*256 + B*65536, so RGB(255, 0, 0) is 255.
         Dim win32 = RGB(rgbValues.Item1, rgbValues.Item2, rgbValues.Item3)
-        Dim hex As String = Win32ToHex(win32)
-        Return hex
+        Return Win32ToHex(win32)
 
     End Function
 
@@ -301,18 +299,18 @@ Partial Public Class Converter
         ' Nodes are built before edges because each edge finds its endpoints in nodes.
         For Each nodeShape In nodeShapeList
 
-            Dim node As New NetworkNode(Guid.Parse(nodeShape.UniqueID(1)), "KNOTEN", Nothing)
-            node.LoiReference = nodeShape.UniqueID(1)
+            Dim node As New NetworkNode(Guid.Parse(nodeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)), "KNOTEN", Nothing)
+            node.LoiReference = nodeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)
 
-            If nodeShape.CellExists("user.netzname", 0) <> 0 Then
+            If nodeShape.CellExists("user.netzname", Visio.VisExistsFlags.visExistsAnywhere) <> 0 Then
                 node.NetworkName = nodeShape.Cells("user.netzname").ResultStr(0)
             Else
                 ' Without a netzname cell, the name comes from an existing layout object that
                 ' refers to this shape. That object is removed from layoutObjects so the shape is
                 ' not kept twice. A shape with neither is logged and skipped.
-                Dim lo As Valvato.Vistable.TypeLibrary.LayoutObjectTypes.ILayoutObject = layoutObjects.Where(Function(lo1) lo1.LoiReference = nodeShape.UniqueID(1)).FirstOrDefault
+                Dim lo As Valvato.Vistable.TypeLibrary.LayoutObjectTypes.ILayoutObject = layoutObjects.Where(Function(lo1) lo1.LoiReference = nodeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)).FirstOrDefault
                 If lo Is Nothing Then
-                    Log("invalid node found (no netzname and no existing lo): " & nodeShape.UniqueID(1))
+                    Log("invalid node found (no netzname and no existing lo): " & nodeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
                     Continue For
                 Else
                     node.NetworkName = RenameNetwork(DirectCast(lo, Valvato.Vistable.TypeLibrary.LayoutObjectTypes.INetworkObject).NetworkName)
@@ -336,28 +334,28 @@ Partial Public Class Converter
 
             ' Edges with either end unglued are logged and skipped.
             If String.IsNullOrWhiteSpace(nodeIdSource) OrElse String.IsNullOrWhiteSpace(nodeIdSink) Then
-                Log("invalid edge found: " & edgeShape.UniqueID(1))
+                Log("invalid edge found: " & edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
                 Continue For
             End If
 
 
-            Dim edgeId As Guid = Guid.Parse(edgeShape.UniqueID(1))
+            Dim edgeId As Guid = Guid.Parse(edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
 
             Dim netName As String = ""
-            If edgeShape.CellExists("user.netzname", 0) <> 0 Then
+            If edgeShape.CellExists("user.netzname", Visio.VisExistsFlags.visExistsAnywhere) <> 0 Then
                 netName = RenameNetwork(edgeShape.Cells("user.netzname").ResultStr(0))
             Else
-                Dim lo As Valvato.Vistable.TypeLibrary.LayoutObjectTypes.ILayoutObject = layoutObjects.Where(Function(lo1) lo1.LoiReference = edgeShape.UniqueID(1)).FirstOrDefault
+                Dim lo As Valvato.Vistable.TypeLibrary.LayoutObjectTypes.ILayoutObject = layoutObjects.Where(Function(lo1) lo1.LoiReference = edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)).FirstOrDefault
                 If lo Is Nothing Then
-                    Log("invalid edge found (no netzname and no existing lo): " & edgeShape.UniqueID(1))
+                    Log("invalid edge found (no netzname and no existing lo): " & edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
                     Continue For
                 Else
                     netName = RenameNetwork(DirectCast(lo, Valvato.Vistable.TypeLibrary.LayoutObjectTypes.INetworkObject).NetworkName)
                     layoutObjects.Remove(lo)
                 End If
             End If
-            Dim uidNodeSource As String = page.Shapes(nodeIdSource).UniqueID(1)
-            Dim uidNodeSink As String = page.Shapes(nodeIdSink).UniqueID(1)
+            Dim uidNodeSource As String = page.Shapes(nodeIdSource).UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)
+            Dim uidNodeSink As String = page.Shapes(nodeIdSink).UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)
 
             ' Endpoints match when a node's LoiReference equals the glued shape's unique ID
             ' string. Edges whose endpoints are not both among the converted nodes are skipped.
@@ -365,7 +363,7 @@ Partial Public Class Converter
             Dim nodeSink As INode = nodes.Where(Function(n) n.LoiReference = uidNodeSink).FirstOrDefault
 
             If nodeSource Is Nothing OrElse nodeSink Is Nothing Then
-                Log("invalid edge found (no source node or no sink node): " & edgeShape.UniqueID(1))
+                Log("invalid edge found (no source node or no sink node): " & edgeShape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID))
                 Continue For
             End If
 
@@ -449,11 +447,11 @@ Partial Public Class Converter
             linDim.TextLocation = elementPositionType.Top
             linDim.LayerName = MeasurementLayerName3x
             linDim.ArrowheadSize = 300
-            dimensionings.Add(Guid.Parse(shape.UniqueID(1)), linDim)
+            dimensionings.Add(Guid.Parse(shape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)), linDim)
 
             Dim glueInfo = GetGluedObjectInfo(shape)
 
-            Dim m As New Measurement(Guid.Parse(shape.UniqueID(1)), Nothing)
+            Dim m As New Measurement(Guid.Parse(shape.UniqueID(Visio.VisUniqueIDArgs.visGetOrMakeGUID)), Nothing)
             m.Type = type
             m.Proxy = New DummyProxy("PermanentMeasure")
             m.Layer = New Valvato.Vistable.TypeLibrary.LayerImplementation(MeasurementLayerName3x)
