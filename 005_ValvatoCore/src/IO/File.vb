@@ -15,8 +15,9 @@ Namespace IO
         ''' <returns>crc32 hash value as string</returns>
         ''' <remarks></remarks>
         Public Shared Function CalculateCrc32(path As String) As String
+            Dim fs As System.IO.FileStream = Nothing
             Try
-                Dim fs As New System.IO.FileStream(path, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read, 8192)
+                fs = New System.IO.FileStream(path, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read, 8192)
                 ' &HFFFFFFFF is -1 as an Int32, so the register starts with all bits set.
                 Dim CRC32Result As Int32 = &HFFFFFFFF
                 Dim Buffer(4096) As Byte
@@ -60,6 +61,7 @@ Namespace IO
 
             Catch ex As Exception
                 ' An empty string stands for any failure to open or read the file.
+                If fs IsNot Nothing Then fs.Close()
                 Return ""
             End Try
 
@@ -72,7 +74,7 @@ Namespace IO
         ''' <returns>content type string</returns>
         ''' <remarks></remarks>
         Public Shared Function GetContentType(path As String) As String
-            Const contentType As String = "application/octetstream"
+            Const contentType As String = "application/octet-stream"
             Dim ext As String = System.IO.Path.GetExtension(path).ToLower()
             Dim registryKey As Microsoft.Win32.RegistryKey
 
@@ -89,6 +91,8 @@ Namespace IO
                     Return registryKey.GetValue("Content Type").ToString()
                 Catch
                     Return contentType
+                Finally
+                    registryKey.Close()
                 End Try
             End If
 
@@ -137,6 +141,7 @@ Namespace IO
                         sr.Close()
                         Return str
                     Catch
+                        sr.Close()
                         Return ""
                     End Try
                 End If
@@ -275,6 +280,10 @@ Namespace IO
                 ' False after a failed write or close means the file may be partly written.
                 pWriter.Write(content)
             Catch
+                Try
+                    pWriter.Close()
+                Catch
+                End Try
                 Return False
             End Try
             Try
