@@ -15,7 +15,7 @@ Public NotInheritable Class Zip
     ''' reflects the most recent call.
     ''' </summary>
     Private Shared _lastException As Exception
-    Public ReadOnly Property GetLastError As Exception
+    Public Shared ReadOnly Property GetLastError As Exception
         Get
             Return _lastException
         End Get
@@ -132,7 +132,7 @@ Public NotInheritable Class Zip
                         Dim entryDestination As String = EntryDestinationPath(destinationDirectory, entry.FullName)
                         Directory.CreateDirectory(Path.GetDirectoryName(entryDestination)) 'create the directory for the file
                         ' Any exception ends the loop. Files already extracted stay on disk.
-                        entry.ExtractToFile(entryDestination, True) ' creates the file, overwrite if exists.
+                        If entry.Name.Length > 0 Then entry.ExtractToFile(entryDestination, True) ' creates the file, overwrite if exists.
                     End If
                 Next
             End Using
@@ -207,13 +207,15 @@ Public NotInheritable Class Zip
                             destination = Path.Combine(destinationDirectory, destinationFileName)
                         Else
                             destination = EntryDestinationPath(destinationDirectory, entry.FullName)
+                            Directory.CreateDirectory(Path.GetDirectoryName(destination))
                         End If
 
                         entry.ExtractToFile(destination, True)
                         ' Only the first entry with this FullName is extracted.
-                        Exit For
+                        Return True
                     End If
                 Next
+                Return False
             End Using
         Catch ex As InvalidDataException
             _lastException = ex
