@@ -62,9 +62,9 @@ Public NotInheritable Class Net
 
 
         Dim lastException As Exception = Nothing
-        ' With one allowed attempt, only a single GetResponse runs. The next loop pass throws
-        ' lastException.
-        Dim maxRetries = 1
+        ' Up to three attempts, each possibly preceded by a credential prompt. Once they are used
+        ' up, the next loop pass throws lastException.
+        Dim maxRetries = 3
         Dim attemptCounter = 0
         While hwresponse Is Nothing OrElse hwresponse.StatusCode <> HttpStatusCode.OK
             attemptCounter += 1
@@ -265,8 +265,11 @@ Public NotInheritable Class Net
 
         ' Cookies from the successful GET, so the POST carries the same session.
         Dim cook = hwresponse.Cookies
+        hwresponse.Close()
+        Dim usedProxy = hwrequest.Proxy
 
         hwrequest = DirectCast(WebRequest.Create(strURL), HttpWebRequest)
+        hwrequest.Proxy = usedProxy
         For i As Integer = 1 To cook.Count()
             hwrequest.CookieContainer.Add(cook(i))
         Next
@@ -359,11 +362,17 @@ Public NotInheritable Class Net
 
         Dim proxyObject As IWebProxy = WebRequest.GetSystemWebProxy()
         proxyObject.Credentials = CredentialCache.DefaultCredentials
+        hwrequest.Proxy = proxyObject
 
         Dim proxySplit = proxyObject.GetProxy(New Uri(url)).Authority.ToString()
 
-        ' There is no attempt limit. Each 407 prompts again until a 200 or an error ends the loop.
+        ' Up to three attempts. Each 407 prompts again until a 200, an error, a cancelled prompt
+        ' or the attempt limit ends the loop.
+        Dim maxRetries = 3
+        Dim attemptCounter = 0
         While hwresponse Is Nothing OrElse hwresponse.StatusCode <> HttpStatusCode.OK
+            attemptCounter += 1
+            If attemptCounter > maxRetries Then Return Nothing
 
             Try
                 hwresponse = DirectCast(hwrequest.GetResponse(), HttpWebResponse)
@@ -392,7 +401,7 @@ Public NotInheritable Class Net
                             Dim save As Boolean = False
                             Dim flags = CREDUI_FLAGS.PERSIST Or CREDUI_FLAGS.EXPECT_CONFIRMATION Or CREDUI_FLAGS.GENERIC_CREDENTIALS
 
-                            CredUIPromptForCredentials(credui,
+                            If CredUIPromptForCredentials(credui,
                                                        proxySplit,
                                                        IntPtr.Zero,
                                                        0,
@@ -401,7 +410,7 @@ Public NotInheritable Class Net
                                                        password,
                                                        100,
                                                        save,
-                                                       flags)
+                                                       flags) <> CredUIReturnCodes.NO_ERROR Then Return Nothing
 
                             hwrequest = DirectCast(HttpWebRequest.Create(url), HttpWebRequest)
                             hwrequest.UserAgent = useragent
