@@ -23,7 +23,9 @@ Public NotInheritable Class ProcessUtils
             .Arguments = args
         }
 
-        Dim myProcess As New Process With {
+        Dim errorCode As Integer = 0
+
+        Using myProcess As New Process With {
             .StartInfo = processInfo
         }
         ' Fires on a background thread once per output line. Data is Nothing when the stream ends.
@@ -43,8 +45,6 @@ Public NotInheritable Class ProcessUtils
         End Try
         ' Asynchronous reading can only begin after Start.
         myProcess.BeginOutputReadLine()
-
-        Dim errorCode As Integer = 0
 
         ' ownsHandle False keeps disposal from closing the handle owned by Process. The handle is
         ' attached to an event so WaitAny can wait on exit and cancellation together.
@@ -73,12 +73,14 @@ Public NotInheritable Class ProcessUtils
                 Return False
             End If
 
-            'We don't need to wait on the process, because the handle-based wait returned. It is guaranteed to have exited.
+            'The handle-based wait returned, so the process has exited. WaitForExit only lets the redirected output finish.
             Try
                 ' If reading the exit code fails, errorCode stays 0.
+                myProcess.WaitForExit()
                 errorCode = myProcess.ExitCode
             Catch ex As Exception
             End Try
+        End Using
         End Using
 
         ' Cancellation requested after the process exited still yields False.
