@@ -257,9 +257,9 @@ Public Class Document
                     ' text.
                     If pl.Name IsNot Nothing Then
                         If details.Length > 0 Then
-                            details &= " | " & pl.Name & "[Op=" & pl.Operations.Count & " ; T=" & pl.Transports.Count & "]"
+                            details &= " | " & pl.Name & "[Op=" & If(pl.Operations Is Nothing, 0, pl.Operations.Count) & " ; T=" & If(pl.Transports Is Nothing, 0, pl.Transports.Count) & "]"
                         Else
-                            details = pl.Name & "[Op=" & pl.Operations.Count & " ; T=" & pl.Transports.Count & "]"
+                            details = pl.Name & "[Op=" & If(pl.Operations Is Nothing, 0, pl.Operations.Count) & " ; T=" & If(pl.Transports Is Nothing, 0, pl.Transports.Count) & "]"
                         End If
                     End If
                 End If
@@ -384,6 +384,7 @@ Public Class Document
     Private Sub ConvertTransportsOfProductFamilies()
         If ((Me.ProductionProgram IsNot Nothing) AndAlso (Me.ProductionProgram.ProductLines IsNot Nothing)) Then
             For Each pf As ProductLine In Me.ProductionProgram.ProductLines
+                If pf.Transports Is Nothing Then Continue For
                 For Each currentTransport As Transport In pf.Transports
                     If currentTransport.TransportType Is Nothing Then
                         'legacy Vistable -> no TransportType tied to the Transport
@@ -496,6 +497,7 @@ Public Class Document
                             End Try
 
                         End If
+                        currentTransport.TransportType = t
 
                     Else
                         'Transporttype already tied to the Transport
