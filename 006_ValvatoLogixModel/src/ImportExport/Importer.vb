@@ -510,8 +510,8 @@ Public Class Importer
         Dim dataSheet As IExcelSheet = Nothing
         Dim supportedSheets As New List(Of String)
         ' Both language variants of the transports sheet name are collected by switching the
-        ' resource culture. Afterwards Strings.Culture is set to the thread's current culture.
-        Dim uiculture = Thread.CurrentThread.CurrentCulture
+        ' resource culture. Afterwards Strings.Culture is set back to its previous value.
+        Dim uiculture = Valvato.Logix.Model.Localization.Strings.Culture
         Valvato.Logix.Model.Localization.Strings.Culture = New CultureInfo(SupportedCultures(0))
         supportedSheets.Add(Valvato.Logix.Model.Localization.Strings.exportTransportsSheet)
         Valvato.Logix.Model.Localization.Strings.Culture = New CultureInfo(SupportedCultures(1))
@@ -776,7 +776,8 @@ Public Class Importer
             ' Same endpoints but a different transport type, item or load carrier: a fresh
             ' numbered source operation is added, so the row becomes its own transport instead of
             ' changing the existing one.
-            If transport.TransportType.Identifier <> rowDTO.TransportationType OrElse
+            If (Not String.Equals(transport.TransportType.Identifier, rowDTO.TransportationType, StringComparison.OrdinalIgnoreCase) AndAlso
+                Not String.Equals(transport.TransportType.HumanReadableIdentifier, rowDTO.TransportationType, StringComparison.OrdinalIgnoreCase)) OrElse
                 transport.Item.Name <> rowDTO.ConveyedItemName OrElse
                 transport.LoadCarrier.Name <> rowDTO.LoadCarrierName Then
                 Dim source As Operation = New Operation(doc, CStr(productLine.Operations.Count + 1)) With {
@@ -980,7 +981,7 @@ Public Class Importer
             Try
                 ' always try to find an operation to assign to a transport
                 possibleoperation = productLine.Operations.
-                            Where(Function(op) op.Resource.GUID = res.GUID AndAlso op.Name = nameString).
+                            Where(Function(op) op.Resource IsNot Nothing AndAlso op.Resource.GUID = res.GUID AndAlso op.Name = nameString).
                             Select(Function(op) op).Last
             Catch ex As Exception
             End Try
@@ -1069,7 +1070,7 @@ Public Class Importer
                         fileFormat = ImportFormat.Warenstrom
                         'find Sheet for input
                         Dim supportedSheets As New List(Of String)
-                        Dim uiculture = Thread.CurrentThread.CurrentCulture
+                        Dim uiculture = Valvato.Logix.Model.Localization.Strings.Culture
                         Valvato.Logix.Model.Localization.Strings.Culture = New CultureInfo(SupportedCultures(0))
                         supportedSheets.Add(Valvato.Logix.Model.Localization.Strings.exportTransportsSheet)
                         Valvato.Logix.Model.Localization.Strings.Culture = New CultureInfo(SupportedCultures(1))
