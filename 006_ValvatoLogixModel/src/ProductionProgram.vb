@@ -193,6 +193,9 @@ Partial Public Class ProductionProgram
             If newTransportType.Identifier Is Nothing OrElse newTransportType.Identifier.Length < 1 Then
                 Return False
             End If
+            If Me.TransportTypeList Is Nothing Then
+                Me.TransportTypeList = New ObservableCollection(Of TransportType)
+            End If
             Me.TransportTypeList.Add(newTransportType)
             _newTransportType = newTransportType
         End If
@@ -518,6 +521,9 @@ Partial Public Class ProductLine
         For Each t In Me.Transports
             t.Document = doc
             t.TransportType.Document = doc
+            If doc.ProductionProgram.TransportTypeList Is Nothing Then
+                doc.ProductionProgram.TransportTypeList = New ObservableCollection(Of TransportType)
+            End If
 
             'if the document does not contain a transortTyp with this transortTypeIdentifier then a new transportyType item will be added to the loaded documnet
             If (From tt In doc.ProductionProgram.TransportTypeList Where tt.Identifier = t.TransportType.Identifier Select tt).Any = False Then
