@@ -227,12 +227,20 @@ Public Class Transport
 
                         End Try
                 End Select
-                ' Each transport without a match creates and registers its own placeholder
-                ' with default costs. No existing placeholder is reused.
+                ' A transport without a match reuses the placeholder already registered with
+                ' the product line's document, or creates one with default costs.
+                If matchingTransportType Is Nothing Then
+                    Try
+                        matchingTransportType = Me.productLine.Document.ProductionProgram.TransportTypeList.FirstOrDefault(Function(x) x.Identifier = "Unknown")
+                    Catch ex As Exception
+                        matchingTransportType = Nothing
+                    End Try
+                End If
                 If matchingTransportType Is Nothing Then
                     matchingTransportType = New TransportType("Unknown", New TransportationTypeCost)
                     matchingTransportType.Document = Me.Document
                     Try
+                        If matchingTransportType.Document Is Nothing Then matchingTransportType.Document = Me.productLine.Document
                         ' The placeholder is registered with the product line's document. A
                         ' failure there is ignored and the placeholder is still cached.
                         Me.productLine.Document.ProductionProgram.TransportTypeList.Add(matchingTransportType)
