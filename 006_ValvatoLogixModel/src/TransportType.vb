@@ -18,12 +18,13 @@ Public Class TransportType
     <OptionalField>
     Private _identifier As String
     <OptionalField>
+    <DataMember(Name:="Icon")>
     Private _icon As String
     <OptionalField>
     Private _humanReadableIdentifierLanguageSpecific As Dictionary(Of String, String)
     ''' <summary>
-    ''' Initializers run only on construction. The serializer does not call constructors, so an
-    ''' object loaded from data lacking these members gets False for both flags.
+    ''' Initializers run only on construction. The serializer does not call constructors, so the
+    ''' defaults for data lacking these members are set in OnDeserializingSetDefaults.
     ''' </summary>
     <OptionalField>
     Private _IsOneWay As Boolean = False
@@ -45,6 +46,11 @@ Public Class TransportType
     Public Sub New(identifier As String)
         _identifier = identifier
         _costs = New TransportationTypeCost()
+    End Sub
+
+    <OnDeserializing>
+    Private Sub OnDeserializingSetDefaults(context As StreamingContext)
+        _CanBeRestrictedToPathways = True
     End Sub
 
     ''' <summary>
@@ -86,12 +92,10 @@ Public Class TransportType
     ''' </summary>
     ''' <value>Icon name to be used in the UI</value>
     ''' <returns>Icon name to be used in the UI</returns>
-    <DataMember>
     Public Property Icon As String
         Get
-            ' Without its own icon the identifier is used. Because this getter is serialized, the
-            ' fallback is saved as an explicit icon, and after reload it no longer follows
-            ' identifier changes.
+            ' Without its own icon the identifier is used. Only the own icon is serialized, so
+            ' after reload the fallback still follows identifier changes.
             If String.IsNullOrEmpty(_icon) Then
                 Return _identifier
             End If
@@ -122,8 +126,7 @@ Public Class TransportType
     Public Property HumanReadableIdentifier As String Implements ITransportType.HumanReadableIdentifier
         Get
             ' The display culture comes from the application settings, falling back to en-US if
-            ' reading them throws. The setter keys by the thread culture instead, so both can
-            ' differ.
+            ' reading them throws. The setter keys by the same culture.
             Dim currentCultureInfoName As System.Globalization.CultureInfo
             Try
                 currentCultureInfoName = PublicSettingsProperty.Settings.CultureInfo
@@ -208,12 +211,12 @@ Public Class TransportType
         Set(value As String)
             Dim currentCultureInfoName As System.Globalization.CultureInfo
             Try
-                currentCultureInfoName = System.Threading.Thread.CurrentThread.CurrentCulture
+                currentCultureInfoName = PublicSettingsProperty.Settings.CultureInfo
             Catch ex As Exception
                 currentCultureInfoName = New System.Globalization.CultureInfo("en-US", False)
             End Try
 
-            ' Stores the name only for the current thread culture. Removing first and then adding
+            ' Stores the name only for the current display culture. Removing first and then adding
             ' replaces an existing entry, because Add alone throws on a duplicate key.
             If _humanReadableIdentifierLanguageSpecific Is Nothing Then
                 _humanReadableIdentifierLanguageSpecific = New Dictionary(Of String, String)
