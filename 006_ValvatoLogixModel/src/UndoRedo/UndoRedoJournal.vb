@@ -166,8 +166,9 @@ Public Class UndoRedoJournal
 	''' </summary>
 	''' 
 	Public Sub EndChangeSet() Implements IUndoRedoJournal.EndChangeSet
-		' An open change set is required here. An empty set is discarded so that no empty undo
-		' step appears.
+		' Without an open change set, as after an inner EndChangeSet closed the group, nothing
+		' happens. An empty set is discarded so that no empty undo step appears.
+		If changeSet Is Nothing Then Return
 		If changeSet.entries.Count > 0 Then
 			entries.Add(changeSet)
 			OnChanged()
