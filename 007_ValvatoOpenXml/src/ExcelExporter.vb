@@ -18,15 +18,23 @@ Public Class ExcelExporter
     Public Sub WriteCsvFile(ByVal file As String, ByVal sheet As IExcelSheet, Optional ByVal delimiter As Char = ";"c) Implements IExcelExporter.WriteCsvFile
         Dim output As New StringBuilder
         If sheet.Headers.Count > 0 Then
-            output.AppendLine(String.Join(delimiter, sheet.Headers.ToArray))
+            output.AppendLine(String.Join(delimiter, sheet.Headers.Select(Function(h) CsvField(h, delimiter)).ToArray))
         End If
         For Each row As List(Of IExcelCell) In sheet.DataRows
-            output.AppendLine(String.Join(delimiter, row.Select(Function(cell) cell.Value).ToArray))
+            output.AppendLine(String.Join(delimiter, row.Select(Function(cell) CsvField(cell.Value, delimiter)).ToArray))
         Next
         ' Latin-1 output. Characters outside ISO-8859-1 cannot be encoded and are replaced.
         Valvato.Core.IO.File.WriteTextFile(file, output.ToString, System.Text.Encoding.GetEncoding("ISO-8859-1"))
         output = Nothing
     End Sub
+
+    Private Function CsvField(ByVal value As String, ByVal delimiter As Char) As String
+        If value Is Nothing Then Return value
+        If value.IndexOf(delimiter) >= 0 OrElse value.IndexOf(""""c) >= 0 OrElse value.IndexOf(ControlChars.Cr) >= 0 OrElse value.IndexOf(ControlChars.Lf) >= 0 Then
+            Return """" & value.Replace("""", """""") & """"
+        End If
+        Return value
+    End Function
 
     Public Sub WriteExcelFile(ByVal file As String, ByVal sheet As IExcelSheet) Implements IExcelExporter.WriteExcelFile
         Dim wb As New ExcelWorkbook
@@ -64,6 +72,7 @@ Public Class ExcelExporter
             Dim wbPart As WorkbookPart = oSpreadsheetDocument.AddWorkbookPart()
             wbPart.Workbook = New Workbook
             'stylesheet
+            StyleIds.Clear()
             CreateStyleSheet(wbPart, workbook)
 
             Dim sheets As Sheets = oSpreadsheetDocument.WorkbookPart.Workbook.AppendChild(Of Sheets)(New Sheets())
