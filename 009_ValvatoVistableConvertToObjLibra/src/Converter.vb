@@ -73,15 +73,19 @@ Public Class Converter
         End Try
     End Sub
     Private _log As String
+    Private _progressHooked As Boolean
     ''' <summary>
     ''' Returns the failure count and the conversion log.
     ''' </summary>
     Public Function ConvertFiles(Optional inFilesGiven As List(Of String) = Nothing) As Tuple(Of Integer, String)
         _log = ""
 
-        AddHandler Modeloptimizer.Manager.ConversionProgress, Sub(percent As Integer)
-                                                                      RaiseEvent ProgressPercent(percent)
-                                                                  End Sub
+        If Not _progressHooked Then
+            AddHandler Modeloptimizer.Manager.ConversionProgress, Sub(percent As Integer)
+                                                                          RaiseEvent ProgressPercent(percent)
+                                                                      End Sub
+            _progressHooked = True
+        End If
 
 
         Dim outDir As String = PublicSettingsProperty.Settings.WavefrontPath
@@ -144,13 +148,25 @@ Public Class Converter
             Return Tuple.Create(0, _log)
         End If
 
+        ' Earlier outputs are set aside, so only files written by this run count as converted; a
+        ' set-aside file is put back where its conversion fails.
+        For Each outFile As String In outFiles
+            If File.Exists(outFile) Then
+                File.Delete(outFile & ".old")
+                File.Move(outFile, outFile & ".old")
+            End If
+        Next
+
         Dim logs As String = ""
 
         Try
             logs = Modeloptimizer.Manager.ConvertByFileExtension(inFiles, outFiles)
         Catch ex As Exception
             _log = ex.ToString()
-            Return Tuple.Create(0, _log)
+            For Each outFile As String In outFiles
+                If File.Exists(outFile & ".old") AndAlso Not File.Exists(outFile) Then File.Move(outFile & ".old", outFile)
+            Next
+            Return Tuple.Create(inFiles.Count, _log)
         End Try
 
 
@@ -158,11 +174,13 @@ Public Class Converter
         Dim succCount As Integer = 0
         'checking if result files exist. if not add to failedCount
         For Each resultFile As String In outFiles
-            ' Success is judged only by whether the .obj exists afterwards.
+            ' Success is judged by whether this run wrote the .obj.
             If (Not File.Exists(resultFile)) Then
+                If File.Exists(resultFile & ".old") Then File.Move(resultFile & ".old", resultFile)
                 logs &= vbCrLf & "failed: " & resultFile
                 failedCount += 1
             Else
+                File.Delete(resultFile & ".old")
                 succCount += 1
             End If
         Next
