@@ -33,6 +33,7 @@ Namespace Model.Materialflow.Networks
             Try
                 Me.Networks.Add(network)
             Catch ex As Exception
+                Throw
 
             End Try
 
