@@ -30,10 +30,9 @@ Public Class LayoutCamera : Inherits PositionLayoutObjectBase : Implements ICame
         ''' </remarks>
         Get
             If UseProxy Then
-                ' Rotation is cached as a whole number. CInt rounds half to even, so 0.785 is
-                ' stored as 1 and 2.5 as 2. Reading with a proxy casts it to ICameraProxy and
-                ' throws if it is anything else.
-                _rotation = CInt(CType(Proxy, ICameraProxy).Rotation)
+                ' Rotation is cached as read from the proxy. Reading with a proxy casts it to
+                ' ICameraProxy and throws if it is anything else.
+                _rotation = CType(Proxy, ICameraProxy).Rotation
             End If
             Return _rotation
         End Get
@@ -44,11 +43,11 @@ Public Class LayoutCamera : Inherits PositionLayoutObjectBase : Implements ICame
                 If Not TypeOf Proxy Is ICameraProxy Then Exit Property
                 CType(Proxy, ICameraProxy).Rotation = value
             End If
-            _rotation = CInt(value)
+            _rotation = value
         End Set
     End Property
     <DataMember(Name:="Rotation")>
-    Private _rotation As Int32
+    Private _rotation As Double
 
     ''' <summary>
     ''' Gets or sets the Pitch of the Valvato Vistable HiQVisio 3D camera
@@ -63,13 +62,12 @@ Public Class LayoutCamera : Inherits PositionLayoutObjectBase : Implements ICame
             Return _pitch
         End Get
         Set(value As Double)
-            ' Pitch never reaches a proxy and is rounded to a whole number, the same as
-            ' Rotation.
-            _pitch = CInt(value)
+            ' Pitch never reaches a proxy.
+            _pitch = value
         End Set
     End Property
     <DataMember(Name:="Pitch")>
-    Private _pitch As Int32
+    Private _pitch As Double
 
     Public Overrides Sub RetrieveLegacyDataFromProxy()
         MyBase.RetrieveLegacyDataFromProxy()
