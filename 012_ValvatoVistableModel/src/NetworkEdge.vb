@@ -7,7 +7,7 @@ Imports Valvato.Vistable.TypeLibrary.Exceptions
 ''' Class representing the edges in the Simulation worlds.
 ''' </summary>
 <DataContract(IsReference:=True, Name:="NetworkEdge")>
-<KnownType(GetType(PositionLayoutObjectBase))>
+<KnownType(GetType(PositionLayoutObjectBase)), KnownType(GetType(NetworkNode))>
 Public Class NetworkEdge : Inherits LayoutObjectBase : Implements IEdge
 
     ''' <summary>
@@ -31,12 +31,16 @@ Public Class NetworkEdge : Inherits LayoutObjectBase : Implements IEdge
 
 
     ''' <summary>
-    ''' No property here is a DataMember, so the data contract serializes none of them. The
+    ''' The four properties below are DataMembers, so the data contract serializes them. The
     ''' fixed contract name keeps the serialized type name independent of the class name.
     ''' </summary>
+    <DataMember()>
     Public Property Direction As EdgeDirections Implements IEdge.Direction
+    <DataMember()>
     Public Property NetworkName As String Implements IEdge.NetworkName
+    <DataMember()>
     Public Property Sink As INode Implements IEdge.Sink
+    <DataMember()>
     Public Property Source As INode Implements IEdge.Source
 
     Public ReadOnly Property SourceGuid As Guid Implements IEdge.SourceGuid
