@@ -20,9 +20,19 @@ Partial Public Class NetworkNode
         _networkName = ""
     End Sub
 
+    ' Holds the live layer while the node is serialized, so it can be put back afterwards.
+    Private _layerDuringSerialization As Object
+
     <OnSerializing()>
     Public Sub OnSerializing(context As StreamingContext)
+        _layerDuringSerialization = _layer
         _layer = ""
+    End Sub
+
+    <OnSerialized()>
+    Public Sub OnSerializedRestoreLayer(context As StreamingContext)
+        _layer = _layerDuringSerialization
+        _layerDuringSerialization = Nothing
     End Sub
 
     <Browsable(False)>
