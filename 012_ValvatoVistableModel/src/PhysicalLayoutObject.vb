@@ -228,7 +228,7 @@ Public Class PhysicalLayoutObject
 		Set(value As String)
             ' A whitespace-only name throws ArgumentException. The name is stored and sent to the
             ' proxy trimmed.
-            If String.IsNullOrWhiteSpace(value.Trim()) Then
+            If String.IsNullOrWhiteSpace(value) Then
                 Throw New ArgumentException("NamedType: non-empty/-whitespace string required for Name")
             End If
             _name = value.Trim()
