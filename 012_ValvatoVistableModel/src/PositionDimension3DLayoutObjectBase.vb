@@ -99,12 +99,15 @@ Public MustInherit Class PositionDimension3DLayoutObjectBase : Inherits Position
             Return _angle
         End Get
         Set(value As Double)
-            ' The cache is updated only after the proxy write succeeds. Any exception,
-            ' including one from a missing proxy, is swallowed and leaves the old angle.
+            ' The cache is updated only after the proxy write succeeds. Any exception from
+            ' the proxy write is passed on to the caller and leaves the old angle.
             Try
-                Proxy.Angle = value
+                If UseProxy Then
+                    Proxy.Angle = value
+                End If
                 _angle = value
             Catch ex As Exception
+                Throw
             End Try
         End Set
     End Property
@@ -264,7 +267,8 @@ Public MustInherit Class PositionDimension3DLayoutObjectBase : Inherits Position
         Set(value As Boolean?)
             _visible = value
             If UseProxy AndAlso Proxy IsNot Nothing Then
-                Proxy.Visible = value.Value
+                ' A Nothing flag is sent to the proxy as its default True, while the cache keeps Nothing.
+                Proxy.Visible = If(value, True)
             End If
         End Set
     End Property
