@@ -79,8 +79,8 @@ Public Class Layer
     End Sub
 
     Public Sub CalcFaceCount() Implements ILayer.CalcFaceCount
-        ' Recalculates only for a negative count; a new layer starts at 0, so it is skipped.
-        If _faceCount >= 0 Then
+        ' Recalculates only for a count of zero or less; a new layer starts at 0, so it is counted.
+        If _faceCount > 0 Then
             Exit Sub
         End If
         CalcSizeAndFaceCount()
@@ -92,7 +92,7 @@ Public Class Layer
         Dim cName(256) As String
         Dim i As Short
 
-        For i = 0 To sName.Length
+        For i = 0 To sName.Length - 1
             If sName.Chars(i) = ControlChars.NullChar Then Exit For
             cName(i) = sName.Chars(i)
         Next i
