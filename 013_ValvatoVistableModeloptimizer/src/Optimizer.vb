@@ -207,7 +207,7 @@ Public Class Optimizer
         For Each l As ILayer In Me._smallLayers
 
             i = i + 1
-            RaiseEvent UpdateStatus("", Math.Round(50 * (i) / _layers.Count))
+            RaiseEvent UpdateStatus("", Math.Round(50 * (i) / Me._smallLayers.Count))
 
             ' data3D holds one slot per host layer, so any small layers beyond that count stay
             ' uncoloured.
@@ -222,7 +222,7 @@ Public Class Optimizer
             ' overwritten.
             If l.MeshSize.X < _bounds.X * 0.0002 And (l.MeshSize.Y < _bounds.Y * 0.0002 Or l.MeshSize.Z < _bounds.Z * 0.0002) Then
                 ' do nothing
-            ElseIf l.MeshSize.Y < _bounds.Y * 0.0002 And l.MeshSize.Z < _bounds.Z Then
+            ElseIf l.MeshSize.Y < _bounds.Y * 0.0002 And l.MeshSize.Z < _bounds.Z * 0.0002 Then
                 ' do nothing
             ElseIf l.RGBSet Then
 
@@ -230,6 +230,9 @@ Public Class Optimizer
                 Transfer_Material_FromDll(i, data3D)
                 If Not l.RGBSet Then
                     l.ColorRGB = data3D(i).colorRGB
+                End If
+                If Not l.TransparencySet Then
+                    l.Transparency = data3D(i).transparency1
                 End If
                 data3D(i).colorRGB.red = 0
                 data3D(i).colorRGB.green = 0
@@ -414,7 +417,7 @@ Public Class Optimizer
                 End If
             End If
             'normal determination
-            If SizeOfLayer(l, _bounds) < value Then
+            If SizeOfLayer(l, _bounds) < value AndAlso Not selectedLayers.Contains(l) Then
                 If SizeOfLayer(l, _bounds) < 0.5 * value Then
                     'very small, irrespective of polygon count
                     If TotalPolygons < 20000 Then
