@@ -147,7 +147,7 @@ Public Class Reducer
                             PolyCountReducedForValueRequiredPercent = PolyCountReducedForValueRequiredPercent + WantFaceCount
                         ElseIf RelSize > 50 And FaceCount / OriginalFaceCount > 1 / _layers.Count Then
                             'smaller values
-                            If RelSize < 0.85 Then
+                            If RelSize * 0.01 < 0.85 Then
                                 If (1 / _layers.Count / (FaceCount / OriginalFaceCount) < 0.95) Then
                                     WantFaceCount = FaceCount * 0.95
                                 Else
@@ -233,6 +233,9 @@ Public Class Reducer
                     'reduce again
                     RaiseEvent UpdateStatus("reducing polygons [next round] ...", 0)
                     ReducePolygons(valueRequired, startPolygonCount, at3dData)
+                Else
+                    RaiseEvent UpdateStatus("reducing polygons: done.", 100)
+                    RaiseEvent Done()
                 End If
             End If
 
