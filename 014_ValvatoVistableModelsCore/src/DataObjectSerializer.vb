@@ -154,7 +154,7 @@ Public Class DataObjectSerializer
         For Each actualFormat As String In value.GetFormats(False)
             ' Any format whose name contains the expected name matches. The first match that
             ' yields a stream is returned, and Nothing if none does.
-            If actualFormat.Contains(expectedFormat) Then
+            If expectedFormat <> "" AndAlso actualFormat.Contains(expectedFormat) Then
 
                 Using oms As MemoryStream = value.GetData(actualFormat)
 
