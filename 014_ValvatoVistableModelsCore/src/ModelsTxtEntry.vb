@@ -217,13 +217,17 @@ Public Class ModelsTxtEntry
 
                     If entry Is Nothing OrElse entry.Attributes.Count = 0 OrElse entry.ExternalId = "" Then
                         _errors.Add("[ERROR] txt beschädigt: " & file)
-                    ElseIf setupOnly AndAlso Not (entry.IsPublished AndAlso entry.FullVersion) Then
+                    ElseIf setupOnly AndAlso Not (entry.Attributes.ContainsKey("State") AndAlso entry.Attributes.ContainsKey("FullVersion") AndAlso entry.IsPublished AndAlso entry.FullVersion) Then
                         Continue For
                     Else
                         ' The file name without extension must equal ExternalId. The ExternalId is
                         ' also the Integer key, so it must be numeric and unique across files.
                         If IO.Path.GetFileNameWithoutExtension(file) = entry.ExternalId Then
-                            dic.Add(entry.ExternalId, entry)
+                            Try
+                                dic.Add(entry.ExternalId, entry)
+                            Catch ex As Exception
+                                _errors.Add("[ERROR] " & file & " ExternalID ungültig oder doppelt: " & entry.ExternalId)
+                            End Try
                         Else
                             _errors.Add("[ERROR] " & file & " enthält falsche ExternalID: " & entry.ExternalId)
                         End If
