@@ -248,8 +248,13 @@ Public Class RepositoryProviderService
         ' The repository is removed first so that AddRepository's duplicate check does not
         ' return Nothing. Other instances are signalled only when the re-added repository is
         ' available.
+        Dim index As Integer = Repositories.IndexOf(repo)
         Repositories.Remove(repo)
-        If AddRepository(repo.BasePath).Available Then
+        Dim newRepo As IRepository = AddRepository(repo.BasePath)
+        If index >= 0 AndAlso newRepo IsNot Nothing Then
+            Repositories.Move(Repositories.IndexOf(newRepo), index)
+        End If
+        If newRepo.Available Then
             RaiseRepositoryChanged()
         End If
 
@@ -424,7 +429,7 @@ Public Class RepositoryProviderService
     Public Function DefaultRepository() As IRepository Implements IRepositoryProviderService.DefaultRepository
         ' Index 1 is the first configured path that AddRepository accepted, because index 0 is
         ' always the local repository.
-        If PublicSettingsProperty.Settings.ModelRepoPaths.Count = 0 Then
+        If PublicSettingsProperty.Settings.ModelRepoPaths.Count = 0 OrElse Repositories.Count < 2 Then
             Return Repositories.First
         Else
             Return Repositories(1)
@@ -943,7 +948,7 @@ Public Class RepositoryProviderService
     Public Async Sub LoadLostMasters()
         LoadAllMasters()
         Dim directories As String() = Directory.GetDirectories(LocalModelRepoPath)
-        Dim lostRepository As New Repository("C:\Users\devuser\Desktop\")
+        Dim lostRepository As New Repository(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) & "\")
         Dim lostLibrary As New Library(lostRepository)
         lostLibrary.FileName = "lost.library.xml"
         lostRepository.Libraries.Add(lostLibrary)
