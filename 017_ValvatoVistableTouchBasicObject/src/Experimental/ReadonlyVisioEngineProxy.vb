@@ -174,8 +174,12 @@ Namespace Experimental
             Else
                 ' The loop in GetPolygonPointsRelative reads rows 1 to RowCount - 2 of the first
                 ' geometry section, so a section with 6 rows yields 4 points. A shape with no
-                ' subshapes gives 0 only when it is Nothing itself.
-                Return GetPolygonShape(shp).RowCount(VisSectionIndices.visSectionFirstComponent) - 2
+                ' polygon subshape gives 0.
+                Dim polygonShape As Shape = GetPolygonShape(shp)
+                If (polygonShape Is Nothing) Then
+                    Return 0
+                End If
+                Return polygonShape.RowCount(VisSectionIndices.visSectionFirstComponent) - 2
             End If
         End Function
 
