@@ -21,7 +21,7 @@ Namespace LayoutObjectTypes
     <KnownType(GetType(FileAsset))>
     <KnownType(GetType(Polygon))>
     <KnownType(GetType(DxfObject))>
-    <KnownType(GetType(Image))>
+    <KnownType(GetType(LayoutCamera))>
     <KnownType(GetType(Measurement))>
     <KnownType(GetType(LayerForVisTableBasicObject))>
     Public Class BasicLayout
