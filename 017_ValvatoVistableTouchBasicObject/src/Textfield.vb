@@ -61,7 +61,7 @@ Public Class Textfield
                     Me.shp.Cells("Char.Size[1]").FormulaU = "=(" & Units.InternalScale.ToString & "/" & Units.InternalScale.ToString & ") * (ThePage!PageScale/ThePage!DrawingScale) * " & CStr(value / FontSizeScalar).Replace(",", ".")
                     Me.shp.UpdateAlignmentBox()
                 Catch ex As Exception
-
+                    Throw
                 End Try
             End If
         End Set
@@ -87,6 +87,7 @@ Public Class Textfield
                     Try
                         VisTableObjectServiceProvider.Text(shp) = value
                     Catch ex As Exception
+                        Throw
                     End Try
             End Select
         End Set
