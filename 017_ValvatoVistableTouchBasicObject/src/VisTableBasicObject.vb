@@ -90,6 +90,8 @@ Partial Public Class visTABLEBasicObject
     ''' MemoryCache.
     ''' </summary>
     Public Shared Sub ResetAttributeCaches()
+        If _cacheXMLAttributes IsNot Nothing Then _cacheXMLAttributes.Dispose()
+        If _cacheXMLAttribute IsNot Nothing Then _cacheXMLAttribute.Dispose()
         _cacheXMLAttributes = Nothing
         _cacheXMLAttribute = Nothing
     End Sub
@@ -578,9 +580,9 @@ Partial Public Class visTABLEBasicObject
     Private ReadOnly Property IsVisibleIn3D As Boolean Implements I3DProperties.IsVisibleIn3D
         Get
             If shp IsNot Nothing Then
-                ' Not on a Long is bitwise, so a stored "0" gives -1, which CBool reads as
-                ' True. The conversion from the cell text runs outside the Try.
-                Dim visibleValue As String = CStr(Not CLng(UserCell.UserCell.LeseNutzerZelle(shp, UserCellName(UserCells.HideIn3D), False, "0", False)))
+                ' A stored "0" reads as visible and any other number as hidden. The
+                ' conversion from the cell text runs outside the Try.
+                Dim visibleValue As String = CStr(CLng(UserCell.UserCell.LeseNutzerZelle(shp, UserCellName(UserCells.HideIn3D), False, "0", False)) = 0)
                 Try
                     Return CBool(visibleValue)
                 Catch ex As Exception
@@ -635,6 +637,8 @@ Partial Public Class visTABLEBasicObject
                 newMetaImage.Save(targetFullPath, System.Drawing.Imaging.ImageFormat.Png)
             Catch ex As Exception
                 Return False
+            Finally
+                newMetaImage.Dispose()
             End Try
             Return True
         Else
