@@ -17,6 +17,7 @@ Public Interface IMetaData
         ''' All parts start at 0, which the Major setter would reject, so a default instance reports
         ''' 0.0.000.
         ''' </summary>
+        <DataMember(Name:="Major")>
         Private _major As Int32 = 0
         Private _minor As Int32 = 0
         Private _build As Int32 = 0
@@ -53,7 +54,6 @@ Public Interface IMetaData
         End Sub
 
         ' Version
-        <DataMember(Name:="Major")>
         Public Property Major() As Int32
             Get
                 Return _major
