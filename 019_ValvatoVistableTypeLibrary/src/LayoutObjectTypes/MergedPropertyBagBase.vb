@@ -83,8 +83,8 @@ Namespace LayoutObjectTypes
 #End Region
 
         ''' <summary>
-        ''' MergedLayer sets this only when all layer names agree. From then on, every read returns
-        ''' it without looking at the objects again, and the Layer setter does not clear it.
+        ''' MergedLayer clears this on every read and sets it again only when all layer names
+        ''' agree, so it always reflects the objects' current layers.
         ''' </summary>
         Private _mergedLayer As ILayer = Nothing
 
@@ -443,9 +443,9 @@ Namespace LayoutObjectTypes
         ''' </summary>
         Public Property PosZ() As Integer Implements IMergedPropertyBag.PosZ
             Get
-                ' Read once from the bottom of the selection's Z bounding box and cached. Later
-                ' changes to the objects' heights do not update it.
-                If Not Me._posZ.HasValue Then _posZ = _selection.BoundingBoxZ().Bottom
+                ' Read from the bottom of the selection's Z bounding box on every call, so it
+                ' follows changes to the objects' heights.
+                _posZ = _selection.BoundingBoxZ().Bottom
 
                 Return Me._posZ.Value
             End Get
@@ -540,10 +540,14 @@ Namespace LayoutObjectTypes
         Private Function MergedAreaType() As String
 
             Dim areaTypeValue As String = Nothing
+            Dim areaTypeFound As Boolean = False
             For Each obj As ILayoutObject In _selection
                 Dim primitivespezial = TryCast(obj, IResourceType)
                 If primitivespezial IsNot Nothing Then
-                    If areaTypeValue Is Nothing Then areaTypeValue = primitivespezial.AreaType
+                    If Not areaTypeFound Then
+                        areaTypeValue = primitivespezial.AreaType
+                        areaTypeFound = True
+                    End If
                     ' String <> in Visual Basic treats Nothing and "" as equal, so those two area
                     ' types do not count as a difference.
                     If primitivespezial.AreaType <> areaTypeValue Then Return Nothing
@@ -554,7 +558,7 @@ Namespace LayoutObjectTypes
         End Function
 
         Private Function MergedLayer() As ILayer
-            If _mergedLayer IsNot Nothing Then Return _mergedLayer
+            _mergedLayer = Nothing
             ' "" marks "no name seen yet". Empty layer names ahead of the first named layer are
             ' not compared, but one after it counts as a difference.
             Dim layerName As String = ""
@@ -570,7 +574,7 @@ Namespace LayoutObjectTypes
                 End If
             Next
 
-            ' An empty selection also reaches this point and caches a layer with an empty name.
+            ' An empty selection also reaches this point and gives a layer with an empty name.
             _mergedLayer = New LayerImplementation(layerName)
 
             Return _mergedLayer
