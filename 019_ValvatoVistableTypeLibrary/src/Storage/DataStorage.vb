@@ -8,17 +8,19 @@ Namespace Storage
 
 
         ''' <summary>
-        ''' The old file is deleted before writing, so if serialization fails the previous contents
-        ''' are already gone.
+        ''' The data is written to a temporary file first; the old file is only replaced once
+        ''' serialization has completed.
         ''' </summary>
         Public Shared Sub Save(ByVal data As T, ByVal path As String)
+            Dim tempPath As String = path & ".tmp"
+            Dim serializer As New DataContractSerializer(GetType(T))
+            Using writer As XmlWriter = XmlWriter.Create(tempPath, New XmlWriterSettings() With {.Indent = True})
+                serializer.WriteObject(writer, data)
+            End Using
             If File.Exists(path) Then
                 File.Delete(path)
             End If
-            Dim serializer As New DataContractSerializer(GetType(T))
-            Using writer As XmlWriter = XmlWriter.Create(path, New XmlWriterSettings() With {.Indent = True})
-                serializer.WriteObject(writer, data)
-            End Using
+            File.Move(tempPath, path)
         End Sub
 
         ''' <summary>
