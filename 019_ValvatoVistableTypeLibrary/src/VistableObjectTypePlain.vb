@@ -84,6 +84,7 @@ Public NotInheritable Class VistableObjectTypePlain
             list.Add(LEGACYCADREEMBEDDED)
             list.Add(LEGACYCADFAILBACKPICTURE)
             list.Add(PREVIEWPULK)
+            list.Add(SIGN)
             Return list.ToArray
         End Get
     End Property
