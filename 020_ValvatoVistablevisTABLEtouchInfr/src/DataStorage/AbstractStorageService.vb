@@ -71,7 +71,7 @@ Namespace DataStorage
             Get
                 ' An empty own path means the manager's current path is used, or "" when there is
                 ' no manager.
-                If _pathToTemporaryFiles.Length < 1 Then
+                If String.IsNullOrEmpty(_pathToTemporaryFiles) Then
                     If _storageManager IsNot Nothing Then
                         Return _storageManager.PathToTemporaryFiles
                     Else
