@@ -9,20 +9,23 @@ Namespace DataStorage
 #Region "Methods"
 
         ''' <summary>
-        ''' Any existing file is deleted before writing, so a failure while writing leaves no file
-        ''' at the path.
+        ''' The data is written to a temporary file first; any existing file is replaced only
+        ''' after writing completes, so a failure while writing leaves the existing file intact.
         ''' </summary>
         Friend Shared Sub Save(data As T, path As String)
+            Dim tempPath As String = path & ".tmp"
+
+            Dim serializer As New DataContractSerializer(GetType(T))
+
+            Using writer As XmlWriter = XmlWriter.Create(tempPath, New XmlWriterSettings With {.Indent = True})
+                serializer.WriteObject(writer, data)
+            End Using
+
             '' Set File to FileMode.Create
             If File.Exists(path) Then
                 File.Delete(path)
             End If
-
-            Dim serializer As New DataContractSerializer(GetType(T))
-
-            Using writer As XmlWriter = XmlWriter.Create(path, New XmlWriterSettings With {.Indent = True})
-                serializer.WriteObject(writer, data)
-            End Using
+            File.Move(tempPath, path)
         End Sub
 
         Friend Shared Function Load(path As String) As T
