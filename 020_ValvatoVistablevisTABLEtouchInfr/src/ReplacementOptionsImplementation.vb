@@ -25,8 +25,7 @@ Public Class ReplacementOptionsImplementation
         ' Passing Nothing yields an instance with all defaults instead of an exception.
         If options IsNot Nothing Then
             With options
-                ' Each property needs its own line here. NameOfFirstItemInShapeStore has none, so
-                ' a copy keeps it empty.
+                ' Each property needs its own line here.
                 Me.AdaptSize = .AdaptSize
                 Me.IsAdaptSizeEnabled = .IsAdaptSizeEnabled
                 Me.IsKeepNameAvailable = .IsKeepNameAvailable
@@ -34,6 +33,7 @@ Public Class ReplacementOptionsImplementation
                 Me.IsMergeToOneEnabled = .IsMergeToOneEnabled
                 Me.KeepName = .KeepName
                 Me.MergeToOne = .MergeToOne
+                Me.NameOfFirstItemInShapeStore = .NameOfFirstItemInShapeStore
                 Me.ShapeStoreCount = .ShapeStoreCount
                 Me.ShapeStoreCountSingleObject = .ShapeStoreCountSingleObject
             End With
