@@ -403,7 +403,9 @@ Partial Public Class Converter
                         ' A preview.jpg is dropped from the archive when IsBlack reports it as
                         ' black. Any other preview file is kept.
                         If System.IO.Path.GetFileName(file) = "preview.jpg" Then
-                            Return IsBlack(New Bitmap(file))
+                            Using previewBitmap As New Bitmap(file)
+                                Return IsBlack(previewBitmap)
+                            End Using
                         End If
                         Return False
                 End Select
