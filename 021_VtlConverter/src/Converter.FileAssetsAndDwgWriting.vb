@@ -60,7 +60,7 @@ Partial Public Class Converter
                                 Catch ex As Exception
                                     problem = ex.Message
                                 End Try
-                                If layerset.LayerCount > 0 Then
+                                If layerset IsNot Nothing AndAlso layerset.LayerCount > 0 Then
                                     Log($"{fa.Path} extracted: {layerset.LayerCount} layers, {layerset.LineCount} lines")
                                     ' write dxf
                                     Dim model As New devDept.Eyeshot.Model
