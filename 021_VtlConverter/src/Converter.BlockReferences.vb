@@ -283,8 +283,6 @@ Partial Public Class Converter
 
         For Each lo As TextField In layoutObjects
 
-            AddToValidLayoutObjects(lo)
-
             Dim textLo As ITextField = lo
             Dim loPos As IPositionType = lo.AsPositionType
             Dim loDim As IDimensionType = lo.AsDimensionType
@@ -295,6 +293,7 @@ Partial Public Class Converter
                 Continue For
             End If
 
+            AddToValidLayoutObjects(lo)
             Dim block As Block = blockBuilder.GetTextBlock(lo.Guid.ToString, textLo.Text, loDim.Width, Color.Black, fontSizes(lo.Guid), vpl)
             vpl.Blocks.Add(block)
 
@@ -302,7 +301,7 @@ Partial Public Class Converter
 
             InsertBlockRefPrepare(lo, br, vpl, lo.Layer.Name)
 
-            br.ColorMethod = colorMethodType.byLayer
+            br.ColorMethod = colorMethodType.byEntity
             br.Color = HexToColor(lo.Color2D)
 
             blockrefs.Add(br)
