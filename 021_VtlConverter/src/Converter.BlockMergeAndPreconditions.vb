@@ -51,7 +51,7 @@ Partial Public Class Converter
         'replacing block references for dxf objects
         Dim vpl2 = New Model
         ' Block references added below go into this copy, not into vpl. The copy is shared by all
-        ' iterations, so each written file also holds references added for earlier objects.
+        ' iterations; each reference is removed again once its file has been written.
         vpl.CopyTo(vpl2, True)
         For Each dxfEntry In restoreFromShape
 
@@ -102,10 +102,13 @@ Partial Public Class Converter
             Try
                 writer.DoWork()
             Catch ex As Exception
-
+                Log(ex.ToString)
+                Continue For
+            Finally
+                vpl2.Entities.Remove(br)
             End Try
 
-            ' Write errors are not passed on, so success is judged only by the file existing.
+            ' A failed write skips the object; otherwise success is judged by the file existing.
             If (File.Exists(dxfFile)) Then
                 ' The file list is replaced by a single entry for the dxf path.
                 dxfEntry.Value.Files.Clear()
