@@ -193,6 +193,7 @@ Partial Public Class Converter
         ' are not reused.
         _dictResults.Clear()
         _dictShapes.Clear()
+        Try
         vApp.Documents.OpenEx(vsd, VisOpenSaveArgs.visOpenDontList Or VisOpenSaveArgs.visOpenMacrosDisabled)
 
         ' Only the active page is converted.
@@ -345,8 +346,10 @@ Partial Public Class Converter
         vectorShapeBlocks.AddRange(ExportShapesToNamedBlocks(restoreDxfFromShape.Keys.ToList, pg))
 
 
-        ResetVisio()
         Return vectorShapeBlocks
+        Finally
+            ResetVisio()
+        End Try
     End Function
 
     Private Sub ResetVisio()
