@@ -31,6 +31,22 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub DecompressArchiveWithFolderEntries()
+        Dim archive = Path.Combine(dir, "f.zip")
+        Using z = Compression.ZipFile.Open(archive, Compression.ZipArchiveMode.Create)
+            z.CreateEntry("sub/")
+            Using w As New StreamWriter(z.CreateEntry("sub/c.txt").Open())
+                w.Write("gamma")
+            End Using
+        End Using
+        Assert.True(Zip.DecompressFile(archive, Path.Combine(dir, "all")))
+        Assert.Equal("gamma", System.IO.File.ReadAllText(Path.Combine(dir, "all", "sub", "c.txt")))
+        Assert.True(Zip.DecompressOneEntry(archive, Path.Combine(dir, "one"), "sub/c.txt"))
+        Assert.True(System.IO.File.Exists(Path.Combine(dir, "one", "sub", "c.txt")))
+        Assert.False(Zip.DecompressOneEntry(archive, Path.Combine(dir, "one"), "none.txt"))
+    End Sub
+
+    <Fact>
     Public Sub VerifyArchiveRejectsMissingAndBrokenFiles()
         Assert.Equal("file is empty or was not found", Zip.VerifyArchive(Path.Combine(dir, "none.zip"), False))
         System.IO.File.WriteAllText(Path.Combine(dir, "bad.zip"), "no zip")
