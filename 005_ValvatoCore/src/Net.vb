@@ -117,7 +117,7 @@ Public NotInheritable Class Net
                             ' CredUIConfirmCredentials.
                             Dim flags = CREDUI_FLAGS.PERSIST Or CREDUI_FLAGS.EXPECT_CONFIRMATION Or CREDUI_FLAGS.GENERIC_CREDENTIALS
 
-                            CredUIPromptForCredentials(credui,
+                            If CredUIPromptForCredentials(credui,
                                                        proxySplit,
                                                        IntPtr.Zero,
                                                        0,
@@ -126,7 +126,7 @@ Public NotInheritable Class Net
                                                        password,
                                                        100,
                                                        save,
-                                                       flags)
+                                                       flags) <> CredUIReturnCodes.NO_ERROR Then Throw New Exception(hwresponse.StatusCode.ToString() & ": ", ex)
 
                             Try
                                 ' The old request is dropped before a new one is built. Errors
@@ -236,7 +236,7 @@ Public NotInheritable Class Net
                             Dim password As New StringBuilder(100)
                             Dim save As Boolean = False
                             Dim flags = CREDUI_FLAGS.PERSIST Or CREDUI_FLAGS.EXPECT_CONFIRMATION Or CREDUI_FLAGS.GENERIC_CREDENTIALS
-                            CredUIPromptForCredentials(credui,
+                            If CredUIPromptForCredentials(credui,
                                                        proxySplit,
                                                        IntPtr.Zero,
                                                        0,
@@ -245,7 +245,7 @@ Public NotInheritable Class Net
                                                        password,
                                                        100,
                                                        save,
-                                                       flags)
+                                                       flags) <> CredUIReturnCodes.NO_ERROR Then Return Nothing
 
                             ' and start again
                             hwrequest = DirectCast(HttpWebRequest.Create(strURL), HttpWebRequest)
@@ -431,6 +431,7 @@ Public NotInheritable Class Net
         End While
 
 
+        hwresponse.Close()
         ' The returned proxy carries the credentials entered in the dialog, so callers can reuse
         ' it for later requests.
         Return hwrequest.Proxy
