@@ -900,12 +900,12 @@ Public Class Importer
 
             'lokalisierung
             If rowDTO.TransportationType = "N/A" Then
-                ' "N/A" gets display texts for both supported languages, and the current culture
+                ' "N/A" gets display texts for both supported languages, and the display culture
                 ' only decides which one is the primary text. Add throws on a duplicate key, and
                 ' that is ignored.
                 Dim ourCulture As CultureInfo
                 Try
-                    ourCulture = System.Threading.Thread.CurrentThread.CurrentCulture
+                    ourCulture = PublicSettingsProperty.Settings.CultureInfo
                 Catch ex As Exception
                     ourCulture = New CultureInfo("en-US", False)
                 End Try
