@@ -73,6 +73,21 @@ Public Class LogixModelTests
     End Sub
 
     <Fact>
+    Public Sub LegacyDocument_LineWithoutTransportsLoads_AndUnmatchedTypesShareOneUnknown()
+        Dim doc = NewService().Document
+        Dim pl = AddLine(doc)
+        For Each t In pl.Transports
+            t.Type = Valvato.Vistable.Infrastructure.Transportation.TransportationTypeEnum.CustomTransport
+            t.TransportType = Nothing
+        Next
+        doc.ProductionProgram.TransportTypeList.Clear()
+        doc.ProductionProgram.ProductLines.Add(New ProductLine With {.Document = doc, .Name = "Empty", .Transports = Nothing})
+        doc.InitAfterDeserialized()
+        Assert.Equal(1, doc.ProductionProgram.TransportTypeList.Where(Function(x) x.Identifier = "Unknown").Count())
+        Assert.Contains("Empty[Op=0 ; T=0]", doc.ContentDetails)
+    End Sub
+
+    <Fact>
     Public Sub Transport_QuantityIsCalculatedUnlessSetByHand_AndOperationsKnowNeighbours()
         Dim doc = NewService().Document
         Dim pl = AddLine(doc)
@@ -150,6 +165,26 @@ Public Class LogixModelTests
     End Sub
 
     <Fact>
+    Public Sub UndoRedo_NestedChangeSetsCloseAsOneStep()
+        Dim doc = NewService().Document
+        Dim pl = AddLine(doc)
+        doc.UndoRedoJournal.BeginChangeSet()
+        doc.UndoRedoJournal.BeginChangeSet()
+        pl.Quantity = 5
+        doc.UndoRedoJournal.EndChangeSet()
+        doc.UndoRedoJournal.EndChangeSet()
+        doc.UndoRedoJournal.Undo(1)
+        Assert.Equal(100, pl.Quantity)
+    End Sub
+
+    <Fact>
+    Public Sub TransportType_ShowsDisplayNameSetUnderAnotherThreadCulture()
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Dim agv As New TransportType("AGV") With {.HumanReadableIdentifier = "Shuttle"}
+        Assert.Equal("Shuttle", agv.HumanReadableIdentifier)
+    End Sub
+
+    <Fact>
     Public Sub ImportTable_ReadsCsvWithWeightHeaderAndNamesBadRow()
         Dim doc = NewService().Document
         Dim file = Path.Combine(dir, "flow.csv")
@@ -210,6 +245,21 @@ Public Class LogixModelTests
         Assert.Equal(2, line.Transports.Count)
         Assert.Equal(7.0, line.Transports(1).Quantity, 6)
         Assert.Contains("2" & Localization.Strings.ImportXlsxDatasetFound & "0", log)
+    End Sub
+
+    <Fact>
+    Public Sub ImportFoG_SumsRowsThatNameTheTypeByItsDisplayText()
+        Dim book As New ExcelWorkbook()
+        book.Worksheets.Add(New ExcelSheet With {.SheetName = Exporter.ProductionProgramSheetName})
+        Dim flows As New ExcelSheet With {.SheetName = Exporter.DataSheetName}
+        flows.DataRows.Add(ExcelCell.FromString({"Saw", "Drill", "A", "B", "P", "Part", "Box", "1", "1", "1", "", "2", "forklift"}))
+        flows.DataRows.Add(ExcelCell.FromString({"Saw", "Drill", "A", "B", "P", "Part", "Box", "1", "1", "1", "", "3", "forklift"}))
+        book.Worksheets.Add(flows)
+        Dim file = Path.Combine(dir, "twice.xlsx")
+        Call New ExcelExporter().WriteExcelFile(file, book)
+        Dim doc = NewService().Document
+        doc.ImportFoG(file, Nothing)
+        Assert.Equal(5.0, doc.ProductionProgram.ProductLines.Single().Transports.Single().Quantity)
     End Sub
 
     <Fact>
