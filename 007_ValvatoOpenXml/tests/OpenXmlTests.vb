@@ -39,4 +39,13 @@ Public Class OpenXmlTests
         Assert.Equal(2, noHeader.DataRows.Count)
     End Sub
 
+    <Fact>
+    Public Sub WriteCsvQuotesValuesWithDelimiterOrQuote()
+        Dim sheet As New ExcelSheet With {.Headers = New List(Of String) From {"name", "qty"}}
+        sheet.DataRows.Add(ExcelCell.FromString({"Box; large ""XL""", "2"}))
+        Dim file = Path.Combine(dir, "quoted.csv")
+        Call New ExcelExporter().WriteCsvFile(file, sheet)
+        Assert.Equal({"Box; large ""XL""", "2"}, New ExcelImporter().ReadCsvFile(file).DataRows.Single.Select(Function(c) c.Value).ToArray)
+    End Sub
+
 End Class
