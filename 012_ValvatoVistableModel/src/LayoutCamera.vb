@@ -72,7 +72,7 @@ Public Class LayoutCamera : Inherits PositionLayoutObjectBase : Implements ICame
     Public Overrides Sub RetrieveLegacyDataFromProxy()
         MyBase.RetrieveLegacyDataFromProxy()
         ' Pitch is overwritten unconditionally from the legacy proxy, with no unset check.
-        _pitch = CInt(CType(Proxy, ILegacyVisioProxy).Pitch)
+        _pitch = CType(Proxy, ILegacyVisioProxy).Pitch
     End Sub
 
 End Class
