@@ -150,4 +150,24 @@ Public Class ModelTests
         IO.File.Delete(file)
     End Sub
 
+    <Fact>
+    Public Sub SavedLayoutKeepsEdgeEndsCameraRotationAndNodeLayer()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
+        Dim dto As New LayoutDTO(file)
+        Dim a As New NetworkNode(Guid.NewGuid(), "KNOTEN") With {.Layer = New LayerImplementation("Netz")}
+        Dim b As New NetworkNode(Guid.NewGuid(), "KNOTEN")
+        dto.Objects.Add(New NetworkEdge(a, b, "N1", Guid.NewGuid(), "KANTE"))
+        dto.Objects.Add(New LayoutCamera() With {.Rotation = Math.PI / 4})
+        dto.Save()
+        Assert.Equal("Netz", a.Layer.Name)
+        Dim back As New LayoutDTO(file)
+        back.Load()
+        back.Save()
+        Dim edge = back.Objects.OfType(Of NetworkEdge).Single()
+        Assert.Equal({a.Guid, b.Guid}, {edge.SourceGuid, edge.TargetGuid})
+        Assert.Equal(a.Guid, CType(edge.CopyToNew(), NetworkEdge).SourceGuid)
+        Assert.Equal(Math.PI / 4, back.Objects.OfType(Of LayoutCamera).Single().Rotation)
+        IO.File.Delete(file)
+    End Sub
+
 End Class
