@@ -170,4 +170,12 @@ Public Class ModelTests
         IO.File.Delete(file)
     End Sub
 
+    <Fact>
+    Public Sub AngleSetWithoutProxyAndVisibleUnsetWithProxy()
+        Dim lo As New PhysicalLayoutObject(Guid.NewGuid(), "Unbekannt") With {.Angle = 90}
+        Assert.Equal(90.0, lo.Angle)
+        Dim withProxy As New PhysicalLayoutObject(New ShapeProxy()) With {.Visible = Nothing}
+        Assert.Null(withProxy.Visible)
+    End Sub
+
 End Class
