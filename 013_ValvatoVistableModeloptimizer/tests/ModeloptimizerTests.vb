@@ -98,4 +98,17 @@ Public Class ModeloptimizerTests
         Assert.InRange(reported, 1, 499)
     End Sub
 
+    <Fact>
+    Public Sub LowOptimizationReportsDoneWhenOneRoundReachesItsTarget()
+        ' A dense 2 x 2 x 2 part of 500 faces in a sparse 100 x 100 x 100 hall.
+        Dim faces = String.Concat(Enumerable.Repeat("0 1 2 -1 ", 500))
+        Dim data = Load(Write("d.wrl", "DEF Hall Shape { geometry IndexedFaceSet { coord Coordinate { point [ 0 0 0, 100 0 0, 0 100 0, 100 100 100 ] } coordIndex [ 0 1 2 -1 1 2 3 -1 ] } }" & vbLf &
+            "DEF Part Shape { geometry IndexedFaceSet { coord Coordinate { point [ 49 49 49, 51 49 49, 49 51 51 ] } coordIndex [ " & faces & "] } }"))
+        Dim manager As New Manager
+        Dim reported As Long = -1
+        AddHandler manager.Done, Sub(count) reported = count
+        manager.PerformOptimization(TypeLibrary.Compression.low, data)
+        Assert.Equal(Manager.PolygonCount, reported)
+    End Sub
+
 End Class
