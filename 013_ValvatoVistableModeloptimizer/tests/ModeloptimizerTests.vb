@@ -50,6 +50,10 @@ Public Class ModeloptimizerTests
         Dim missing = Converter.GetInstance.ConvertFiles(New List(Of String) From {Path.Combine(dir, "none.wrl")})
         Assert.Equal(1, missing.Item1)
         Assert.Contains("failed: ", missing.Item2)
+        ' An input that fails while its .obj from an earlier run is still there counts as failed as well.
+        System.IO.File.Delete(b)
+        Assert.Equal(1, Converter.GetInstance.ConvertFiles(New List(Of String) From {b}).Item1)
+        Assert.Contains("o Other", System.IO.File.ReadAllLines(Path.Combine(dir, "obj", "b.obj")))
     End Sub
 
     <Fact>
