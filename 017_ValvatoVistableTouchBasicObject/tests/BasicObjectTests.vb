@@ -64,6 +64,15 @@ Public Class BasicObjectTests
     End Sub
 
     <Fact>
+    Public Sub ProxyReadsAShapeHiddenIn3DWithoutPolygon()
+        Dim page = OpenPage(ShapeXml(1, 1, "1", "1", UserXml(UserCells.HideIn3D, "1")))
+        Dim proxy As TypeLibrary.ILegacyVisioProxy = New Experimental.ReadonlyVisioEngineProxy(New visTABLEBasicObject(page.Shapes(1)))
+
+        Assert.False(proxy.Visible3D)
+        Assert.Empty(proxy.VerticesRelative)
+    End Sub
+
+    <Fact>
     Public Sub PictureCellIsWrittenToAFile()
         Dim data As Byte() = {1, 2, 3, 4}
         Dim page = OpenPage(ShapeXml(1, 1, "1", "1", UserXml(UserCells.PictureData, """" & Convert.ToBase64String(data) & """")))
