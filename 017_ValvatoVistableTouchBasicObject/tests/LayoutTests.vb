@@ -57,6 +57,17 @@ Public Class LayoutTests
     End Sub
 
     <Fact>
+    Public Sub LayoutWithACameraIsSavedAndLoaded()
+        Dim layout As New BasicLayout(IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())).FullName)
+        layout.Load()
+        layout.Objects.Add(New LayoutCamera())
+        layout.Save()
+
+        layout.Load()
+        Assert.IsType(Of LayoutCamera)(layout.Objects.Single())
+    End Sub
+
+    <Fact>
     Public Sub OldLayoutWithAttributesLoads()
         Dim dir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
         Dim layout As New BasicLayout(dir)
