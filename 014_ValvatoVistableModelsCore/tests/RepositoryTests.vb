@@ -86,6 +86,17 @@ Public Class RepositoryTests
     End Sub
 
     <Fact>
+    Public Sub RefreshKeepsTheLocalRepositoryFirst()
+        Dim rps As New RepositoryProviderService()
+        Try
+            rps.RefreshRepository(rps.Repositories.First())
+            Assert.Equal(local, rps.Repositories.First().BasePath)
+        Finally
+            rps.StopService()
+        End Try
+    End Sub
+
+    <Fact>
     Public Async Function ExportsAndImportsCatalogAndMaster() As Task
         Dim rps As New RepositoryProviderService()
         Try
@@ -156,6 +167,18 @@ Public Class FileTests
         Assert.True(m.IsCollisionObject)
         Assert.Throws(Of Exception)(Function() ModelsTxtEntry.BuildMaster(ModelsTxtEntry.GetEntryFromTxtLine("ID=1;ObjectType=Rakete")))
         Assert.Throws(Of MissingMemberException)(Function() ModelsTxtEntry.GetEntryFromTxtLine("ID=1").IsPublished)
+    End Function
+
+    <Fact>
+    Public Async Function FaultyDescriptionsDoNotStopTheLoad() As Task
+        Dim dir = TestEnv.NewDir("txt")
+        Dim good = Path.Combine(dir, "1.txt"), noState = Path.Combine(dir, "2.txt"), twice = Path.Combine(TestEnv.NewDir("txt"), "1.txt")
+        File.WriteAllText(good, "ID=1;State=veröffentlicht;FullVersion=ja", Encoding.Default)
+        File.WriteAllText(noState, "ID=2;FullVersion=ja", Encoding.Default)
+        File.WriteAllText(twice, "ID=1;State=veröffentlicht;FullVersion=ja", Encoding.Default)
+
+        Assert.Equal({1}, (Await ModelsTxtEntry.GetmodTxtEntriesAsync({good, noState, twice})).Keys)
+        Assert.Single(ModelsTxtEntry.Errors)
     End Function
 
     <Fact>
