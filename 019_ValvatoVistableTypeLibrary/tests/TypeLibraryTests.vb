@@ -88,6 +88,39 @@ Public Class TypeLibraryTests
     End Sub
 
     <Fact>
+    Public Sub MergedPropertyBagFollowsTheObjects()
+        Dim a As New Master(Guid.NewGuid(), "Flaeche") With {.Layer = New LayerImplementation("Objekte")}
+        Dim b As New Master(Guid.NewGuid(), "Flaeche") With {.Layer = New LayerImplementation("Objekte"), .AreaType = "Lager"}
+        Dim sel As New MasterSelection()
+        sel.Add(a)
+        sel.Add(b)
+        Dim bag = sel.MergedPropertyBag
+        Assert.Null(bag.AreaType)
+        Assert.Equal("Objekte", bag.Layer.Name)
+        bag.Layer = New LayerImplementation("Halle")
+        Assert.Equal("Halle", bag.Layer.Name)
+    End Sub
+
+    <Fact>
+    Public Sub DataStorageKeepsTheOldFileWhenSaveFails()
+        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
+        DataStorage(Of Object).Save("kept", file)
+        Assert.ThrowsAny(Of Exception)(Sub() DataStorage(Of Object).Save(New Version(1, 0), file))
+        Assert.Equal("kept", DataStorage(Of Object).Load(file))
+    End Sub
+
+    <Fact>
+    Public Sub MetaDataWithUnsetVersionReadsBack()
+        Dim serializer As New Runtime.Serialization.DataContractSerializer(GetType(LayoutDocument.MetaData))
+        Dim ms As New MemoryStream()
+        serializer.WriteObject(ms, New LayoutDocument.MetaData With {.Version = New LayoutDocument.IMetaData.VersionClass(), .Title = "Plan"})
+        ms.Position = 0
+        Dim back = CType(serializer.ReadObject(ms), LayoutDocument.MetaData)
+        Assert.Equal("Plan", back.Title)
+        Assert.Equal(0, back.Version.Major)
+    End Sub
+
+    <Fact>
     Public Sub FileAssetGetAssetSkipsBlankPaths()
         Dim m As New Master(Guid.NewGuid(), "Unbekannt")
         m.Files.Add(New FileAsset(" ") With {.Type = FileAssetTypes.Image})
