@@ -8,6 +8,7 @@ Imports Valvato.Vistable.visTABLEtouch.Infrastructure.DataStorage
 Public Class Notes
     Inherits DataStorageBase
     <DataMember> Public Property Text As String
+    <DataMember> Public Property Tag As Object
 End Class
 
 ''' <summary>A concrete storage service, as the host program registers one.</summary>
@@ -64,6 +65,17 @@ Public Class InfrastructureTests
         Assert.Same(substitute, loading.CatchedExceptions.Exceptions.Single().Item2)
         service.Data = Nothing
         Assert.False(saving.Serialize())
+    End Sub
+
+    <Fact>
+    Public Sub StorageService_FailedSaveKeepsTheSavedFile()
+        Dim manager As New Manager With {.PathToTemporaryFiles = dir}
+        Dim service As IStorageService(Of Notes) = New NotesService(manager) With {.PathToTemporaryFiles = Nothing}
+        Assert.True(service.Serialize(New Notes With {.Text = "hello"}))
+        Assert.False(service.Serialize(New Notes With {.Text = "lost", .Tag = New Action(AddressOf Console.WriteLine)}))
+        Dim back As Notes = Nothing
+        Assert.True(service.Deserialize(back))
+        Assert.Equal("hello", back.Text)
     End Sub
 
     <Fact>
