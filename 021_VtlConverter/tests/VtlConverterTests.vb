@@ -248,6 +248,18 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub CreateBlockRefsForTexts_SkipsATextWithoutFontSizeAndDrawsTheOtherInItsOwnColour()
+        Dim c As New Converter, m As New devDept.Eyeshot.Model
+        Dim red As New TextField(gText) With {.Text = "Halle 1", .Color2D = "#FFFF0000", .Layer = New LayerImplementation("Beschriftung")}
+        Dim unsized As New TextField(gDim) With {.Text = "Lager", .Layer = New LayerImplementation("Beschriftung")}
+        Invoke(c, "CreateBlockRefsForTexts", New List(Of TextField) From {red, unsized}, m, New BlockBuilderService, New Dictionary(Of Guid, Double) From {{gText, 300}, {gDim, 0}})
+        Assert.Equal({gText}, c.ValidLayoutObjects.Keys) ' a valid object without reference would fail the DWG's sync check
+        Dim br = m.Entities.OfType(Of BlockReference).Single
+        Assert.Equal(colorMethodType.byEntity, br.ColorMethod)
+        Assert.Equal(Drawing.Color.Red.ToArgb, br.Color.ToArgb)
+    End Sub
+
+    <Fact>
     Public Sub WRL2Parser_ReadsLayersAndLinesOfLineSets()
         Dim wrl = Path.Combine(_dir, "a.wrl")
         File.WriteAllText(wrl, "#VRML V2.0 utf8" & vbLf & "DEF Kontur Shape { appearance Appearance { material Material { emissiveColor 1 0 0 } }" & vbLf &
