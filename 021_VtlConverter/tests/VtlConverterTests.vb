@@ -260,6 +260,19 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub ValidateFileAssets_SkipsADxfWhoseWrlCannotBeRead()
+        Dim c As New Converter, master = Guid.NewGuid
+        Dim wrl = Path.Combine(_dir, "masters", master.ToString, "plan.wrl")
+        Directory.CreateDirectory(Path.GetDirectoryName(wrl))
+        File.WriteAllText(wrl, "Shape { geometry IndexedLineSet { coord Coordinate { point [ 0 0 0, 1.5x 0 0 ] } coordIndex [ 0, 1, -1 ] } }")
+        Dim dxf As New Valvato.Vistable.Model.DxfObject(gArea, New Cartesian3Dimension(1000, 500, 0)) With {.MasterId = master}
+        dxf.Files.Add(New FileAsset("plan.wrl"))
+        Invoke(c, "ValidateFileAssets", Nothing, _dir, New List(Of LayoutObjectTypes.ILayoutObject) From {dxf},
+               New Dictionary(Of Guid, LayoutObjectTypes.IDxfObject), New Dictionary(Of Guid, LayoutObjectTypes.IPhysicalLayoutObject))
+        Assert.Empty(c.ValidLayoutObjects)
+    End Sub
+
+    <Fact>
     Public Sub WRL2Parser_ReadsLayersAndLinesOfLineSets()
         Dim wrl = Path.Combine(_dir, "a.wrl")
         File.WriteAllText(wrl, "#VRML V2.0 utf8" & vbLf & "DEF Kontur Shape { appearance Appearance { material Material { emissiveColor 1 0 0 } }" & vbLf &
