@@ -273,6 +273,23 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub RestoreDxfObjects_WritesEachFileWithOnlyItsOwnReference()
+        Dim c As New Converter, m As New devDept.Eyeshot.Model
+        Dim restore As New Dictionary(Of Guid, LayoutObjectTypes.IDxfObject)
+        For Each g In {gArea, gMachine}
+            Dim blk As New devDept.Eyeshot.Block(g.ToString.Substring(0, 30))
+            blk.Entities.Add(New Line(New Point3D(0, 0, 0), New Point3D(1000, 500, 0)))
+            m.Blocks.Add(blk)
+            Dim dxf = CType(Obj(New Valvato.Vistable.Model.DxfObject(g, New Cartesian3Dimension(1000, 500, 0)), "CAD"), Valvato.Vistable.Model.DxfObject)
+            dxf.MasterId = g : dxf.Width = 1000 : dxf.Length = 500
+            dxf.Files.Add(New FileAsset("plan.dxf"))
+            restore.Add(g, dxf)
+        Next
+        Invoke(c, "RestoreDxfObjects", restore, _dir, New BlockBuilderService, m)
+        Assert.DoesNotContain(gArea.ToString.Substring(0, 30), File.ReadAllText(Path.Combine(_dir, "masters", gMachine.ToString, "plan.dxf")))
+    End Sub
+
+    <Fact>
     Public Sub WRL2Parser_ReadsLayersAndLinesOfLineSets()
         Dim wrl = Path.Combine(_dir, "a.wrl")
         File.WriteAllText(wrl, "#VRML V2.0 utf8" & vbLf & "DEF Kontur Shape { appearance Appearance { material Material { emissiveColor 1 0 0 } }" & vbLf &
