@@ -50,6 +50,10 @@ Public Class ModeloptimizerTests
         Dim missing = Converter.GetInstance.ConvertFiles(New List(Of String) From {Path.Combine(dir, "none.wrl")})
         Assert.Equal(1, missing.Item1)
         Assert.Contains("failed: ", missing.Item2)
+        ' An input that fails while its .obj from an earlier run is still there counts as failed as well.
+        System.IO.File.Delete(b)
+        Assert.Equal(1, Converter.GetInstance.ConvertFiles(New List(Of String) From {b}).Item1)
+        Assert.Contains("o Other", System.IO.File.ReadAllLines(Path.Combine(dir, "obj", "b.obj")))
     End Sub
 
     <Fact>
@@ -96,6 +100,19 @@ Public Class ModeloptimizerTests
         Assert.Equal({"Body"}, Manager.Layers.Select(Function(l) l.Name.TrimEnd(ChrW(0))))
         Assert.Equal(Manager.PolygonCount, reported)
         Assert.InRange(reported, 1, 499)
+    End Sub
+
+    <Fact>
+    Public Sub LowOptimizationReportsDoneWhenOneRoundReachesItsTarget()
+        ' A dense 2 x 2 x 2 part of 500 faces in a sparse 100 x 100 x 100 hall.
+        Dim faces = String.Concat(Enumerable.Repeat("0 1 2 -1 ", 500))
+        Dim data = Load(Write("d.wrl", "DEF Hall Shape { geometry IndexedFaceSet { coord Coordinate { point [ 0 0 0, 100 0 0, 0 100 0, 100 100 100 ] } coordIndex [ 0 1 2 -1 1 2 3 -1 ] } }" & vbLf &
+            "DEF Part Shape { geometry IndexedFaceSet { coord Coordinate { point [ 49 49 49, 51 49 49, 49 51 51 ] } coordIndex [ " & faces & "] } }"))
+        Dim manager As New Manager
+        Dim reported As Long = -1
+        AddHandler manager.Done, Sub(count) reported = count
+        manager.PerformOptimization(TypeLibrary.Compression.low, data)
+        Assert.Equal(Manager.PolygonCount, reported)
     End Sub
 
 End Class

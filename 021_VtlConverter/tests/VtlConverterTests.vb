@@ -248,6 +248,48 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub CreateBlockRefsForTexts_SkipsATextWithoutFontSizeAndDrawsTheOtherInItsOwnColour()
+        Dim c As New Converter, m As New devDept.Eyeshot.Model
+        Dim red As New TextField(gText) With {.Text = "Halle 1", .Color2D = "#FFFF0000", .Layer = New LayerImplementation("Beschriftung")}
+        Dim unsized As New TextField(gDim) With {.Text = "Lager", .Layer = New LayerImplementation("Beschriftung")}
+        Invoke(c, "CreateBlockRefsForTexts", New List(Of TextField) From {red, unsized}, m, New BlockBuilderService, New Dictionary(Of Guid, Double) From {{gText, 300}, {gDim, 0}})
+        Assert.Equal({gText}, c.ValidLayoutObjects.Keys) ' a valid object without reference would fail the DWG's sync check
+        Dim br = m.Entities.OfType(Of BlockReference).Single
+        Assert.Equal(colorMethodType.byEntity, br.ColorMethod)
+        Assert.Equal(Drawing.Color.Red.ToArgb, br.Color.ToArgb)
+    End Sub
+
+    <Fact>
+    Public Sub ValidateFileAssets_SkipsADxfWhoseWrlCannotBeRead()
+        Dim c As New Converter, master = Guid.NewGuid
+        Dim wrl = Path.Combine(_dir, "masters", master.ToString, "plan.wrl")
+        Directory.CreateDirectory(Path.GetDirectoryName(wrl))
+        File.WriteAllText(wrl, "Shape { geometry IndexedLineSet { coord Coordinate { point [ 0 0 0, 1.5x 0 0 ] } coordIndex [ 0, 1, -1 ] } }")
+        Dim dxf As New Valvato.Vistable.Model.DxfObject(gArea, New Cartesian3Dimension(1000, 500, 0)) With {.MasterId = master}
+        dxf.Files.Add(New FileAsset("plan.wrl"))
+        Invoke(c, "ValidateFileAssets", Nothing, _dir, New List(Of LayoutObjectTypes.ILayoutObject) From {dxf},
+               New Dictionary(Of Guid, LayoutObjectTypes.IDxfObject), New Dictionary(Of Guid, LayoutObjectTypes.IPhysicalLayoutObject))
+        Assert.Empty(c.ValidLayoutObjects)
+    End Sub
+
+    <Fact>
+    Public Sub RestoreDxfObjects_WritesEachFileWithOnlyItsOwnReference()
+        Dim c As New Converter, m As New devDept.Eyeshot.Model
+        Dim restore As New Dictionary(Of Guid, LayoutObjectTypes.IDxfObject)
+        For Each g In {gArea, gMachine}
+            Dim blk As New devDept.Eyeshot.Block(g.ToString.Substring(0, 30))
+            blk.Entities.Add(New Line(New Point3D(0, 0, 0), New Point3D(1000, 500, 0)))
+            m.Blocks.Add(blk)
+            Dim dxf = CType(Obj(New Valvato.Vistable.Model.DxfObject(g, New Cartesian3Dimension(1000, 500, 0)), "CAD"), Valvato.Vistable.Model.DxfObject)
+            dxf.MasterId = g : dxf.Width = 1000 : dxf.Length = 500
+            dxf.Files.Add(New FileAsset("plan.dxf"))
+            restore.Add(g, dxf)
+        Next
+        Invoke(c, "RestoreDxfObjects", restore, _dir, New BlockBuilderService, m)
+        Assert.DoesNotContain(gArea.ToString.Substring(0, 30), File.ReadAllText(Path.Combine(_dir, "masters", gMachine.ToString, "plan.dxf")))
+    End Sub
+
+    <Fact>
     Public Sub WRL2Parser_ReadsLayersAndLinesOfLineSets()
         Dim wrl = Path.Combine(_dir, "a.wrl")
         File.WriteAllText(wrl, "#VRML V2.0 utf8" & vbLf & "DEF Kontur Shape { appearance Appearance { material Material { emissiveColor 1 0 0 } }" & vbLf &
