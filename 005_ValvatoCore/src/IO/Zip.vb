@@ -226,7 +226,6 @@ Public NotInheritable Class Zip
             WriteToLogFile(ex.ToString, System.Reflection.MethodBase.GetCurrentMethod().Name)
             Return False
         End Try
-        Return True
     End Function
     ''' <summary>
     ''' We have an array of files and would like to compress them into one file 

@@ -82,12 +82,6 @@ Namespace LayoutObjectTypes
 
 #End Region
 
-        ''' <summary>
-        ''' MergedLayer clears this on every read and sets it again only when all layer names
-        ''' agree, so it always reflects the objects' current layers.
-        ''' </summary>
-        Private _mergedLayer As ILayer = Nothing
-
 #Region "INamedType"
 
         ''' <summary>
@@ -437,7 +431,6 @@ Namespace LayoutObjectTypes
 #End Region
 
 #Region "I3DType"
-        Private _posZ As Nullable(Of Integer) = Nothing
         ''' <summary>
         ''' Gets/Sets the z-Position of the <see cref="I3dType">I3DTypes</see> within the <see cref="ISelection">Selection</see>.
         ''' </summary>
@@ -445,14 +438,12 @@ Namespace LayoutObjectTypes
             Get
                 ' Read from the bottom of the selection's Z bounding box on every call, so it
                 ' follows changes to the objects' heights.
-                _posZ = _selection.BoundingBoxZ().Bottom
-
-                Return Me._posZ.Value
+                Return _selection.BoundingBoxZ().Bottom
             End Get
             Set(ByVal value As Integer)
 
                 ' Moves the whole selection so its lowest point lands at value, keeping relative
-                ' heights; _posZ is left as it was. Example: bottom 100 and value 250 give a delta
+                ' heights. Example: bottom 100 and value 250 give a delta
                 ' of 150, so an object at 120 moves to 270.
                 Dim PosZdelta As Integer = (value - _selection.BoundingBoxZ().Bottom)
 
@@ -558,7 +549,6 @@ Namespace LayoutObjectTypes
         End Function
 
         Private Function MergedLayer() As ILayer
-            _mergedLayer = Nothing
             ' "" marks "no name seen yet". Empty layer names ahead of the first named layer are
             ' not compared, but one after it counts as a difference.
             Dim layerName As String = ""
@@ -575,9 +565,7 @@ Namespace LayoutObjectTypes
             Next
 
             ' An empty selection also reaches this point and gives a layer with an empty name.
-            _mergedLayer = New LayerImplementation(layerName)
-
-            Return _mergedLayer
+            Return New LayerImplementation(layerName)
         End Function
 
         Private Function MergedIsFlowObject() As Boolean?
