@@ -38,7 +38,7 @@ namespace devDept.Eyeshot
         // Needed to avoid serialization of base members set to their default value.
         private bool IsDefaultMaterialChanged()
         {
-            Material defaultMaterialLocal = DefaultMaterial;
+            Material defaultMaterialLocal = new Material();
 
             return DefaultMaterial.Ambient != defaultMaterialLocal.Ambient
                   || DefaultMaterial.Specular != defaultMaterialLocal.Specular
