@@ -37,8 +37,9 @@ Public Class Operation
             Return _resource
         End Get
         Set(value As Resource)
+            Dim oldValue As Resource = _resource
             _resource = value
-            RaisePropertyChanged("Resource")
+            RaisePropertyChanged("Resource", oldValue, value)
         End Set
     End Property
 

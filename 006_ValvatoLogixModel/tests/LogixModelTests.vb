@@ -178,6 +178,17 @@ Public Class LogixModelTests
     End Sub
 
     <Fact>
+    Public Sub UndoRedo_UndoesResourceChangeOfOperation()
+        Dim doc = NewService().Document
+        Dim op = AddLine(doc).Operations(0)
+        Dim saw = op.Resource
+        doc.IsDirty = False
+        op.Resource = New Resource With {.Name = "Lathe", .GUID = Guid.NewGuid(), .Document = doc}
+        doc.UndoRedoJournal.Undo(1)
+        Assert.Same(saw, op.Resource)
+    End Sub
+
+    <Fact>
     Public Sub TransportType_ShowsDisplayNameSetUnderAnotherThreadCulture()
         Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
         Dim agv As New TransportType("AGV") With {.HumanReadableIdentifier = "Shuttle"}
