@@ -68,9 +68,10 @@ Public Class ExcelImporter
                 Dim sheetCollection As IEnumerable(Of Sheet) =
                     workbookPart.Workbook.Descendants(Of Sheet)()
 
-                ' Sheets are taken in workbook order, and each one becomes one entry in
-                ' Worksheets.
+                ' Sheets are taken in workbook order, and each worksheet becomes one entry in
+                ' Worksheets. A chart sheet holds no cells and is skipped.
                 For Each sheet As Sheet In sheetCollection
+                    If Not TypeOf workbookPart.GetPartById(sheet.Id) Is WorksheetPart Then Continue For
                     Dim tmpExcelSheet As New ExcelSheet
 
                     tmpExcelSheet.SheetName = sheet.Name

@@ -27,6 +27,18 @@ Public Class OpenXmlTests
     End Sub
 
     <Fact>
+    Public Sub ReadExcelSkipsChartSheetBesideWorksheet()
+        Dim file = Path.Combine(dir, "chart.xlsx")
+        Call New ExcelExporter().WriteExcelFile(file, New ExcelSheet With {.SheetName = "Data", .Headers = New List(Of String) From {"Name"}})
+        Using doc = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(file, True)
+            Dim chart = doc.WorkbookPart.AddNewPart(Of DocumentFormat.OpenXml.Packaging.ChartsheetPart)()
+            chart.Chartsheet = New DocumentFormat.OpenXml.Spreadsheet.Chartsheet()
+            doc.WorkbookPart.Workbook.Sheets.AppendChild(New DocumentFormat.OpenXml.Spreadsheet.Sheet With {.Name = "Chart1", .SheetId = 2UI, .Id = doc.WorkbookPart.GetIdOfPart(chart)})
+        End Using
+        Assert.Equal({"Data"}, New ExcelImporter().ReadExcelFile(file).Worksheets.Select(Function(w) w.SheetName).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub WriteCsvAndReadItBack()
         Dim sheet As New ExcelSheet With {.Headers = New List(Of String) From {"source", "sink", "qty"}}
         sheet.DataRows.Add(ExcelCell.FromString({"A", "B", "12"}))
