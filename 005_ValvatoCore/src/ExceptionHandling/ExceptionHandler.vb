@@ -88,7 +88,7 @@ Namespace ExceptionHandling
 
       Try
         reportInProgress = True
-        ProceedException(e.Exception, False, Nothing)
+        ProceedException(e.Exception, False, proceedArgs)
         reportInProgress = False
         Exit Sub
 
