@@ -117,8 +117,8 @@ Public Class ModuleManipulator
         layoutObjects.Load()
         For Each shp As Shape In app.ActivePage.Shapes
             Dim lo = (From cur In selection Where cur.Guid = Guid.Parse(shp.Data1)).FirstOrDefault
-            If lo.VistableType <> "modulMaster" Then
-                If lo IsNot Nothing Then
+            If lo IsNot Nothing Then
+                If lo.VistableType <> "modulMaster" Then
                     Dim loCopy As TypeLibrary.LayoutObjectTypes.ILayoutObject = Nothing
                     Try
                         ' The copy's GUID is the pasted shape's own unique ID. If copying

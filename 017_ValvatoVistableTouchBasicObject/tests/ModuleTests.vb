@@ -76,4 +76,21 @@ Public Class ModuleTests
         End If
     End Sub
 
+    <Fact>
+    Public Sub LayoutItemsSkipAPastedShapeThatMatchesNoObject()
+        PointRepository()
+        Dim flaeche As String = BasicObjectTests.UserXml(UserCells.Typ, """Flaeche""")
+        ' The second shape is named by its object's GUID but has another unique ID, so its pasted copy matches no object.
+        Dim named As Guid = Guid.NewGuid()
+        Dim page = BasicObjectTests.OpenPage(BasicObjectTests.ShapeXml(1, 1, "1", "1", flaeche) & BasicObjectTests.ShapeXml(3, 1, "1", "1", flaeche, "Name='{" & named.ToString().ToUpper() & "}'"))
+        Dim selection As New List(Of ILayoutObject) From {
+            New Valvato.Vistable.Model.PhysicalLayoutObject(Guid.Parse(page.Shapes(1).UniqueID(1)), "Flaeche"),
+            New Valvato.Vistable.Model.PhysicalLayoutObject(named, "Flaeche")}
+        Dim dir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
+
+        Record.Exception(Sub() ModuleManipulator.LayoutItemsToAssets(page, New RepositoryProviderService(), dir, selection))
+
+        Assert.True(IO.File.Exists(IO.Path.Combine(dir, "module.png")))
+    End Sub
+
 End Class
