@@ -41,6 +41,7 @@ Public Class ModuleManipulator
         ' Old outputs are removed first so the zip entries below start from a fresh bundle;
         ' any file that cannot be deleted aborts the run.
         If Not DeleteAssets(vtlPath, vsdPath, binPath, pngPath) Then
+            QuitApp(app)
             Return False
         End If
 
@@ -51,6 +52,7 @@ Public Class ModuleManipulator
             destinationPage = app.ActivePage
         Catch ex As Exception
             MsgBox(ex.ToString)
+            QuitApp(app)
             Return False
         End Try
 
@@ -79,6 +81,7 @@ Public Class ModuleManipulator
 
         ' A single matched shape is not enough for a module.
         If selObj.Count < 2 Then
+            QuitApp(app)
             Return False
         End If
 
@@ -86,11 +89,13 @@ Public Class ModuleManipulator
             ' NoTranslate keeps the pasted shapes at their source coordinates.
             selObj.Copy(VisCutCopyPasteCodes.visCopyPasteNoTranslate)
         Catch ex As Exception
+            QuitApp(app)
             Return False
         End Try
         Try
             destinationPage.Paste(VisCutCopyPasteCodes.visCopyPasteNoTranslate)
         Catch ex As Exception
+            QuitApp(app)
             Return False
         End Try
 
@@ -149,6 +154,7 @@ Public Class ModuleManipulator
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(vsdPath))
         Catch ex As Exception
             Log(ex.ToString)
+            QuitApp(app)
             Return False
         End Try
 
@@ -159,6 +165,7 @@ Public Class ModuleManipulator
             app.ActiveDocument.SaveAs(vsdPath)
         Catch ex As Exception
             Log(ex.ToString)
+            QuitApp(app)
             Return False
         End Try
 
@@ -166,6 +173,7 @@ Public Class ModuleManipulator
             destinationPage.Export(pngPath)
         Catch ex As Exception
             Log(ex.ToString)
+            QuitApp(app)
             Return False
         End Try
 
@@ -177,11 +185,13 @@ Public Class ModuleManipulator
 
         If grp Is Nothing Then
             Log("Group is nothing")
+            QuitApp(app)
             Return False
         End If
 
         If Not SaveBin(grp, binPath) Then
             Log("save bin failed")
+            QuitApp(app)
             Return False
         End If
 
@@ -189,6 +199,7 @@ Public Class ModuleManipulator
             layoutObjects.Save()
         Catch ex As Exception
             Log(ex.ToString)
+            QuitApp(app)
             Return False
         End Try
 
@@ -197,20 +208,12 @@ Public Class ModuleManipulator
         If IO.File.Exists(tempXmlPath) Then
             If Not Core.IO.Zip.AddAndReplaceOneEntry(vtlPath, tempXmlPath, "") Then
                 Log("addAndReplaceOneEntry failed")
+                QuitApp(app)
                 Return False
             End If
         End If
 
-        Try
-            app.AlertResponse = 7 ' close all documents without saving
-        Catch ex As Exception
-            Log(ex.ToString)
-        End Try
-        Try
-            app.Quit()
-        Catch ex As Exception
-            Log(ex.ToString)
-        End Try
+        QuitApp(app)
 
         ' The drawing is zipped only after Visio has quit. The result depends on this step
         ' alone, and deleting the drawing afterwards is best effort.
@@ -224,6 +227,23 @@ Public Class ModuleManipulator
         Return succeed
 
     End Function
+
+    ''' <summary>
+    ''' Closes the documents of the hidden Visio instance without saving and quits it, at the
+    ''' end of LayoutItemsToAssets and before its early failure returns. Failures are logged.
+    ''' </summary>
+    Private Shared Sub QuitApp(app As InvisibleApp)
+        Try
+            app.AlertResponse = 7 ' close all documents without saving
+        Catch ex As Exception
+            Log(ex.ToString)
+        End Try
+        Try
+            app.Quit()
+        Catch ex As Exception
+            Log(ex.ToString)
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Gives every module page the same scale and a 100 mm grid. Normal style settings lock
