@@ -72,6 +72,7 @@ Public Structure Cartesian3Dimension
 End Structure
 
 <DataContract>
+<Serializable>
 Public Class Position
     Public Sub New(xValueInMM As Double?, yValueInMM As Double?, zValueInMM As Double?)
         X = xValueInMM

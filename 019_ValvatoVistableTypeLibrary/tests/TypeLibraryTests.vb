@@ -121,6 +121,16 @@ Public Class TypeLibraryTests
     End Sub
 
     <Fact>
+    Public Sub Flow3DWithPositionsBinarySerializes()
+        Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+        Dim ms As New MemoryStream()
+        formatter.Serialize(ms, New Flow3D(Guid.NewGuid(), 2, Tuple.Create(CByte(1), CByte(2), CByte(3)), New Position(100, 200), New Position(300, 400, 0), 250, 200))
+        ms.Position = 0
+        Dim back = CType(formatter.Deserialize(ms), Flow3D)
+        Assert.Equal("300,400,0", back.EndMillimeters.ToString())
+    End Sub
+
+    <Fact>
     Public Sub FileAssetGetAssetSkipsBlankPaths()
         Dim m As New Master(Guid.NewGuid(), "Unbekannt")
         m.Files.Add(New FileAsset(" ") With {.Type = FileAssetTypes.Image})
