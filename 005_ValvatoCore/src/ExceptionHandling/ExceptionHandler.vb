@@ -618,14 +618,15 @@ Namespace ExceptionHandling
             restartInfo.FileName = Environment.GetCommandLineArgs(0) ' The item(0) is the name of your application.exe   
             Dim allMyArgs As String = String.Empty
             For i = 1 To UBound(Environment.GetCommandLineArgs) ' Loop through our CommandLineArgs   
-              allMyArgs = allMyArgs + Environment.GetCommandLineArgs(i) + " "
+              ' Quoted, with backslashes before a quote doubled and inner quotes escaped, so each argument comes back whole.
+              allMyArgs = allMyArgs + """" + RegularExpressions.Regex.Replace(Environment.GetCommandLineArgs(i), "(\\*)(""|$)", Function(m) m.Groups(1).Value + m.Groups(1).Value + If(m.Groups(2).Length > 0, "\""", "")) + """ "
             Next
             restartInfo.Arguments = allMyArgs ' The first item will be your Application.exe a (dos) space (" ") and then the arguments.   
 
             Dim p As New System.Diagnostics.Process()
             p.StartInfo = restartInfo
             ' Both relaunches are gated by RestartDisabled. The current executable is restarted
-            ' with its original arguments, joined by single spaces with a trailing space.
+            ' with its original arguments, each quoted, joined by single spaces with a trailing space.
             If Not GlobalRestartBehaviour.RestartDisabled Then
               p.Start()
             End If
