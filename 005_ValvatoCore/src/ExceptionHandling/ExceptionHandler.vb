@@ -671,8 +671,8 @@ Namespace ExceptionHandling
               Dim useropentime As DateTime = Date.MinValue
               Dim filename = "support.visit"
               ' The timestamp file limits the support page to one opening per 30 minutes per user.
-              ' A missing file makes the whole block fail and skip the page, while an unparsable
-              ' value becomes MinValue and opens it.
+              ' A missing file reads as empty text, which, like an unparsable value, becomes
+              ' MinValue and opens it.
               Dim useropentimeStr = Valvato.Core.IO.File.ReadTextFile(Path.Combine(ApplicationExtensions.GetLocalUserAppDataPath(), filename), Encoding.Default)
               Try
                 useropentime = DateTime.Parse(useropentimeStr, CultureInfo.InvariantCulture)
