@@ -416,6 +416,7 @@ Partial Public Class Converter
 
                             Dim wdParams = New WriteAutodeskParams(Nothing, reader.Layers, New BlockKeyedCollection(blocks))
                             Dim dwgWriter = New WriteAutodesk(wdParams, Path.Combine(Path.GetTempPath, "vtlconverterextract", $"{Guid.NewGuid.ToString}.dwg"))
+                            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(dwgWriter.FileName))
                             dwgWriter.DoWork()
 
 

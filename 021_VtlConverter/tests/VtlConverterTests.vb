@@ -235,6 +235,29 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub ExportShapesToNamedBlocks_WritesAnEmbeddedDrawingBeforeTheExtractFolderExists()
+        Dim c As New Converter
+        ' the machine's embedded drawing: a compound file whose "Contents" stream holds a DXF
+        Dim asset As New devDept.Eyeshot.Model
+        asset.Entities.Add(New Line(New Point3D(0, 0, 0), New Point3D(2000, 1000, 0)))
+        Dim dxf = Path.Combine(_dir, "ole.dxf")
+        Call New devDept.Eyeshot.Translators.WriteAutodesk(New devDept.Eyeshot.Translators.WriteAutodeskParams(asset), dxf).DoWork()
+        Dim ole As New MemoryStream, bytes = File.ReadAllBytes(dxf)
+        Using root = OpenMcdf.RootStorage.Create(ole, OpenMcdf.Version.V3, OpenMcdf.StorageModeFlags.LeaveOpen), contents = root.CreateStream("Contents")
+            contents.Write(bytes, 0, bytes.Length)
+        End Using
+        Dim vsd = Path.Combine(_dir, "ole.vsd")
+        File.WriteAllText(vsd, $"<VisioDocument><Page Name=""Seite-1""><Shape Type=""2"" Name=""{Braced(gMachine)}"" UniqueID=""{Braced(gMachine)}""><Shape ForeignType=""-32256""/></Shape></Page></VisioDocument>")
+        Dim page = New Microsoft.Office.Interop.Visio.InvisibleApp().Documents.Open(vsd).Pages(1)
+        c.ShapeFromLo(Obj(New PhysicalLayoutObject(gMachine, "Unbekannt"), "Objekte"), page).Shapes(1).ForeignData = ole.ToArray
+        ' the first run: the temp extract folder does not exist yet
+        Dim extract = Path.Combine(Path.GetTempPath, "vtlconverterextract")
+        If Directory.Exists(extract) Then Directory.Delete(extract, True)
+        Dim dwgFiles = CType(Invoke(c, "ExportShapesToNamedBlocks", New List(Of Guid) From {gMachine}, page), List(Of String))
+        Assert.Contains(gMachine.ToString.ToUpper.Substring(0, 31), File.ReadAllText(dwgFiles.Single))
+    End Sub
+
+    <Fact>
     Public Sub SaveDwg_FailsTheSyncCheckForAnObjectWithoutEntity()
         Dim c As New Converter, m As New devDept.Eyeshot.Model
         GetType(Converter).GetField("_IsBatchMode", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(c, True)
