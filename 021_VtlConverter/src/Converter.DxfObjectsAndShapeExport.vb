@@ -293,7 +293,7 @@ Partial Public Class Converter
             If shFront IsNot Nothing Then
                 shFront.Files.RemoveAll(Function(fa) fa.Path.Trim.Length = 0)
 
-                If shFront.Files.Count > 0 Then
+                If shFront.Files.Count > 0 AndAlso shFront IsNot shLo Then
                     shLo.Files.AddRange(shFront.Files)
                     ' The master id comes from the last helper that has files, so the rear
                     ' overrides the front.

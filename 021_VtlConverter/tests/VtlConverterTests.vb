@@ -313,6 +313,22 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub ConvertDxfObjects_KeepsTheFilesOnceWhenTheFrontPieceIsTheKeptObject()
+        ' a dxf group whose rear names no master: the front piece (the object itself) is kept
+        Dim piece = "<Shape Type=""1""><Cell N=""PinX"" F=""1""/><Cell N=""PinY"" F=""1""/><Cell N=""Width"" F=""2""/><Cell N=""Height"" F=""1""/></Shape>"
+        Dim vsd = Path.Combine(_dir, "dxf.vsd")
+        File.WriteAllText(vsd, $"<VisioDocument><Page Name=""Seite-1""><Shape Type=""2"" Name=""{Braced(gArea)}"" UniqueID=""{Braced(gArea)}"">{piece}{piece}</Shape></Page></VisioDocument>")
+        Dim page = New Microsoft.Office.Interop.Visio.InvisibleApp().Documents.Open(vsd).Pages(1)
+        Dim dxf = CType(Obj(New Valvato.Vistable.Model.DxfObject(gArea, New Cartesian3Dimension(1000, 500, 0)), "CAD"), Valvato.Vistable.Model.DxfObject)
+        dxf.ClusterId = Braced(gArea)
+        dxf.Files.Add(New FileAsset("plan.dxf"))
+        Dim objects = New LayoutDTO("").Objects
+        objects.Add(dxf)
+        Invoke(New Converter, "ConvertDxfObjects", objects, page, _dir)
+        Assert.Equal({"plan.dxf"}, CType(objects.Single, Valvato.Vistable.Model.DxfObject).Files.Select(Function(f) f.Path))
+    End Sub
+
+    <Fact>
     Public Sub WRL2Parser_ReadsLayersAndLinesOfLineSets()
         Dim wrl = Path.Combine(_dir, "a.wrl")
         File.WriteAllText(wrl, "#VRML V2.0 utf8" & vbLf & "DEF Kontur Shape { appearance Appearance { material Material { emissiveColor 1 0 0 } }" & vbLf &
