@@ -228,8 +228,9 @@ Partial Public Class Converter
     Public Sub ConvertToNewViewData(outputdir As String)
 
         Dim data As ViewDataService = GetLegacyViewData(outputdir)
-        ' The file is always rewritten, even with no legacy data, in which case an empty
-        ' ViewDataService is saved.
+        ' The file is rewritten, with an empty ViewDataService when there is no legacy file. A
+        ' legacy file that cannot be read is kept as it is, so its saved views are not lost.
+        If data Is Nothing AndAlso System.IO.File.Exists(System.IO.Path.Combine(outputdir, ViewDataFile)) Then Return
         Dim newData As New ViewDataService()
 
         If data IsNot Nothing Then

@@ -127,6 +127,20 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub ConvertToNewViewData_KeepsAViewFileItCannotRead()
+        ' a saved view in a file that was cut short, so the reader fails on it
+        Dim vds As New ViewDataService With {.Views = New System.Collections.ObjectModel.ObservableCollection(Of IView) From {New View("Halle 1")}}
+        Dim sw As New StringWriter
+        Using w = Xml.XmlWriter.Create(sw)
+            Call New Runtime.Serialization.DataContractSerializer(GetType(ViewDataService)).WriteObject(w, vds)
+        End Using
+        Dim text = sw.ToString.Substring(0, sw.ToString.IndexOf("</Views>"))
+        File.WriteAllText(Path.Combine(_dir, "ViewDataService.xml"), text)
+        Call New Converter().ConvertToNewViewData(_dir)
+        Assert.Equal(text, File.ReadAllText(Path.Combine(_dir, "ViewDataService.xml")))
+    End Sub
+
+    <Fact>
     Public Sub Run_StopsBeforeConvertingWhenTheVersionIsOldOrMissing_UnlessIgnored()
         Dim old = MakeVtl("old" & Guid.NewGuid.ToString("N"), "2.6.000")
         Dim oldLog = RunLog(old)
