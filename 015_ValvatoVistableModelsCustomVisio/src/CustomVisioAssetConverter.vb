@@ -516,6 +516,7 @@ Public Class CustomVisioAssetConverter
                             'no geo = no master
                             failedStencils.Add(stencil)
                             Log(item.Name & ": 2d geometry file not found: " & blockFile)
+                            ignoredItems.Add(item)
                             Continue For
                         End If
 
@@ -575,6 +576,7 @@ Public Class CustomVisioAssetConverter
                             ' repository folder and skips it.
                             If Not OnlyBinFiles Then
                                 DeleteMasterDirectory(item)
+                                ignoredItems.Add(item)
                                 Continue For
                             End If
                         End If
@@ -587,6 +589,7 @@ Public Class CustomVisioAssetConverter
                             failedStencils.Add(stencil)
                             If Not Me.OnlyBinFiles Then
                                 DeleteMasterDirectory(item)
+                                ignoredItems.Add(item)
                                 Continue For
                             End If
                         End If
@@ -604,6 +607,7 @@ Public Class CustomVisioAssetConverter
                             failedStencils.Add(stencil)
                             If Not Me.OnlyBinFiles Then
                                 DeleteMasterDirectory(item)
+                                ignoredItems.Add(item)
                                 Continue For
                             End If
 
@@ -616,6 +620,7 @@ Public Class CustomVisioAssetConverter
                                 Log("Processing visio asset failed.")
                                 failedStencils.Add(stencil)
                                 DeleteMasterDirectory(item)
+                                ignoredItems.Add(item)
                                 Continue For
                             End If
                         Else
@@ -631,8 +636,8 @@ Public Class CustomVisioAssetConverter
                                 Log(item.Name & ": serialization failed.")
                                 failedStencils.Add(stencil)
                                 DeleteMasterDirectory(item)
-                                ' Only masters whose master.xml failed are left out of the catalog
-                                ' below. Masters skipped earlier in this loop stay in masters.
+                                ' Every master skipped in this loop is left out of the catalog
+                                ' below.
                                 ignoredItems.Add(item)
                                 Continue For
                             End Try
@@ -643,6 +648,7 @@ Public Class CustomVisioAssetConverter
                     Next
                 Else
                     Log("export page to dwg/extract blocks failed")
+                    ignoredItems.AddRange(masters)
                 End If
             Else
                 Log("no machine masters build for this stencil")
