@@ -33,11 +33,13 @@ Public Module Services
             If l.MeshSize.X * threshold > l.MeshSize.Z Then
                 Return True
             End If
-        ElseIf l.MeshSize.Y * threshold > l.MeshSize.X Then
+        End If
+        If l.MeshSize.Y * threshold > l.MeshSize.X Then
             If l.MeshSize.Y * threshold > l.MeshSize.Z Then
                 Return True
             End If
-        ElseIf l.MeshSize.Z * threshold > l.MeshSize.X Then
+        End If
+        If l.MeshSize.Z * threshold > l.MeshSize.X Then
             If l.MeshSize.Z * threshold > l.MeshSize.Y Then
                 Return True
             End If

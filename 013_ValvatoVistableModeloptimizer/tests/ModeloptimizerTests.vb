@@ -88,6 +88,15 @@ Public Class ModeloptimizerTests
     End Sub
 
     <Fact>
+    Public Sub IsTubularFindsLongZSideWhenXIsOverFiveTimesY()
+        ' A 6 x 1 x 100 pole: X is over five times Y, but Z is the long side.
+        Load(Write("t.wrl", "DEF Pole Shape { geometry IndexedFaceSet { coord Coordinate { point [ 0 0 0, 6 0 0, 0 1 100 ] } coordIndex [ 0 1 2 -1 ] } }"))
+        Dim pole = Manager.Layers.Single()
+        pole.CalcSizeAndFaceCount()
+        Assert.True(Services.isTubular(pole, Nothing))
+    End Sub
+
+    <Fact>
     Public Sub AggressiveOptimizationRemovesSmallLayerAndReducesPolygons()
         ' A 10 x 10 x 10 body of 500 faces with a tiny triangle in its middle.
         Dim faces = String.Concat(Enumerable.Repeat("0 1 2 -1 3 4 5 -1 ", 250))
