@@ -84,7 +84,7 @@ Public Module Services
                 End If
 
             End If
-        ElseIf l.MeshSize.Y > l.MeshSize.X Then
+        Else
             If l.MeshSize.Y > l.MeshSize.Z Then
                 lenght = l.MeshSize.Y
 

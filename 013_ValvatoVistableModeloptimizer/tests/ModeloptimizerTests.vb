@@ -97,6 +97,14 @@ Public Class ModeloptimizerTests
     End Sub
 
     <Fact>
+    Public Sub IsPlaneFindsSquareSlab()
+        Load(Write("p.wrl", "DEF Slab Shape { geometry IndexedFaceSet { coord Coordinate { point [ 0 0 0, 10 0 0, 0 10 0.5 ] } coordIndex [ 0 1 2 -1 ] } }"))
+        Dim slab = Manager.Layers.Single()
+        slab.CalcSizeAndFaceCount()
+        Assert.True(Services.isPlane(slab))
+    End Sub
+
+    <Fact>
     Public Sub AggressiveOptimizationRemovesSmallLayerAndReducesPolygons()
         ' A 10 x 10 x 10 body of 500 faces with a tiny triangle in its middle.
         Dim faces = String.Concat(Enumerable.Repeat("0 1 2 -1 3 4 5 -1 ", 250))
