@@ -207,9 +207,10 @@ Public Module Services
         Dim nameBytes(0 To 79) As Byte
         Dim ascii As New System.Text.ASCIIEncoding
 
-        ' GetBytes replaces the 80-byte array with one exactly as long as the name, non-ASCII
-        ' characters becoming '?'; an empty name makes nameBytes(0) throw.
-        nameBytes = ascii.GetBytes(dataList(index).name)
+        ' GetBytes copies the name into the zero-filled 80-byte buffer, non-ASCII characters
+        ' becoming '?', so the library reads the name up to a terminating zero; a name over 80
+        ' characters throws.
+        ascii.GetBytes(dataList(index).name, 0, dataList(index).name.Length, nameBytes, 0)
 
         ' Each call reads one At3d_MaterialSet setting into the matching field of dataList(index).
         Call At3dPrototypes.At3d_GetMaterial_F3(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_DiffuseColor_F3,

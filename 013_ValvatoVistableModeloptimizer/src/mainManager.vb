@@ -547,7 +547,7 @@ Public Shared Sub SetMaterialShininess()
     For i As Long = 0 To count - 1
         dll(Convert.ToInt32(i)).name = ascii.GetString(allLayers.Item(Convert.ToInt32(i)).LayerName)
         Dim layerBuffer(79) As Byte
-        layerBuffer = (New System.Text.ASCIIEncoding).GetBytes(dll(Convert.ToInt32(i)).name)
+        ascii.GetBytes(dll(Convert.ToInt32(i)).name, 0, dll(Convert.ToInt32(i)).name.Length, layerBuffer, 0)
         At3d_GetMaterial_F3(layerBuffer(0), 5, dll(Convert.ToInt32(i)).specularRGB.red)
         At3d_GetMaterial_F1(layerBuffer(0), 4, dll(Convert.ToInt32(i)).specular1)
         At3d_GetMaterial_F1(layerBuffer(0), 8, dll(Convert.ToInt32(i)).shininess)
