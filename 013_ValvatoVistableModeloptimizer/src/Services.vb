@@ -232,8 +232,8 @@ Public Module Services
         Dim nameBytes(0 To 79) As Byte
         Dim colOption As Integer = 0
 
-        ' Same name encoding and non-empty name requirement as in Transfer_Material_FromDll.
-        nameBytes = ascii.GetBytes(dataList(index).name)
+        ' Same copy of the name into the 80-byte buffer as in Transfer_Material_FromDll.
+        ascii.GetBytes(dataList(index).name, 0, dataList(index).name.Length, nameBytes, 0)
 
         Dim RGBColorSet As Integer = 1
         Dim trans As Short = 1
