@@ -1139,7 +1139,7 @@ Private Shared Sub FixInvalidLineFaces(inputFile As String)
                     Continue While
                 End If
 
-                If line.Substring(0, 2) = "f " Then
+                If line.StartsWith("f ") Then
                     Dim lineStripped As String = line.Substring(2)
                     Dim corners As String() = lineStripped.Split(" "c)
                     If corners.Length = 4 Then

@@ -78,6 +78,14 @@ Public Class ModeloptimizerTests
     End Sub
 
     <Fact>
+    Public Sub WrlToObjFixPassKeepsOneCharacterLine()
+        ' An empty scene writes nothing, so the fix pass runs over the OBJ already at the output path.
+        Dim obj = Write("k.obj", "#" & vbLf & "f 1 1 2 2" & vbLf)
+        Assert.Equal("", Manager.ConvertByFileExtension(New List(Of String) From {Write("k.wrl", "#VRML V2.0 utf8" & vbLf)}, New List(Of String) From {obj}))
+        Assert.Equal({"#", "l 1 2"}, System.IO.File.ReadAllLines(obj))
+    End Sub
+
+    <Fact>
     Public Sub SceneQueriesOnLoadedFile()
         Dim data = Load(Write("q.wrl", Shapes))
         Assert.Equal(2, Manager.LayerCount)
