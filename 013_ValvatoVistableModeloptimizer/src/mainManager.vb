@@ -574,9 +574,9 @@ End Sub
 Private Shared Function getFileTypeFlag(fileName As String) As At3d_InType
     Dim result As At3d_InType
     Dim fileInfo As New System.IO.FileInfo(fileName)
-    Dim ext = fileInfo.Extension
-    ' FileInfo.Extension keeps the dot and its case, and Select Case compares case-sensitively. So
-    ' ".WRL", or an unlisted extension such as ".dae", falls to Case Else.
+    Dim ext = fileInfo.Extension.ToLower()
+    ' FileInfo.Extension keeps the dot; lowered, ".OBJ" matches like ".obj". An unlisted extension
+    ' such as ".dae" falls to Case Else.
     Select Case ext
         Case "wrl", ".wrl"
             result = At3d_InType.INTYPE_VRML

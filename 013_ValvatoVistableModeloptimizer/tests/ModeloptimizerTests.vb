@@ -96,6 +96,12 @@ Public Class ModeloptimizerTests
     End Sub
 
     <Fact>
+    Public Sub ReadFileTakesUpperCaseObjExtension()
+        Load(Write("u.OBJ", "v 0 0 0" & vbLf & "v 1 0 0" & vbLf & "v 0 1 0" & vbLf & "o Part" & vbLf & "f 1 2 3" & vbLf))
+        Assert.Equal({"Part"}, Manager.Layers.Select(Function(l) l.Name.TrimEnd(ChrW(0))))
+    End Sub
+
+    <Fact>
     Public Sub IsTubularFindsLongZSideWhenXIsOverFiveTimesY()
         ' A 6 x 1 x 100 pole: X is over five times Y, but Z is the long side.
         Load(Write("t.wrl", "DEF Pole Shape { geometry IndexedFaceSet { coord Coordinate { point [ 0 0 0, 6 0 0, 0 1 100 ] } coordIndex [ 0 1 2 -1 ] } }"))
