@@ -1209,8 +1209,8 @@ End Function
 
 ''' <summary>
 ''' Copies the pixels of a bitmap into Pixels between LockBits and UnlockBits. UnlockBits writes
-''' them back and must follow every LockBits. Pixels holds Width*Height*Depth/8 bytes, so 10x10 at
-''' 24 bpp is 300 bytes.
+''' them back and must follow every LockBits. Pixels holds Stride*Height bytes, each row padded to a
+''' multiple of four, so 10x10 at 24 bpp is 320 bytes.
 ''' </summary>
 Public Class LockBitmap
     Private source As Bitmap = Nothing
@@ -1265,15 +1265,13 @@ Public Class LockBitmap
         Try
             Width = source.Width
             Height = source.Height
-            Dim pixelCount As Integer = Width * Height
             Dim rect As New Rectangle(0, 0, Width, Height)
             Depth = Image.GetPixelFormatSize(source.PixelFormat)
             If Depth <> 8 AndAlso Depth <> 24 AndAlso Depth <> 32 Then
                 Throw New ArgumentException("Only 8, 24 and 32 bpp images are supported.")
             End If
             bitmapData = source.LockBits(rect, ImageLockMode.ReadWrite, source.PixelFormat)
-            Dim stepSize As Integer = Depth \ 8
-            Pixels = New Byte(pixelCount * stepSize - 1) {}
+            Pixels = New Byte(bitmapData.Stride * Height - 1) {}
             Iptr = bitmapData.Scan0
             Marshal.Copy(Iptr, Pixels, 0, Pixels.Length)
         Catch ex As Exception
@@ -1296,7 +1294,7 @@ Public Class LockBitmap
     Public Function GetPixel(x As Integer, y As Integer) As Color
         Dim clr As Color = Color.Empty
         Dim cCount As Integer = Depth \ 8
-        Dim i As Integer = ((y * Width) + x) * cCount
+        Dim i As Integer = (y * bitmapData.Stride) + (x * cCount)
         If i > Pixels.Length - cCount Then
             Throw New IndexOutOfRangeException()
         End If
@@ -1322,7 +1320,7 @@ Public Class LockBitmap
 
     Public Sub SetPixel(x As Integer, y As Integer, color As Color)
         Dim cCount As Integer = Depth \ 8
-        Dim i As Integer = ((y * Width) + x) * cCount
+        Dim i As Integer = (y * bitmapData.Stride) + (x * cCount)
         ' GDI+ stores 24 and 32 bpp pixels as blue, green, red, then alpha.
         If Depth = 32 Then
             Pixels(i) = color.B

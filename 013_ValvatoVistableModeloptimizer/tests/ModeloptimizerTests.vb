@@ -146,4 +146,16 @@ Public Class ModeloptimizerTests
         Assert.Equal(Manager.PolygonCount, reported)
     End Sub
 
+    <Fact>
+    Public Sub LockBitmapWritesRowsAtTheirPaddedStride()
+        ' 5 pixels at 24 bpp take 15 bytes, so each row is padded to 16.
+        Using bm As New System.Drawing.Bitmap(5, 2, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+            Dim locked As New Manager.LockBitmap(bm)
+            locked.LockBits()
+            locked.SetPixel(0, 1, System.Drawing.Color.Red)
+            locked.UnlockBits()
+            Assert.Equal(System.Drawing.Color.Red.ToArgb, bm.GetPixel(0, 1).ToArgb)
+        End Using
+    End Sub
+
 End Class
