@@ -33,11 +33,13 @@ Public Module Services
             If l.MeshSize.X * threshold > l.MeshSize.Z Then
                 Return True
             End If
-        ElseIf l.MeshSize.Y * threshold > l.MeshSize.X Then
+        End If
+        If l.MeshSize.Y * threshold > l.MeshSize.X Then
             If l.MeshSize.Y * threshold > l.MeshSize.Z Then
                 Return True
             End If
-        ElseIf l.MeshSize.Z * threshold > l.MeshSize.X Then
+        End If
+        If l.MeshSize.Z * threshold > l.MeshSize.X Then
             If l.MeshSize.Z * threshold > l.MeshSize.Y Then
                 Return True
             End If
@@ -82,7 +84,7 @@ Public Module Services
                 End If
 
             End If
-        ElseIf l.MeshSize.Y > l.MeshSize.X Then
+        Else
             If l.MeshSize.Y > l.MeshSize.Z Then
                 lenght = l.MeshSize.Y
 
@@ -205,9 +207,10 @@ Public Module Services
         Dim nameBytes(0 To 79) As Byte
         Dim ascii As New System.Text.ASCIIEncoding
 
-        ' GetBytes replaces the 80-byte array with one exactly as long as the name, non-ASCII
-        ' characters becoming '?'; an empty name makes nameBytes(0) throw.
-        nameBytes = ascii.GetBytes(dataList(index).name)
+        ' GetBytes copies the name into the zero-filled 80-byte buffer, non-ASCII characters
+        ' becoming '?', so the library reads the name up to a terminating zero; a name over 80
+        ' characters throws.
+        ascii.GetBytes(dataList(index).name, 0, dataList(index).name.Length, nameBytes, 0)
 
         ' Each call reads one At3d_MaterialSet setting into the matching field of dataList(index).
         Call At3dPrototypes.At3d_GetMaterial_F3(nameBytes(0), At3dPrototypes.At3d_MaterialSet.At3d_DiffuseColor_F3,
@@ -229,8 +232,8 @@ Public Module Services
         Dim nameBytes(0 To 79) As Byte
         Dim colOption As Integer = 0
 
-        ' Same name encoding and non-empty name requirement as in Transfer_Material_FromDll.
-        nameBytes = ascii.GetBytes(dataList(index).name)
+        ' Same copy of the name into the 80-byte buffer as in Transfer_Material_FromDll.
+        ascii.GetBytes(dataList(index).name, 0, dataList(index).name.Length, nameBytes, 0)
 
         Dim RGBColorSet As Integer = 1
         Dim trans As Short = 1

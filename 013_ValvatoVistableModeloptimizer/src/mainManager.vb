@@ -547,7 +547,7 @@ Public Shared Sub SetMaterialShininess()
     For i As Long = 0 To count - 1
         dll(Convert.ToInt32(i)).name = ascii.GetString(allLayers.Item(Convert.ToInt32(i)).LayerName)
         Dim layerBuffer(79) As Byte
-        layerBuffer = (New System.Text.ASCIIEncoding).GetBytes(dll(Convert.ToInt32(i)).name)
+        ascii.GetBytes(dll(Convert.ToInt32(i)).name, 0, dll(Convert.ToInt32(i)).name.Length, layerBuffer, 0)
         At3d_GetMaterial_F3(layerBuffer(0), 5, dll(Convert.ToInt32(i)).specularRGB.red)
         At3d_GetMaterial_F1(layerBuffer(0), 4, dll(Convert.ToInt32(i)).specular1)
         At3d_GetMaterial_F1(layerBuffer(0), 8, dll(Convert.ToInt32(i)).shininess)
@@ -574,9 +574,9 @@ End Sub
 Private Shared Function getFileTypeFlag(fileName As String) As At3d_InType
     Dim result As At3d_InType
     Dim fileInfo As New System.IO.FileInfo(fileName)
-    Dim ext = fileInfo.Extension
-    ' FileInfo.Extension keeps the dot and its case, and Select Case compares case-sensitively. So
-    ' ".WRL", or an unlisted extension such as ".dae", falls to Case Else.
+    Dim ext = fileInfo.Extension.ToLower()
+    ' FileInfo.Extension keeps the dot; lowered, ".OBJ" matches like ".obj". An unlisted extension
+    ' such as ".dae" falls to Case Else.
     Select Case ext
         Case "wrl", ".wrl"
             result = At3d_InType.INTYPE_VRML
@@ -1139,7 +1139,7 @@ Private Shared Sub FixInvalidLineFaces(inputFile As String)
                     Continue While
                 End If
 
-                If line.Substring(0, 2) = "f " Then
+                If line.StartsWith("f ") Then
                     Dim lineStripped As String = line.Substring(2)
                     Dim corners As String() = lineStripped.Split(" "c)
                     If corners.Length = 4 Then
@@ -1209,8 +1209,8 @@ End Function
 
 ''' <summary>
 ''' Copies the pixels of a bitmap into Pixels between LockBits and UnlockBits. UnlockBits writes
-''' them back and must follow every LockBits. Pixels holds Width*Height*Depth/8 bytes, so 10x10 at
-''' 24 bpp is 300 bytes.
+''' them back and must follow every LockBits. Pixels holds Stride*Height bytes, each row padded to a
+''' multiple of four, so 10x10 at 24 bpp is 320 bytes.
 ''' </summary>
 Public Class LockBitmap
     Private source As Bitmap = Nothing
@@ -1265,15 +1265,13 @@ Public Class LockBitmap
         Try
             Width = source.Width
             Height = source.Height
-            Dim pixelCount As Integer = Width * Height
             Dim rect As New Rectangle(0, 0, Width, Height)
             Depth = Image.GetPixelFormatSize(source.PixelFormat)
             If Depth <> 8 AndAlso Depth <> 24 AndAlso Depth <> 32 Then
                 Throw New ArgumentException("Only 8, 24 and 32 bpp images are supported.")
             End If
             bitmapData = source.LockBits(rect, ImageLockMode.ReadWrite, source.PixelFormat)
-            Dim stepSize As Integer = Depth \ 8
-            Pixels = New Byte(pixelCount * stepSize - 1) {}
+            Pixels = New Byte(bitmapData.Stride * Height - 1) {}
             Iptr = bitmapData.Scan0
             Marshal.Copy(Iptr, Pixels, 0, Pixels.Length)
         Catch ex As Exception
@@ -1296,7 +1294,7 @@ Public Class LockBitmap
     Public Function GetPixel(x As Integer, y As Integer) As Color
         Dim clr As Color = Color.Empty
         Dim cCount As Integer = Depth \ 8
-        Dim i As Integer = ((y * Width) + x) * cCount
+        Dim i As Integer = (y * bitmapData.Stride) + (x * cCount)
         If i > Pixels.Length - cCount Then
             Throw New IndexOutOfRangeException()
         End If
@@ -1322,7 +1320,7 @@ Public Class LockBitmap
 
     Public Sub SetPixel(x As Integer, y As Integer, color As Color)
         Dim cCount As Integer = Depth \ 8
-        Dim i As Integer = ((y * Width) + x) * cCount
+        Dim i As Integer = (y * bitmapData.Stride) + (x * cCount)
         ' GDI+ stores 24 and 32 bpp pixels as blue, green, red, then alpha.
         If Depth = 32 Then
             Pixels(i) = color.B

@@ -78,6 +78,14 @@ Public Class ModeloptimizerTests
     End Sub
 
     <Fact>
+    Public Sub WrlToObjFixPassKeepsOneCharacterLine()
+        ' An empty scene writes nothing, so the fix pass runs over the OBJ already at the output path.
+        Dim obj = Write("k.obj", "#" & vbLf & "f 1 1 2 2" & vbLf)
+        Assert.Equal("", Manager.ConvertByFileExtension(New List(Of String) From {Write("k.wrl", "#VRML V2.0 utf8" & vbLf)}, New List(Of String) From {obj}))
+        Assert.Equal({"#", "l 1 2"}, System.IO.File.ReadAllLines(obj))
+    End Sub
+
+    <Fact>
     Public Sub SceneQueriesOnLoadedFile()
         Dim data = Load(Write("q.wrl", Shapes))
         Assert.Equal(2, Manager.LayerCount)
@@ -85,6 +93,29 @@ Public Class ModeloptimizerTests
         Assert.Equal(3, Manager.PolygonCount)
         Dim mm = Manager.CurrentSceneBoundsInMm(data)
         Assert.Equal({1000.0, 1000.0, 2000.0}, {mm.X, mm.Y, mm.Z})
+    End Sub
+
+    <Fact>
+    Public Sub ReadFileTakesUpperCaseObjExtension()
+        Load(Write("u.OBJ", "v 0 0 0" & vbLf & "v 1 0 0" & vbLf & "v 0 1 0" & vbLf & "o Part" & vbLf & "f 1 2 3" & vbLf))
+        Assert.Equal({"Part"}, Manager.Layers.Select(Function(l) l.Name.TrimEnd(ChrW(0))))
+    End Sub
+
+    <Fact>
+    Public Sub IsTubularFindsLongZSideWhenXIsOverFiveTimesY()
+        ' A 6 x 1 x 100 pole: X is over five times Y, but Z is the long side.
+        Load(Write("t.wrl", "DEF Pole Shape { geometry IndexedFaceSet { coord Coordinate { point [ 0 0 0, 6 0 0, 0 1 100 ] } coordIndex [ 0 1 2 -1 ] } }"))
+        Dim pole = Manager.Layers.Single()
+        pole.CalcSizeAndFaceCount()
+        Assert.True(Services.isTubular(pole, Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub IsPlaneFindsSquareSlab()
+        Load(Write("p.wrl", "DEF Slab Shape { geometry IndexedFaceSet { coord Coordinate { point [ 0 0 0, 10 0 0, 0 10 0.5 ] } coordIndex [ 0 1 2 -1 ] } }"))
+        Dim slab = Manager.Layers.Single()
+        slab.CalcSizeAndFaceCount()
+        Assert.True(Services.isPlane(slab))
     End Sub
 
     <Fact>
@@ -113,6 +144,18 @@ Public Class ModeloptimizerTests
         AddHandler manager.Done, Sub(count) reported = count
         manager.PerformOptimization(TypeLibrary.Compression.low, data)
         Assert.Equal(Manager.PolygonCount, reported)
+    End Sub
+
+    <Fact>
+    Public Sub LockBitmapWritesRowsAtTheirPaddedStride()
+        ' 5 pixels at 24 bpp take 15 bytes, so each row is padded to 16.
+        Using bm As New System.Drawing.Bitmap(5, 2, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+            Dim locked As New Manager.LockBitmap(bm)
+            locked.LockBits()
+            locked.SetPixel(0, 1, System.Drawing.Color.Red)
+            locked.UnlockBits()
+            Assert.Equal(System.Drawing.Color.Red.ToArgb, bm.GetPixel(0, 1).ToArgb)
+        End Using
     End Sub
 
 End Class

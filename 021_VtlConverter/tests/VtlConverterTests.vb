@@ -127,6 +127,20 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub ConvertToNewViewData_KeepsAViewFileItCannotRead()
+        ' a saved view in a file that was cut short, so the reader fails on it
+        Dim vds As New ViewDataService With {.Views = New System.Collections.ObjectModel.ObservableCollection(Of IView) From {New View("Halle 1")}}
+        Dim sw As New StringWriter
+        Using w = Xml.XmlWriter.Create(sw)
+            Call New Runtime.Serialization.DataContractSerializer(GetType(ViewDataService)).WriteObject(w, vds)
+        End Using
+        Dim text = sw.ToString.Substring(0, sw.ToString.IndexOf("</Views>"))
+        File.WriteAllText(Path.Combine(_dir, "ViewDataService.xml"), text)
+        Call New Converter().ConvertToNewViewData(_dir)
+        Assert.Equal(text, File.ReadAllText(Path.Combine(_dir, "ViewDataService.xml")))
+    End Sub
+
+    <Fact>
     Public Sub Run_StopsBeforeConvertingWhenTheVersionIsOldOrMissing_UnlessIgnored()
         Dim old = MakeVtl("old" & Guid.NewGuid.ToString("N"), "2.6.000")
         Dim oldLog = RunLog(old)
@@ -235,6 +249,29 @@ Public Class VtlConverterTests
     End Sub
 
     <Fact>
+    Public Sub ExportShapesToNamedBlocks_WritesAnEmbeddedDrawingBeforeTheExtractFolderExists()
+        Dim c As New Converter
+        ' the machine's embedded drawing: a compound file whose "Contents" stream holds a DXF
+        Dim asset As New devDept.Eyeshot.Model
+        asset.Entities.Add(New Line(New Point3D(0, 0, 0), New Point3D(2000, 1000, 0)))
+        Dim dxf = Path.Combine(_dir, "ole.dxf")
+        Call New devDept.Eyeshot.Translators.WriteAutodesk(New devDept.Eyeshot.Translators.WriteAutodeskParams(asset), dxf).DoWork()
+        Dim ole As New MemoryStream, bytes = File.ReadAllBytes(dxf)
+        Using root = OpenMcdf.RootStorage.Create(ole, OpenMcdf.Version.V3, OpenMcdf.StorageModeFlags.LeaveOpen), contents = root.CreateStream("Contents")
+            contents.Write(bytes, 0, bytes.Length)
+        End Using
+        Dim vsd = Path.Combine(_dir, "ole.vsd")
+        File.WriteAllText(vsd, $"<VisioDocument><Page Name=""Seite-1""><Shape Type=""2"" Name=""{Braced(gMachine)}"" UniqueID=""{Braced(gMachine)}""><Shape ForeignType=""-32256""/></Shape></Page></VisioDocument>")
+        Dim page = New Microsoft.Office.Interop.Visio.InvisibleApp().Documents.Open(vsd).Pages(1)
+        c.ShapeFromLo(Obj(New PhysicalLayoutObject(gMachine, "Unbekannt"), "Objekte"), page).Shapes(1).ForeignData = ole.ToArray
+        ' the first run: the temp extract folder does not exist yet
+        Dim extract = Path.Combine(Path.GetTempPath, "vtlconverterextract")
+        If Directory.Exists(extract) Then Directory.Delete(extract, True)
+        Dim dwgFiles = CType(Invoke(c, "ExportShapesToNamedBlocks", New List(Of Guid) From {gMachine}, page), List(Of String))
+        Assert.Contains(gMachine.ToString.ToUpper.Substring(0, 31), File.ReadAllText(dwgFiles.Single))
+    End Sub
+
+    <Fact>
     Public Sub SaveDwg_FailsTheSyncCheckForAnObjectWithoutEntity()
         Dim c As New Converter, m As New devDept.Eyeshot.Model
         GetType(Converter).GetField("_IsBatchMode", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(c, True)
@@ -287,6 +324,22 @@ Public Class VtlConverterTests
         Next
         Invoke(c, "RestoreDxfObjects", restore, _dir, New BlockBuilderService, m)
         Assert.DoesNotContain(gArea.ToString.Substring(0, 30), File.ReadAllText(Path.Combine(_dir, "masters", gMachine.ToString, "plan.dxf")))
+    End Sub
+
+    <Fact>
+    Public Sub ConvertDxfObjects_KeepsTheFilesOnceWhenTheFrontPieceIsTheKeptObject()
+        ' a dxf group whose rear names no master: the front piece (the object itself) is kept
+        Dim piece = "<Shape Type=""1""><Cell N=""PinX"" F=""1""/><Cell N=""PinY"" F=""1""/><Cell N=""Width"" F=""2""/><Cell N=""Height"" F=""1""/></Shape>"
+        Dim vsd = Path.Combine(_dir, "dxf.vsd")
+        File.WriteAllText(vsd, $"<VisioDocument><Page Name=""Seite-1""><Shape Type=""2"" Name=""{Braced(gArea)}"" UniqueID=""{Braced(gArea)}"">{piece}{piece}</Shape></Page></VisioDocument>")
+        Dim page = New Microsoft.Office.Interop.Visio.InvisibleApp().Documents.Open(vsd).Pages(1)
+        Dim dxf = CType(Obj(New Valvato.Vistable.Model.DxfObject(gArea, New Cartesian3Dimension(1000, 500, 0)), "CAD"), Valvato.Vistable.Model.DxfObject)
+        dxf.ClusterId = Braced(gArea)
+        dxf.Files.Add(New FileAsset("plan.dxf"))
+        Dim objects = New LayoutDTO("").Objects
+        objects.Add(dxf)
+        Invoke(New Converter, "ConvertDxfObjects", objects, page, _dir)
+        Assert.Equal({"plan.dxf"}, CType(objects.Single, Valvato.Vistable.Model.DxfObject).Files.Select(Function(f) f.Path))
     End Sub
 
     <Fact>
