@@ -33,7 +33,7 @@ Public Shared Sub InitAt3D(ByRef at3dData As CAt3dData, caller As String)
     If at3dData.dllOpen <> 0 Then
         At3d_FormStyle(0) '0 = visible form, 1 = window relative to parent, 2 = child window of parent
         At3d_SetParent(IntPtr.Zero) 'or else AV
-        At3d_SetCaption(New System.Text.ASCIIEncoding().GetBytes("DLL (at3d)")(0))
+        At3d_SetCaption(New System.Text.ASCIIEncoding().GetBytes("DLL (at3d)" & vbNullChar)(0))
         At3d_WriteFlag(78, at3dData.useOglFlag) 'ON=use OpenGL for screen display, OFF=use our internal drawing algorithm
         At3d_WriteFlag(88, at3dData.twoSidedLightingFlag)
         At3d_WriteFlag(89, at3dData.cullBackFacesFlag)
